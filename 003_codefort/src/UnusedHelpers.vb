@@ -1,0 +1,5 @@
+''' <summary>
+''' Module members are shared and callable without naming the module.
+''' </summary>
+Friend Module UnusedHelpers
+End Module

@@ -1,0 +1,6 @@
+Imports ActiproSoftware.Windows.Controls.SyntaxEditor
+
+Friend NotInheritable Class MouseInputSink
+    Implements IEditorViewMouseInputEventSink
+
+End Class

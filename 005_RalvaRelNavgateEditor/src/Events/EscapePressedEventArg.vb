@@ -1,0 +1,9 @@
+Namespace Events
+    Public NotInheritable Class EscapePressedEventArg
+        Inherits EventArgs
+        ''' <summary>
+        ''' Says which dock site got Escape, so other sites can ignore it.
+        ''' </summary>
+        Public Property DockSiteUniqueId As Guid
+    End Class
+End Namespace

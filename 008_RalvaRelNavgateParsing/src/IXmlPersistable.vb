@@ -1,0 +1,12 @@
+Imports System.Xml
+
+''' <summary>
+''' Friend, so only this assembly can read or write objects through it.
+''' </summary>
+Friend Interface IXmlPersistable
+
+  Sub ReadXml(reader As XmlReader, depth As Integer)
+
+  Sub WriteXml(writer As XmlWriter)
+
+End Interface

@@ -1,0 +1,17 @@
+Imports RalvaRel.Navgate.Parsing.Compiler
+Imports RalvaRel.Navgate.Parsing.Compiler.Tokens
+
+Friend NotInheritable Class OpenToken
+    Inherits TokenBase
+    Private _Type As Tokens.TokenType = TokenType.Open
+
+    Friend Overrides Property Type() As TokenType
+        Get
+            Return Me._Type
+        End Get
+        Set(value As TokenType)
+            Me._Type = value
+        End Set
+    End Property
+
+End Class

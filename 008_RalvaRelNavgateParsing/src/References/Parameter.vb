@@ -1,0 +1,98 @@
+Imports RalvaRel.Navgate.Parsing.CALObject
+
+Namespace References
+Public NotInheritable Class Parameter
+    Friend Property Name As String
+
+    Public Property Value As Value
+
+    Friend Property Repeat As RepeatableType
+
+    Public Sub New()
+
+    End Sub
+
+    Public Sub New(value2 As Value)
+        Me.Value = value2
+        Me.Repeat = RepeatableType.One
+    End Sub
+
+    Public Sub New(value2 As Value, isOptional As Boolean)
+        Me.Value = value2
+
+        If isOptional Then
+            Me.Repeat = RepeatableType.Optional
+        Else
+            Me.Repeat = RepeatableType.One
+        End If
+    End Sub
+
+    Public Sub New(value2 As Value, isOptional As Boolean, variable2 As Boolean)
+        Me.Value = value2
+
+        If isOptional Then
+            Me.Repeat = RepeatableType.Optional
+        Else
+            Me.Repeat = RepeatableType.One
+        End If
+
+        Me.Variable = variable2
+    End Sub
+
+    Public Sub New(value2 As Value, repeatableType2 As RepeatableType)
+        Me.Value = value2
+        Me.Repeat = repeatableType2
+    End Sub
+
+    Public Sub New(value2 As Value, repeatableType2 As RepeatableType, variable2 As Boolean)
+        Me.Value = value2
+        Me.Repeat = repeatableType2
+        Me.Variable = variable2
+    End Sub
+
+    Public Function ParameterDescription(firstParameter As Boolean) As String
+        Dim strBrSbra As New System.Text.StringBuilder
+
+        If Me.Repeat = RepeatableType.Optional Or Me.Repeat = RepeatableType.OptionalList Then
+            If Not firstParameter Then
+                strBrSbra.Append(ChrW(31))
+            End If
+
+            strBrSbra.Append("d")
+        End If
+
+        If Not firstParameter Then
+            strBrSbra.Append(ChrW(19) & ChrW(31))
+        End If
+
+        strBrSbra.Append(Me.ToString)
+
+        If Me.Repeat = RepeatableType.Optional Then
+            strBrSbra.Append("b")
+        End If
+
+        If Me.Repeat = RepeatableType.OptionalList Then
+            strBrSbra.Append("")
+        End If
+
+        Return strBrSbra.ToString
+
+    End Function
+
+    Public Overrides Function ToString() As String
+
+        If String.IsNullOrEmpty(Me.Name) OrElse Me.Name = "" Then
+            Return Me.Value.ToString
+        Else
+            Return String.Format("{0}{1}", Me.Name, Me.Value)
+        End If
+
+    End Function
+
+    Friend Property Variable As Boolean
+
+    Friend Property ObjectNo As Integer
+
+End Class
+
+End Namespace
