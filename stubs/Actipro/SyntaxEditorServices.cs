@@ -1,0 +1,182 @@
+// Compile-level stand-in for Actipro's SyntaxEditor IntelliPrompt and outlining types (ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt, .Outlining and their .Implementation), which no registry serves; it shows, outlines and computes nothing: members return defaults.
+using System.Collections.Generic;
+using System.Collections.ObjectModel;
+using ActiproSoftware.Text;
+using ActiproSoftware.Text.Utility;
+
+namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt
+{
+    public interface IContentProvider
+    {
+        object GetContent();
+    }
+
+    public interface IParameterizedContentProvider : IContentProvider
+    {
+        int? ParameterIndex { get; set; }
+    }
+
+    public interface ISignatureItem
+    {
+        IContentProvider ContentProvider { get; }
+    }
+
+    public interface IParameterInfoProvider
+    {
+        bool RequestSession(IEditorView view);
+    }
+
+    public interface INavigableRequestContext
+    {
+    }
+
+    public interface INavigableSymbol
+    {
+        IContentProvider ContentProvider { get; }
+        TextSnapshotOffset? NavigationSnapshotOffset { get; }
+        TextSnapshotRange SnapshotRange { get; }
+    }
+
+    public interface INavigableSymbolSet
+    {
+    }
+
+    public interface INavigableSymbolProvider
+    {
+        INavigableSymbolSet GetSymbols(INavigableRequestContext context, TextSnapshotOffset snapshotOffset, INavigableSymbol parentSymbol);
+    }
+}
+
+namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementation
+{
+    // The code names an image kind "CommonImage" (Actipro's is CommonImageKind); the stand-in follows the code.
+    public enum CommonImage
+    {
+        Keyword,
+        ClassPublic,
+        ConstantPublic,
+        EnumerationItemPublic,
+        EventPublic,
+        FieldPublic,
+        FieldPrivate,
+        MethodPublic,
+        MethodPrivate,
+        PropertyPublic,
+        StructurePublic
+    }
+
+    public class PlainTextContentProvider : IContentProvider
+    {
+        public PlainTextContentProvider(string text) { }
+        public object GetContent() { return null; }
+    }
+
+    public class HtmlContentProvider : IContentProvider
+    {
+        public HtmlContentProvider(string htmlSnippet) { }
+        public object GetContent() { return null; }
+    }
+
+    public class SignatureItem : ISignatureItem
+    {
+        public SignatureItem(IContentProvider contentProvider, object tag)
+        {
+            ContentProvider = contentProvider;
+            Tag = tag;
+        }
+        public IContentProvider ContentProvider { get; }
+        public object Tag { get; }
+    }
+
+    public class ParameterInfoSession
+    {
+        public ParameterInfoSession() { }
+        // The code names the items "Signatures" (Actipro's is Items); the stand-in follows the code.
+        public Collection<ISignatureItem> Signatures { get; } = new Collection<ISignatureItem>();
+        public void Open(IEditorView view, TextRange snapshotRange) { }
+        public void Close(bool cancelled) { }
+    }
+
+    public abstract class ParameterInfoProviderBase : IParameterInfoProvider
+    {
+        protected ParameterInfoProviderBase() { }
+        public abstract bool RequestSession(IEditorView view);
+    }
+
+    public class QuickInfoSession
+    {
+        public QuickInfoSession() { }
+        public object Content { get; set; }
+        public void Open(IEditorView view, TextRange snapshotRange) { }
+    }
+
+    public abstract class QuickInfoProviderBase
+    {
+        protected QuickInfoProviderBase() { }
+        public abstract object GetContext(IEditorView view, int offset);
+        protected abstract bool RequestSession(IEditorView view, object context, bool canTrackMouse);
+    }
+
+    public class NavigableSymbol : INavigableSymbol
+    {
+        public NavigableSymbol() { }
+        public IContentProvider ContentProvider { get; set; }
+        public TextSnapshotOffset? NavigationSnapshotOffset { get; set; }
+        public TextSnapshotRange SnapshotRange { get; set; }
+    }
+
+    public class NavigableSymbolSet : INavigableSymbolSet
+    {
+        public NavigableSymbolSet(IEnumerable<INavigableSymbol> symbols) { }
+    }
+}
+
+namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Outlining
+{
+    public interface IOutliner
+    {
+        AutomaticOutliningUpdateTrigger UpdateTrigger { get; }
+        IOutliningSource GetOutliningSource(ITextSnapshot snapshot);
+    }
+
+    public enum AutomaticOutliningUpdateTrigger
+    {
+        ParseDataChanged,
+        TextChanged
+    }
+
+    public interface IOutliningSource
+    {
+        OutliningNodeAction GetNodeAction(ref int offset, ref IOutliningNodeDefinition definition);
+    }
+
+    public interface IOutliningNodeDefinition : IKeyedObject
+    {
+    }
+
+    public enum OutliningNodeAction
+    {
+        None,
+        Start,
+        End
+    }
+}
+
+namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Outlining.Implementation
+{
+    public class OutliningNodeDefinition : IOutliningNodeDefinition
+    {
+        public OutliningNodeDefinition(string key) { Key = key; }
+        public string Key { get; }
+        public bool IsImplementation { get; set; }
+        public object DefaultCollapsedContent { get; set; }
+    }
+
+    public abstract class RangeOutliningSourceBase : IOutliningSource
+    {
+        protected RangeOutliningSourceBase(ITextSnapshot snapshot) { }
+        public virtual void AddNode(TextRange textRange, IOutliningNodeDefinition definition) { }
+        public virtual void AddOpenNode(int startOffset, IOutliningNodeDefinition definition) { }
+        public virtual OutliningNodeAction GetNodeAction(ref int offset, ref IOutliningNodeDefinition definition) { return OutliningNodeAction.None; }
+    }
+}

@@ -1,0 +1,192 @@
+// Compile-level stand-in for Actipro's language services (ActiproSoftware.Text.Parsing, .Lexing, .Analysis, .Tagging and their .Implementation), which no registry serves; it parses, lexes, matches and tags nothing: members return defaults.
+using System.Collections.Generic;
+using System.Collections.ObjectModel;
+using ActiproSoftware.Text.Utility;
+using ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt;
+
+namespace ActiproSoftware.Text.Parsing
+{
+    public interface IParseData
+    {
+    }
+
+    public interface IParseError
+    {
+        ParseErrorLevel Level { get; }
+        string Description { get; }
+        TextRange TextRange { get; }
+    }
+
+    public enum ParseErrorLevel
+    {
+        Information,
+        Warning,
+        Error
+    }
+
+    public interface IParseErrorProvider
+    {
+        IEnumerable<IParseError> Errors { get; }
+    }
+
+    public interface IParseRequest
+    {
+        ITextSnapshot Snapshot { get; }
+    }
+
+    public interface IParser : IKeyedObject
+    {
+        IParseData Parse(IParseRequest request);
+    }
+}
+
+namespace ActiproSoftware.Text.Parsing.Implementation
+{
+    public class ParseError : IParseError
+    {
+        public ParseError(ParseErrorLevel level, string description, TextRange textRange)
+        {
+            Level = level;
+            Description = description;
+            TextRange = textRange;
+        }
+        public ParseErrorLevel Level { get; }
+        public string Description { get; }
+        public TextRange TextRange { get; }
+    }
+
+    public abstract class ParserBase : IParser
+    {
+        protected ParserBase(string key) { Key = key; }
+        public string Key { get; }
+        public abstract IParseData Parse(IParseRequest request);
+    }
+}
+
+namespace ActiproSoftware.Text.Lexing
+{
+    public interface ILexer : IKeyedObject
+    {
+        ITokenIdProvider TokenIdProvider { get; }
+        TextRange Parse(TextSnapshotRange snapshotRange, ILexerTarget parseTarget);
+    }
+
+    public interface ILexerTarget
+    {
+    }
+
+    public interface ITokenIdProvider
+    {
+    }
+
+    public interface ILexicalScope
+    {
+    }
+
+    public interface ILexicalState
+    {
+        int Id { get; }
+        string Key { get; }
+    }
+
+    public interface ILexicalScopeStateNode
+    {
+        ILexicalScope LexicalScope { get; }
+        ILexicalState LexicalState { get; }
+        ILexicalScopeStateNode Parent { get; }
+    }
+}
+
+namespace ActiproSoftware.Text.Lexing.Implementation
+{
+    public abstract class LexicalStateIdProviderBase
+    {
+        protected LexicalStateIdProviderBase() { }
+        public abstract int MinId { get; }
+        public abstract int MaxId { get; }
+        public abstract bool ContainsId(int id);
+        public abstract string GetDescription(int id);
+        public abstract string GetKey(int id);
+    }
+
+    public abstract class LexicalStateBase : ILexicalState
+    {
+        protected LexicalStateBase(int id, string key)
+        {
+            Id = id;
+            Key = key;
+        }
+        public int Id { get; }
+        public string Key { get; }
+    }
+}
+
+namespace ActiproSoftware.Text.Analysis
+{
+    public interface IStructureMatchResult
+    {
+    }
+
+    public interface IStructureMatchResultCollection : IList<IStructureMatchResult>
+    {
+    }
+
+    public interface IStructureMatchResultSet
+    {
+        IStructureMatchResultCollection Results { get; }
+    }
+
+    public interface IStructureMatchOptions
+    {
+    }
+
+    public interface IStructureMatcher
+    {
+        IStructureMatchResultSet Match(TextSnapshotOffset snapshotOffset, IStructureMatchOptions options);
+    }
+}
+
+namespace ActiproSoftware.Text.Analysis.Implementation
+{
+    public class StructureMatchResultCollection : Collection<IStructureMatchResult>, IStructureMatchResultCollection
+    {
+        public StructureMatchResultCollection() { }
+        public void AddRange(IEnumerable<IStructureMatchResult> items) { foreach (var item in items) Add(item); }
+    }
+
+    public class StructureMatchResultSet : IStructureMatchResultSet
+    {
+        public StructureMatchResultSet(IStructureMatchResultCollection results) { }
+        public IStructureMatchResultCollection Results { get { return null; } }
+    }
+}
+
+namespace ActiproSoftware.Text.Tagging
+{
+    public interface ITag
+    {
+    }
+
+    public interface ITagSearchOptions<T> where T : ITag
+    {
+    }
+
+    public class TagVersionRange<T> where T : ITag
+    {
+        public T Tag { get { return default(T); } }
+    }
+}
+
+namespace ActiproSoftware.Text.Tagging.Implementation
+{
+    public class BookmarkIndicatorTag : ITag
+    {
+        public BookmarkIndicatorTag() { }
+        public IContentProvider ContentProvider { get; set; }
+    }
+
+    public class TagSearchOptions<T> : ITagSearchOptions<T> where T : ITag
+    {
+        public TagSearchOptions() { }
+    }
+}

@@ -1,0 +1,59 @@
+// Stand-in for the NAV client's WinFormsControlAddInBase (Microsoft.Dynamics.Framework.UI.Extensibility.WinForms):
+// the base of a Windows Forms add-in; the client reads Control, which asks the add-in's CreateControl once.
+using System;
+using System.Windows.Forms;
+
+namespace Microsoft.Dynamics.Framework.UI.Extensibility.WinForms
+{
+    public abstract class WinFormsControlAddInBase : IWinFormsControlAddIn, IDisposable
+    {
+        private Control control;
+
+        protected WinFormsControlAddInBase()
+        {
+        }
+
+        /// <summary>Creates the control the client hosts; called once, on the first read of Control.</summary>
+        protected abstract Control CreateControl();
+
+        public Control Control
+        {
+            get
+            {
+                if (control == null)
+                {
+                    control = CreateControl();
+                }
+                return control;
+            }
+        }
+
+        public virtual bool AllowCaptionControl
+        {
+            get { return true; }
+        }
+
+        /// <summary>The site the client handed in through Initialize.</summary>
+        protected IControlAddInSite Site { get; private set; }
+
+        public void Initialize(IControlAddInSite site)
+        {
+            Site = site;
+        }
+
+        public void Dispose()
+        {
+            Dispose(true);
+            GC.SuppressFinalize(this);
+        }
+
+        protected virtual void Dispose(bool disposing)
+        {
+            if (disposing && control != null)
+            {
+                control.Dispose();
+                control = null;
+            }
+        }
+    }
+}
