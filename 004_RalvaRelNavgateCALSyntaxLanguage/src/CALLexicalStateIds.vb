@@ -72,6 +72,40 @@ Friend NotInheritable Class CalLexicalStateIds
 
     End Function
 
+    ''' <summary>Returns the name of the constant that holds the ID.</summary>
+    Public Overrides Function GetKey(ByVal id As Integer) As String
+        Dim field = StateField(id)
+        If field Is Nothing Then
+            Return Nothing
+        End If
+        Return field.Name
+    End Function
+
+    ''' <summary>
+    ''' Returns the description of the ID: the constant's StateDescription when it carries one,
+    ''' otherwise its name.
+    ''' </summary>
+    Public Overrides Function GetDescription(ByVal id As Integer) As String
+        Dim field = StateField(id)
+        If field Is Nothing Then
+            Return Nothing
+        End If
+        Dim description = CType(System.Attribute.GetCustomAttribute(field, GetType(StateDescriptionAttribute)), StateDescriptionAttribute)
+        If description Is Nothing Then
+            Return field.Name
+        End If
+        Return description.Description
+    End Function
+
+    Private Shared Function StateField(ByVal id As Integer) As System.Reflection.FieldInfo
+        For Each field In GetType(CalLexicalStateIds).GetFields(System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.Static)
+            If field.IsLiteral AndAlso CInt(field.GetRawConstantValue()) = id Then
+                Return field
+            End If
+        Next
+        Return Nothing
+    End Function
+
 #End Region
 
 End Class

@@ -56,9 +56,9 @@ Public NotInheritable Class DocumentUpdater
     ''' </summary>
     Public Function UpdateProperty(ByVal propertyContainer As IPropertyContainer, ByVal propertyId As Integer, ByVal propertyValue As Object) As Boolean
         SetPropertyOverRange(propertyContainer)
-        If propertyContainer.CanSetProperty(propertyId, propertyValue) Then
-            propertyContainer.SetProperty(propertyId, propertyValue)
-            _newContainerText = PropertyHelper.Save(propertyContainer)
+        If propertyContainer.ValidPropertyGridValue(propertyId, propertyValue) Then
+            propertyContainer.SetPropertyGridValue(propertyId, propertyValue)
+            _newContainerText = propertyContainer.GetCal()
             AddTextChange()
             ApplyTextChanges(True)
             Return True
@@ -69,7 +69,7 @@ Public NotInheritable Class DocumentUpdater
 
     Public Sub RefreshProperty(ByVal propertyContainer As IPropertyContainer, updateFromPropertyGrid As Boolean)
         SetPropertyOverRange(propertyContainer)
-        _newContainerText = PropertyHelper.Save(propertyContainer)
+        _newContainerText = propertyContainer.GetCal()
         AddTextChange()
         ApplyTextChanges(updateFromPropertyGrid)
     End Sub
@@ -81,9 +81,9 @@ Public NotInheritable Class DocumentUpdater
     Public Sub UpdateProperties(propertyContainers As IEnumerable(Of IPropertyContainer), propertyId As Integer, propertyValue As Object)
         For Each propertyContainer As IPropertyContainer In propertyContainers
             SetPropertyOverRange(propertyContainer)
-            If propertyContainer.CanSetProperty(propertyId, propertyValue) Then
-                propertyContainer.SetProperty(propertyId, propertyValue)
-                _newContainerText = PropertyHelper.Save(propertyContainer)
+            If propertyContainer.ValidPropertyGridValue(propertyId, propertyValue) Then
+                propertyContainer.SetPropertyGridValue(propertyId, propertyValue)
+                _newContainerText = propertyContainer.GetCal()
                 AddTextChange()
             End If
         Next
@@ -95,7 +95,7 @@ Public NotInheritable Class DocumentUpdater
     ''' </summary>
     Public Sub AddPropertyChange(propertyContainer As IPropertyContainer)
         SetPropertyOverRange(propertyContainer)
-        _newContainerText = PropertyHelper.Save(propertyContainer)
+        _newContainerText = propertyContainer.GetCal()
         AddTextChange()
     End Sub
 
@@ -104,13 +104,13 @@ Public NotInheritable Class DocumentUpdater
         SetPropertyOverRange(propertyContainer)
         ' If several properties share the id, the last one is removed.
         For x As Integer = 0 To propertyContainer.Properties.Count - 1
-            If propertyContainer.Properties(x).Id = propertyId Then
+            If propertyContainer.Properties(x).PropertyId = propertyId Then
                 index = x
             End If
         Next
         If index <> -1 Then
             propertyContainer.Properties.RemoveAt(index)
-            _newContainerText = PropertyHelper.Save(propertyContainer)
+            _newContainerText = propertyContainer.GetCal()
             AddTextChange()
             ApplyTextChanges(True)
         End If
@@ -121,13 +121,13 @@ Public NotInheritable Class DocumentUpdater
             SetPropertyOverRange(propertyContainer)
             Dim index As Integer = -1
             For x As Integer = 0 To propertyContainer.Properties.Count - 1
-                If propertyContainer.Properties(x).Id = propertyId Then
+                If propertyContainer.Properties(x).PropertyId = propertyId Then
                     index = x
                 End If
             Next
             If index <> -1 Then
                 propertyContainer.Properties.RemoveAt(index)
-                _newContainerText = PropertyHelper.Save(propertyContainer)
+                _newContainerText = propertyContainer.GetCal()
                 AddTextChange()
             End If
         Next
@@ -140,13 +140,13 @@ Public NotInheritable Class DocumentUpdater
     ''' </summary>
     Private Sub SetPropertyOverRange(ByVal propertyContainer As IPropertyContainer)
         With propertyContainer
-            _actualStartOffset = CALFunctions.NewOffset(_containerSnapshot, _currentSnapshot, .TextRange.Start.Offset)
-            _actualEndOffset = CALFunctions.NewOffset(_containerSnapshot, _currentSnapshot, .TextRange.End.Offset)
+            _actualStartOffset = CALFunctions.NewOffset(_containerSnapshot, _currentSnapshot, .Range.StartLocation.Offset)
+            _actualEndOffset = CALFunctions.NewOffset(_containerSnapshot, _currentSnapshot, .Range.EndLocation.Offset)
             ' When both ends map to the same offset, the characters just outside the range are
             ' mapped instead, and each end is moved back one step inward.
             If _actualStartOffset = _actualEndOffset Then
-                _actualStartOffset = CALFunctions.NewOffset(_containerSnapshot, _currentSnapshot, .TextRange.Start.Offset - 1) + 1
-                _actualEndOffset = CALFunctions.NewOffset(_containerSnapshot, _currentSnapshot, .TextRange.End.Offset + 1) - 1
+                _actualStartOffset = CALFunctions.NewOffset(_containerSnapshot, _currentSnapshot, .Range.StartLocation.Offset - 1) + 1
+                _actualEndOffset = CALFunctions.NewOffset(_containerSnapshot, _currentSnapshot, .Range.EndLocation.Offset + 1) - 1
             End If
         End With
         _currentContainerText = Mid(_currentSnapshot.GetText(LineTerminator.CarriageReturnNewline), _actualStartOffset + 1, _actualEndOffset - _actualStartOffset)
@@ -175,7 +175,7 @@ Public NotInheritable Class DocumentUpdater
         If _textChanges.Count = 0 Then
             Return
         End If
-        Dim options As New CALTextChangeOptions()
+        Dim options As New ActiproSoftware.Text.Implementation.TextChangeOptions()
         options.RetainSelection = True
         options.OffsetDelta = TextChangeOffsetDelta.SequentialOnly
         Dim textChange As ITextChange = _currentSnapshot.CreateTextChange(TextChangeTypes.Custom, options)

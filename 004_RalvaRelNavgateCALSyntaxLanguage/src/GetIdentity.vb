@@ -16,7 +16,7 @@ Imports RalvaRel.Navgate.Parsing.Parsing
 Partial Public NotInheritable Class GetIdentity
 
     Public Shared Function IdentityAt(snapshot As ITextSnapshot, offset As Integer) As Identity
-        If RuntimeSettings.StopSyntaxLink Then
+        If Parsing.Settings.ErrorHandling Then
             Return GetIdentifyerInternal(snapshot, offset)
         End If
 
@@ -31,7 +31,7 @@ Partial Public NotInheritable Class GetIdentity
         Try
             Return GetIdentifyerInternal2(snapshot, offset)
         Catch ex As Exception
-            Globals.HandelException()
+            ErrorDisplay.Display(ex)
         End Try
         Return Nothing
     End Function
@@ -47,7 +47,7 @@ Partial Public NotInheritable Class GetIdentity
 
             'variables,properties, controls, objects
             'First try and get an object
-            Dim CurrentObjectNode As IObjectNode = ParseInfo.Parser.ObjectTree.FindObjectAtOffset(ParsedOffset)
+            Dim CurrentObjectNode As IObjectNode = ParseInfo.Parser.ObjectTree.FindDescendantNode(ParsedOffset)
             If Not CurrentObjectNode Is Nothing Then
 
                 Dim ID = GetVariablesFieldsControlsObjects(CurrentObjectNode, snapshot, ParsedOffset)
@@ -82,15 +82,15 @@ Partial Public NotInheritable Class GetIdentity
     End Function
 
     Private Shared Function GetProcedure(ByVal p As Procedure, ByVal offset As Integer) As Identity
-        If Not p.CodeUnit Is Nothing Then
-            Return GetVarablesInProc(p.CodeUnit, offset)
+        If Not p.CompileUnit Is Nothing Then
+            Return GetVarablesInProc(p.CompileUnit, offset)
         End If
 
         Return Nothing
     End Function
 
     Private Shared Function GetVarablesInProc(ByVal codeUnit As CompileUnit, ByVal offset As Integer) As Identity
-        Dim t As IToken = codeUnit.GetTokenAtOffset(offset)
+        Dim t As IToken = codeUnit.TokenAtOffset(offset)
         If t Is Nothing Then
             Return Nothing
         End If
@@ -110,7 +110,7 @@ Partial Public NotInheritable Class GetIdentity
             Return Nothing
         End If
 
-        Dim t As IToken = p.GetTokenAtOffset(offset)
+        Dim t As IToken = p.GetIdentifierToken(offset)
         If t Is Nothing Then
             Return Nothing
         End If
@@ -119,6 +119,18 @@ Partial Public NotInheritable Class GetIdentity
         End If
 
         Return t.Identity
+    End Function
+
+    ''' <summary>
+    ''' Inside the value of a property holding code, the identity is the one of the identifier
+    ''' the parser registered at the offset.
+    ''' </summary>
+    Private Shared Function GetProperty(ByVal p As CALObject.Properties.IProperty, ByVal snapshot As ITextSnapshot, ByVal offset As Integer) As Identity
+        If p.ValueRange Is Nothing OrElse Not p.ValueRange.OffsetInRange(offset) Then
+            Return Nothing
+        End If
+
+        Return GetVariable(snapshot, offset)
     End Function
 
 End Class

@@ -18,7 +18,7 @@ Partial Public NotInheritable Class GetProcedure
     ''' <param name="offset">The offset we want to find a procedure for</param>
     ''' <returns>A procedure object containing the cal code for the procedure (Sub or Function) otherwise nothing. </returns>
     Public Shared Function ProcedureAt(snapshot As ITextSnapshot, offset As Integer) As Procedure
-        If RuntimeSettings.StopSyntaxLink Then
+        If Parsing.Settings.ErrorHandling Then
             Return GetProcedureI(snapshot, offset)
         End If
 
@@ -34,7 +34,7 @@ Partial Public NotInheritable Class GetProcedure
         Try
             Return GetProcedure2(snapshot, offset)
         Catch ex As Exception
-            Globals.HandelException()
+            ErrorDisplay.Display(ex)
         End Try
         Return Nothing
     End Function
@@ -49,7 +49,7 @@ Partial Public NotInheritable Class GetProcedure
                 Return Nothing
             End If
 
-            Dim CurrentObject As IObjectNode = ParseInfo.Parser.ObjectTree.FindObjectAtOffset(ParsedOffset)
+            Dim CurrentObject As IObjectNode = ParseInfo.Parser.ObjectTree.FindDescendantNode(ParsedOffset)
             If Not CurrentObject Is Nothing Then
                 Return ProcedureOfNode(CurrentObject)
             End If
@@ -59,5 +59,12 @@ Partial Public NotInheritable Class GetProcedure
 
     End Function
 
+    Private Shared Function ProcedureOfNode(ByVal node As IObjectNode) As Procedure
+        Dim procedureNode As ObjectNodeProcedure = TryCast(node, ObjectNodeProcedure)
+        If procedureNode Is Nothing Then
+            Return Nothing
+        End If
+        Return procedureNode.Procedure
+    End Function
 
 End Class

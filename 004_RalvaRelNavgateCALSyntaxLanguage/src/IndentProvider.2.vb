@@ -3,16 +3,16 @@ Imports RalvaRel.Navgate.Parsing.Compiler
 Imports RalvaRel.Navgate.Parsing
 Imports ActiproSoftware.Text
 Imports RalvaRel.Navgate.Parsing.Navigate
-Partial Public NotInheritable Class IndentProvider
+Partial Friend NotInheritable Class IndentProvider
     Private Shared Function GetProcedureIndent(ByVal e As Procedure, ByVal o As Int32) As Int32
-        If Equality.IsNull(CompileUnits.GetCompileUnit(e)) Then Return o
-        Return GetCompileUnitIndent(CompileUnits.GetCompileUnit(e), o)
+        If e.CompileUnit Is Nothing Then Return o
+        Return GetCompileUnitIndent(e.CompileUnit, o)
     End Function
     ''' <summary>
-    ''' With GateSwitch on, a failure is logged and defaultAmount is returned instead of throwing.
+    ''' With Parsing.Settings.ErrorHandling on, a failure is logged and defaultAmount is returned instead of throwing.
     ''' </summary>
     Public Shared Function GetIndentAmount(ByVal snapshotOffset As TextSnapshotOffset, ByVal defaultAmount As Int32) As Int32
-        If GateSwitch.Enabled Then
+        If Parsing.Settings.ErrorHandling Then
             Return GetIndentAmountSafe(snapshotOffset, defaultAmount)
         End If
         Return CalculateIndentAmount(snapshotOffset, defaultAmount)
@@ -24,17 +24,17 @@ Partial Public NotInheritable Class IndentProvider
         Try
             Return CalculateIndentAmount(e, o)
         Catch ex As Exception
-            LogLevels.Failure()
+            ErrorDisplay.Display(ex)
             Return o
         End Try
     End Function
 
     ''' <summary>
-    ''' The result never falls below the procedure's start offset. With start 8: o=4 gives 8, o=12
-    ''' gives 12.
+    ''' The result never falls below the procedure's indent (Procedure.Indent). With indent 8: o=4
+    ''' gives 8, o=12 gives 12.
     ''' </summary>
     Private Shared Function GetCompileUnitIndent(ByVal e As CompileUnit, ByVal o As Int32) As Int32
-        If o >= CodeMessageAccessor.GetStartOffset(ProcedureLocator.GetProcedure(e)) Then Return o
-        Return CodeMessageAccessor.GetStartOffset(ProcedureLocator.GetProcedure(e))
+        If o >= e.Procedure.Indent() Then Return o
+        Return e.Procedure.Indent()
     End Function
 End Class

@@ -16,7 +16,7 @@ Partial Public NotInheritable Class ParameterInfo
   Public Shared Function GetParameterInfo(snapshot As ITextSnapshot, offSet As Integer, ByRef functionOffset As Integer) As ParameterInfoSession
     ' When the switch is on, any exception is reported and yields no session instead of reaching
     ' the editor.
-    If GateSwitch.Enabled Then
+    If Parsing.Settings.ErrorHandling Then
       Return getParameterInfoOnTextAfterAsync(snapshot, offSet, functionOffset)
     End If
     Return getParameterInfoOn(snapshot, offSet, functionOffset)
@@ -26,7 +26,7 @@ Partial Public NotInheritable Class ParameterInfo
     Try
       Return getParameterInfoOn(e, o, s)
     Catch ex As Exception
-      ErrorReporter.ReportFailure()
+      ErrorDisplay.Display(ex)
     End Try
     Return Nothing
   End Function
@@ -34,8 +34,8 @@ Partial Public NotInheritable Class ParameterInfo
   Private Shared Function getParameterInfoOn(e As ITextSnapshot, o As Integer, ByRef s As Integer) As ParameterInfoSession
     Dim currentParser As Parser = EditorFunctions.GetParser(e)
     If currentParser IsNot Nothing Then
-      If currentParser.RootNode IsNot Nothing Then
-        Dim n As IObjectNode = ObjectNodeBuilder.GetObjectAt(currentParser.RootNode, o)
+      If currentParser.ObjectTree IsNot Nothing Then
+        Dim n As IObjectNode = currentParser.ObjectTree.FindDescendantNode(o)
         If n IsNot Nothing Then
           Return getParameterinfoAsync(n, e, o, s)
         End If
@@ -55,15 +55,15 @@ Partial Public NotInheritable Class ParameterInfo
     Dim parameterIndex As Integer = 0
     Dim foundEntity As IEntity = Nothing
     Dim offset As Integer = s
-    If CStr(SnapshotPositionHelper.GetCharacter(o, s - 1)) = "" Then
+    If CStr(o.GetReader(s - 1).Character) = "" Then
       offset = s - 1
     End If
     Dim reader As ITextSnapshotReader = o.GetReader(offset)
     ' Only the cursor's line is recompiled. Its start offset is passed so that node and token
     ' offsets line up with snapshot offsets.
-    e.CompileLine(reader.SnapshotLine.Text, reader.SnapshotLine.StartOffset)
-    Dim mainNode As SyntaxNodeMainProcedure = e.MainProcedure
-    Dim node As ISyntaxNode = mainNode.GetNode(NodeType.FunctionCall, offset)
+    e.AnalyzeLine(reader.SnapshotLine.Text, reader.SnapshotLine.StartOffset)
+    Dim mainNode As SyntaxNodeMainProcedure = e.SyntaxNodeLine
+    Dim node As ISyntaxNode = mainNode.GetNodeBeforeOffset(NodeType.FunctionCall, offset)
     If node Is Nothing Then
       Return Nothing
     End If
@@ -77,7 +77,7 @@ Partial Public NotInheritable Class ParameterInfo
       If token.Id = TokenId.Comma Then
         parameterIndex += 1
       End If
-      If token.Type = TokenType.Whitespace Then
+      If token.Type = TokenType.Empty Then
         Continue For
       End If
       ' x must be 0 on entry. Only the first non-whitespace token before the cursor sets x and the
@@ -99,24 +99,24 @@ Partial Public NotInheritable Class ParameterInfo
 
   Private Shared Function newSignatureItem(e As IEntity, o As Integer) As ParameterizedContentProvider
     Dim s As ParameterizedContentProvider
-    Select Case e.Type
-      Case EntityType.Procedure, EntityType.LocalProcedure
-        Dim procedureEntity As EntityProcedure = CType(e, EntityProcedure)
-        s = New ParameterizedContentProvider(procedureEntity.Name, procedureEntity.Value, CommonImageProvider.EntityImage(procedureEntity))
+    Select Case e.EntityType
+      Case EntityType.GlobalProcedure, EntityType.LocalProcedure
+        Dim procedureEntity As IEntity = e
+        s = New ParameterizedContentProvider(procedureEntity.Name, procedureEntity.ReturnValue, CommonImageProvider.EntityImage(procedureEntity))
         s._parameters = procedureEntity.Parameters
         s.ParameterIndex = o
         Return s
       Case EntityType.SystemFunction
-        Dim functionEntity As EntitySystemFunction = CType(e, EntitySystemFunction)
-        s = New ParameterizedContentProvider(functionEntity.Name, functionEntity.Value, CommonImageProvider.EntityImage(functionEntity))
+        Dim functionEntity As IEntity = e
+        s = New ParameterizedContentProvider(functionEntity.Name, functionEntity.ReturnValue, CommonImageProvider.EntityImage(functionEntity))
         s._parameters = functionEntity.Parameters
         s.ParameterIndex = o
         Return s
-      Case EntityType.RecordFunction
+      Case EntityType.MemberFunction
         ' An unnamed record function lists the table's first key, taken as the primary key,
         ' instead of declared parameters. With no keys, there is no signature.
         If e.Name = "" Then
-          Dim tableKeys As KeyCollection = KeyCollectionFactory.GetKeys(e.ObjectNo)
+          Dim tableKeys As KeyCollection = ReferenceManager.GetKeys(e.ObjectNo)
           If tableKeys Is Nothing Then
             Return Nothing
           End If
@@ -124,15 +124,15 @@ Partial Public NotInheritable Class ParameterInfo
             Return Nothing
           End If
           Dim primaryKey As EntityKey = tableKeys.Keys(0)
-          s = New ParameterizedContentProvider(e.Name, e.Value, CommonImageProvider.EntityImage(primaryKey))
+          s = New ParameterizedContentProvider(e.Name, e.ReturnValue, CommonImageProvider.EntityImage(primaryKey))
           Dim keyParameters As Parameters = New Parameters()
           ' Parameters follow key field order. A key field with no matching table field member
           ' adds no parameter, so the indexes then shift.
           For Each keyField As Field In primaryKey.Fields
-            Dim tableMembers As Members = ReferenceSetFactory.GetMembers(ElementTypeResolver.GetTableType(), e.ObjectNo)
-            For Each member As IEntity In tableMembers.Entities.Values
-              If member.Type = EntityType.Field And member.Name = keyField.Name Then
-                keyParameters.Add(keyField.Name, member.Value, RepeatableType.None, False)
+            Dim tableMembers As Members = ReferenceManager.GetPublicMembers(ObjectType.Table, e.ObjectNo)
+            For Each member As IEntity In tableMembers.Items.Values
+              If member.EntityType = EntityType.Field And member.Name = keyField.Name Then
+                keyParameters.AddParameter(keyField.Name, member.ReturnValue, RepeatableType.One, False)
               End If
             Next
           Next
@@ -140,13 +140,24 @@ Partial Public NotInheritable Class ParameterInfo
           s.ParameterIndex = o
           Return s
         End If
-        s = New ParameterizedContentProvider(e.Name, e.Value, CommonImageProvider.EntityImage(e))
+        s = New ParameterizedContentProvider(e.Name, e.ReturnValue, CommonImageProvider.EntityImage(e))
         s._parameters = e.Parameters
         s.ParameterIndex = o
         Return s
       Case Else
         Return Nothing
     End Select
+  End Function
+
+  ''' <summary>
+  ''' Parameter info is given inside procedure code only.
+  ''' </summary>
+  Private Shared Function getParameterinfoAsync(n As IObjectNode, e As ITextSnapshot, o As Integer, ByRef s As Integer) As ParameterInfoSession
+    Dim procedureNode As ObjectNodeProcedure = TryCast(n, ObjectNodeProcedure)
+    If procedureNode Is Nothing OrElse procedureNode.Procedure Is Nothing Then
+      Return Nothing
+    End If
+    Return getParameterInfoFromProcedure(procedureNode.Procedure, e, o, s)
   End Function
 
 End Class

@@ -36,4 +36,45 @@ Friend NotInheritable Class ParameterizedContentProvider
 
 #End Region
 
+#Region " ParameterIndex "
+
+    Public Property ParameterIndex As Integer? Implements IParameterizedContentProvider.ParameterIndex
+        Get
+            Return currentParameterIndex
+        End Get
+        Set(value As Integer?)
+            currentParameterIndex = value
+        End Set
+    End Property
+
+#End Region
+
+#Region " GetContent "
+
+    ''' <summary>
+    ''' The signature as markup: name(parameters) and the return value, the current parameter in bold.
+    ''' </summary>
+    Public Function GetContent() As Object Implements IContentProvider.GetContent
+        Dim builder As New System.Text.StringBuilder()
+        builder.Append(System.Security.SecurityElement.Escape(functionName))
+        builder.Append("(")
+        If _parameters IsNot Nothing Then
+            For index As Integer = 0 To _parameters.ParameterList.Count - 1
+                Dim parameterText As String = System.Security.SecurityElement.Escape(_parameters.ParameterList(index).ParameterDescription(index = 0))
+                If currentParameterIndex.HasValue AndAlso _parameters(currentParameterIndex.Value) Is _parameters.ParameterList(index) Then
+                    builder.Append("<Bold>" + parameterText + "</Bold>")
+                Else
+                    builder.Append(parameterText)
+                End If
+            Next
+        End If
+        builder.Append(")")
+        If returnValue IsNot Nothing AndAlso returnValue.ValueType <> RalvaRel.Navgate.Parsing.CALObject.ValueType.None Then
+            builder.Append(" : " + System.Security.SecurityElement.Escape(returnValue.ToString()))
+        End If
+        Return New HtmlContentProvider(builder.ToString()).GetContent()
+    End Function
+
+#End Region
+
 End Class

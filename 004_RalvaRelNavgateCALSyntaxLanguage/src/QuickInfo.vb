@@ -12,7 +12,7 @@ Imports RalvaRel.Navgate.Parsing.References.Entities
 Partial Public NotInheritable Class QuickInfo
     Public Shared Function GetQuickInfo(snapshot As ITextSnapshot, offset As Integer) As String
 
-        If Debugger.Test = True Then
+        If Parsing.Settings.ErrorHandling = True Then
             Return GetQuickInfo_(snapshot, offset)
         Else
             Return GetQuickInfoCore(snapshot, offset)
@@ -42,11 +42,11 @@ Partial Public NotInheritable Class QuickInfo
         Dim _parseData As Actipro.CALParseData = EditorFunctions.GetParseData(e)
         Dim _offset As Integer = _parseData.OldOffset(e, o)
 
-        If GetNode(Of ObjectNodeObjects)(_parseData.Parser) Is Nothing Then
+        If _parseData.Parser.ObjectTree Is Nothing Then
             Return Nothing
         End If
 
-        Dim _current As IObjectNode = GetNode(Of ObjectNodeObjects)(_parseData.Parser).GetNodeAt(_offset)
+        Dim _current As IObjectNode = _parseData.Parser.ObjectTree.FindDescendantNode(_offset)
 
         If _current IsNot Nothing Then
 
@@ -60,7 +60,7 @@ Partial Public NotInheritable Class QuickInfo
 
     Private Shared Function GetQuickInfo(e As CALObject.Procedure, o As Integer) As String
 
-        Dim _unit As CompileUnit = e.GetCompileUnit(Of CompileUnit)()
+        Dim _unit As CompileUnit = e.CompileUnit
 
         If _unit IsNot Nothing Then
 
@@ -74,13 +74,13 @@ Partial Public NotInheritable Class QuickInfo
 
     Private Shared Function GetQuickInfo(e As CompileUnit, o As Integer) As String
 
-        Dim _token As IToken = e.GetNonEmptyToken(o)
+        Dim _token As IToken = e.TokenAtOffset(o)
 
         If _token IsNot Nothing Then
-            Dim i As Identity = _token.GetIdentification()
+            Dim i As Identity = _token.Identity
 
             If i IsNot Nothing Then
-                Dim _entity As IEntity = i.GetReference(Of IEntity)()
+                Dim _entity As IEntity = i.Entity
 
                 If _entity IsNot Nothing Then
                     Return GetQuickInfo(_entity)
@@ -100,12 +100,12 @@ Partial Public NotInheritable Class QuickInfo
         builder.Append(SecurityElement.Escape(CommonImageProvider.EntityImage(e).ToString()))
         builder.Append("")
         builder.Append("<Bold>" + SecurityElement.Escape(e.Name) + "</Bold>")
-        builder.Append(SecurityElement.Escape(CALFunctions.EscapeName(e.Entity)))
-        builder.Append(e.Text)
-        builder.Append(e.TypeText)
+        builder.Append(SecurityElement.Escape(ParseFunctions.EscapeName(e.Description())))
+        builder.Append(e.ParameterDescription())
+        builder.Append(e.ReturnValueDescription())
 
-        If e.GetDescription(Nothing) IsNot Nothing Then
-            builder.Append("<br> " + e.GetDescription(Nothing))
+        If e.ExtraQuickInfo(Nothing) IsNot Nothing Then
+            builder.Append("<br> " + e.ExtraQuickInfo(Nothing))
         End If
 
         Return builder.ToString()
@@ -121,7 +121,7 @@ Partial Public NotInheritable Class QuickInfo
             Return Nothing
         End If
 
-        Dim _entity As IEntity = _parser.FindEntity(o)
+        Dim _entity As IEntity = _parser.GetIdentifierEntity(o)
 
         If _entity IsNot Nothing Then
 
@@ -133,5 +133,23 @@ Partial Public NotInheritable Class QuickInfo
 
     End Function
 
+    ''' <summary>
+    ''' Inside a procedure the entity comes from its code; elsewhere, or where the code holds
+    ''' none, from the identifiers the parser registered.
+    ''' </summary>
+    Private Shared Function GetQuickInfo(n As IObjectNode, e As ITextSnapshot, o As Integer) As String
+
+        Dim procedureNode As ObjectNodeProcedure = TryCast(n, ObjectNodeProcedure)
+
+        If procedureNode IsNot Nothing AndAlso procedureNode.Procedure IsNot Nothing Then
+            Dim text As String = GetQuickInfo(procedureNode.Procedure, o)
+            If text IsNot Nothing Then
+                Return text
+            End If
+        End If
+
+        Return GetQuickInfoFromParser(e, o)
+
+    End Function
 
 End Class

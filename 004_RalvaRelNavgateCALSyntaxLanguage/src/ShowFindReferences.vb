@@ -12,7 +12,7 @@ Partial Public NotInheritable Class ShowFindReferences
 
     Public Shared Function GetWhereUsedIdentification(snapshot As ITextSnapshot, offset As Integer) As Identity
 
-        If Debugger.Test = True Then
+        If Parsing.Settings.ErrorHandling = True Then
             Return GetWhereUsedIdentification_(snapshot, offset)
         Else
             Return GetWhereUsedIdentificationCore(snapshot, offset)
@@ -43,11 +43,11 @@ Partial Public NotInheritable Class ShowFindReferences
             Return Nothing
         End If
 
-        If GetNode(Of ObjectNodeObjects)(_parser) Is Nothing Then
+        If _parser.ObjectTree Is Nothing Then
             Return _StoreWhereUsed(e, o)
         End If
 
-        Dim _current As IObjectNode = GetNode(Of ObjectNodeObjects)(_parser).GetNodeAt(o)
+        Dim _current As IObjectNode = _parser.ObjectTree.FindDescendantNode(o)
 
         If _current IsNot Nothing Then
 
@@ -64,9 +64,9 @@ Partial Public NotInheritable Class ShowFindReferences
 
     Private Shared Function GetWhereUsedIdentification(e As CALObject.Procedure, o As ITextSnapshot, s As Integer) As Identity
 
-        Dim _unit As CompileUnit = e.GetCompileUnit(Of CompileUnit)()
+        Dim _unit As CompileUnit = e.CompileUnit
 
-        If _unit IsNot Nothing AndAlso ((s >= e.GetMagicRange().Begin.Offset) And (s <= e.GetMagicRange().[End].Offset)) Then
+        If _unit IsNot Nothing AndAlso ((s >= e.CodeRange.StartLocation.Offset) And (s <= e.CodeRange.EndLocation.Offset)) Then
 
             Return GetWhereUsedIdentification(_unit, s)
         Else
@@ -77,10 +77,10 @@ Partial Public NotInheritable Class ShowFindReferences
 
     Private Shared Function GetWhereUsedIdentification(e As CompileUnit, o As Integer) As Identity
 
-        Dim _token As IToken = e.GetNonEmptyToken(o)
+        Dim _token As IToken = e.TokenAtOffset(o)
 
         If _token IsNot Nothing Then
-            Return _token.GetIdentification()
+            Return _token.Identity
         End If
 
         Return Nothing
@@ -93,15 +93,31 @@ Partial Public NotInheritable Class ShowFindReferences
 
         If _parser IsNot Nothing Then
 
-            Dim _token As IToken = _parser.GetNonEmptyToken(o)
+            Dim _token As IToken = _parser.GetIdentifierToken(o)
 
             If _token IsNot Nothing Then
-                Return _token.GetIdentification()
+                Return _token.Identity
             End If
 
         End If
 
         Return Nothing
+
+    End Function
+
+    ''' <summary>
+    ''' Inside a procedure the identity comes from its code; anywhere else from the identifiers
+    ''' the parser registered.
+    ''' </summary>
+    Private Shared Function GetWhereUsedIdentification(n As IObjectNode, e As ITextSnapshot, o As Integer) As Identity
+
+        Dim procedureNode As ObjectNodeProcedure = TryCast(n, ObjectNodeProcedure)
+
+        If procedureNode IsNot Nothing AndAlso procedureNode.Procedure IsNot Nothing Then
+            Return GetWhereUsedIdentification(procedureNode.Procedure, e, o)
+        End If
+
+        Return _StoreWhereUsed(e, o)
 
     End Function
 
@@ -114,10 +130,10 @@ Partial Public NotInheritable Class ShowFindReferences
             Return
         End If
 
-        For Each _teken As IToken In _parser.GetAllContentTokens()
+        For Each _teken As IToken In _parser.IdentificationTokens
 
-            If _teken.GetIdentification().GetReference(Of IEntity)() Is identification.GetReference(Of IEntity)() Then
-                whereUsedList.Add(New FindReferenceItem(snapshot.Lines(_teken.GetLine()).Text.Trim(), _parser.GetObj(_teken.GetOffset()), _teken.GetLine() + 1, _teken.GetCharacter() + 1, _parser.DocumentId, snapshot))
+            If _teken.Identity IsNot Nothing AndAlso _teken.Identity.Entity Is identification.Entity Then
+                whereUsedList.Add(New FindReferenceItem(snapshot.Lines(_teken.StartLine).Text.Trim(), _parser.ObjAtOffset(_teken.StartOffset), _teken.StartLine + 1, _teken.StartCharacter + 1, _parser.DocumentId, snapshot))
             End If
         Next
     End Sub
@@ -133,5 +149,15 @@ Partial Public NotInheritable Class FindReferenceItem
     Public Property DisplayCharacter As Integer
     Public Property DocumentId As Integer
     Private Property Snapshot As ITextSnapshot
+
+    Public Sub New(code2 As String, obj2 As CALObject.Obj, displayLine2 As Integer, displayCharacter2 As Integer, documentId2 As Integer, snapshot2 As ITextSnapshot)
+        Me.Code = code2
+        Me.Obj = obj2
+        Me.Line = displayLine2 - 1
+        Me.DisplayLine = displayLine2
+        Me.DisplayCharacter = displayCharacter2
+        Me.DocumentId = documentId2
+        Me.Snapshot = snapshot2
+    End Sub
 
 End Class

@@ -66,9 +66,11 @@ Public NotInheritable Class StructureMatcher
       End If
       ' Matching is limited to code inside a procedure, so an offset outside any procedure
       ' yields no match.
-      methodSection = CALObjectInfo.GetProcedureBySnapshotIndex(parser, index)
+      methodSection = GetProcedure.ProcedureAt(snapshot, index)
       If methodSection IsNot Nothing Then
-         Return HandleModuleMatch(methodSection, snapshot, index)
+         Dim results As StructureMatchResultCollection = HandleModuleMatch(methodSection, snapshot, index)
+         If results Is Nothing Then Return Nothing
+         Return New StructureMatchResultSet(results)
       Else
          Return Nothing
       End If
@@ -87,11 +89,11 @@ Public NotInheritable Class StructureMatcher
 
       ' Try to determine the cursor scope
       ' =====================================================================================
-      If CALObjectInfo.GetModuleFromProcedure(method) Is Nothing Then
+      If method.CompileUnit Is Nothing Then
          ' A procedure with no compile unit has no tokens to look up, so nothing is matched.
          Return Nothing
       End If
-      Dim moduleSection As Compiler.CompileUnit = CALObjectInfo.GetModuleFromProcedure(method)
+      Dim moduleSection As Compiler.CompileUnit = method.CompileUnit
       Return WalkModuleMatch(moduleSection, snapshot, index)
    End Function
 
@@ -107,8 +109,8 @@ Public NotInheritable Class StructureMatcher
       If sp Is Nothing Then Return
 
 
-      For Each token As IToken In CALObjectInfo.GetAllVariableTokensForProcedure(sp)
-         If token.Data.OriginalIdentity Is e Then
+      For Each token As IToken In sp.IdentificationTokens
+         If token.Identity IsNot Nothing AndAlso token.Identity.Entity Is e Then
             vars.Add(token)
          End If
       Next
@@ -133,7 +135,7 @@ Public NotInheritable Class StructureMatcher
       ' return Nothing when they find no match.
       If sp Is Nothing Then Return results
 
-      Dim locationToken As IToken = CALObjectInfo.GetTokenFromIndex(parent, index)
+      Dim locationToken As IToken = parent.TokenAtOffset(EditorFunctions.GetParseData(snapshot).OldOffset(snapshot, index))
       If locationToken Is Nothing Then
          Return New StructureMatchResultCollection()
       End If
@@ -154,7 +156,7 @@ Public NotInheritable Class StructureMatcher
       start = locationToken
 
       ' A token with no resolved identity has nothing to match, so it produces no highlight.
-      Dim e As RalvaRel.Navgate.Parsing.References.Entities.IEntity = locationToken.Data.OriginalIdentity
+      Dim e As RalvaRel.Navgate.Parsing.References.Entities.IEntity = If(locationToken.Identity Is Nothing, Nothing, locationToken.Identity.Entity)
 
       If e Is Nothing Then
          Return
@@ -172,9 +174,9 @@ Public NotInheritable Class StructureMatcher
       For Each o As IToken In startingPlaceholderIdentifiers
 
 
-         ' Only collected tokens whose span equals the cursor token's span are passed on, and
+         ' Only collected tokens whose text equals the cursor token's text are passed on, and
          ' Nothing entries are skipped.
-         If Not o Is Nothing AndAlso snapshot.SpanEquals(o.Span, start.Span) Then
+         If Not o Is Nothing AndAlso TextEquals(o, start) Then
             AddSpanToCollection(results, innerResults, snapshot, o, start, start2, Definitions.HighlightingStyleTypes.Reference)
          End If
 
@@ -193,12 +195,12 @@ Public NotInheritable Class StructureMatcher
    ''' <param name="spanType">The span type to apply.</param>
    Private Shared Sub AddSpanToCollection(ByVal outerResults As StructureMatchResultCollection, ByVal innerResults As StructureMatchResultCollection, ByVal snapshot As ITextSnapshot, ByVal token As IToken, ByVal start As IToken, ByVal start2 As IToken, ByVal spanType As String)
       ' start2 is checked before start, and a match on either adds a span with the same style.
-      If Not start2 Is Nothing AndAlso Not token Is Nothing AndAlso snapshot.SpanEquals(token.Span, start2.Span) Then
-         ' EdgeExclusive keeps the tracked span from growing when text is typed right at its
-         ' start or end.
-         innerResults.Add(New StructureSpan(snapshot.CreateTrackingSpan(token.Span.StartOffset, token.Span.Length, SpanTrackingMode.EdgeExclusive), spanType))
-      ElseIf Not start Is Nothing AndAlso Not token Is Nothing AndAlso snapshot.SpanEquals(token.Span, start.Span) Then
-         innerResults.Add(New StructureSpan(snapshot.CreateTrackingSpan(token.Span.StartOffset, token.Span.Length, SpanTrackingMode.EdgeExclusive), spanType))
+      If Not start2 Is Nothing AndAlso Not token Is Nothing AndAlso TextEquals(token, start2) Then
+         ' Token offsets belong to the parsed snapshot, so the span is made on it; the editor
+         ' tracks it into the current one.
+         innerResults.Add(New StructureSpan(New TextSnapshotRange(EditorFunctions.GetParseData(snapshot).Snapshot, token.StartOffset, token.EndOffset), spanType))
+      ElseIf Not start Is Nothing AndAlso Not token Is Nothing AndAlso TextEquals(token, start) Then
+         innerResults.Add(New StructureSpan(New TextSnapshotRange(EditorFunctions.GetParseData(snapshot).Snapshot, token.StartOffset, token.EndOffset), spanType))
       End If
       ' A single span gives nothing to pair with, so results receive spans only once
       ' innerResults holds two or more, and then the whole collection is added.
@@ -208,4 +210,12 @@ Public NotInheritable Class StructureMatcher
 
 
    End Sub
+
+   ''' <summary>
+   ''' C/AL names are case-insensitive, so two tokens name the same thing when their texts match
+   ''' ignoring case.
+   ''' </summary>
+   Private Shared Function TextEquals(ByVal a As IToken, ByVal b As IToken) As Boolean
+      Return String.Equals(a.Text, b.Text, StringComparison.OrdinalIgnoreCase)
+   End Function
 End Class

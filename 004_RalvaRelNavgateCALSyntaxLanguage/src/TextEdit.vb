@@ -22,6 +22,27 @@ Friend NotInheritable Class TextEdit
         newText = newText2
     End Sub
 
+    ''' <summary>The document offset the edit starts at; the queued edits are sorted by it.</summary>
+    Public ReadOnly Property StartOffset As Integer
+        Get
+            Return fromPos
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Adds the edit to the change: an insertion, a deletion or a replacement, matching the
+    ''' constructor it was made with. fromPos is already an offset in the current snapshot.
+    ''' </summary>
+    Public Sub AddToTextChange(ByVal containerSnapshot As ActiproSoftware.Text.ITextSnapshot, ByVal currentSnapshot As ActiproSoftware.Text.ITextSnapshot, ByVal change As ActiproSoftware.Text.ITextChange)
+        If oldLength = 0 Then
+            change.InsertText(fromPos, newText)
+        ElseIf newText Is Nothing Then
+            change.DeleteText(fromPos, oldLength)
+        Else
+            change.ReplaceText(fromPos, oldLength, newText)
+        End If
+    End Sub
+
     Public Overrides Function ToString() As String
         If oldLength = 0 Then
             Return String.Format("", fromPos, newText)

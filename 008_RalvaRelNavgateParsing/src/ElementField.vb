@@ -8,7 +8,7 @@ Imports RalvaRel.Navgate.Parsing.References
 
 Partial Friend NotInheritable Class TableElement : Inherits ElementBase
 
-    Private Property TableName As String
+    Friend Property TableName As String
     Private Property Globals As Instances
 
     Public Sub New(parent2 As IElementContainer)

@@ -9,4 +9,9 @@ Friend Interface IXmlPersistable
 
   Sub WriteXml(writer As XmlWriter)
 
+  ''' <summary>
+  ''' The raw value of an XML attribute, read into the object.
+  ''' </summary>
+  Property JJ As String
+
 End Interface

@@ -12,7 +12,7 @@ Friend NotInheritable Class ObjectHeaderProperty
 
         Dim section As ISection
 
-        Dim tok = PlaceholderScope.agm(parser.IdentificationTokens, ValueRange, Text)
+        Dim tok = PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, ValueRange, Text)
 
         If parser.ActiveParseObject.Obj.ObjectType = ObjectType.Report Then
 
@@ -21,7 +21,7 @@ Friend NotInheritable Class ObjectHeaderProperty
             If section IsNot Nothing Then
                 For Each element In section.Elements
                     Dim tableElmt = DirectCast(element, TableElement)
-                    If tableElmt.Fb.ToUpper = Text.ToUpper Then
+                    If tableElmt.TableName.ToUpper = Text.ToUpper Then
                         Return
                     End If
                 Next
@@ -32,7 +32,7 @@ Friend NotInheritable Class ObjectHeaderProperty
             If section IsNot Nothing Then
                 For Each element In section.Elements
                     Dim tableElmt = DirectCast(element, TableElement)
-                    If tableElmt.Fb.ToUpper = Text.ToUpper Then
+                    If tableElmt.TableName.ToUpper = Text.ToUpper Then
                         Return
                     End If
                 Next
@@ -48,7 +48,7 @@ Friend NotInheritable Class ObjectHeaderProperty
                 For Each element In section.Elements
                     Dim itemElmt = DirectCast(element, TableElement2)
                     If itemElmt.bcI = StaticInitializer.awo("k^]SZ") Then
-                        If itemElmt.Fb.ToUpper = Text.ToUpper Then
+                        If itemElmt.TableName.ToUpper = Text.ToUpper Then
                             Return
                         End If
                     End If

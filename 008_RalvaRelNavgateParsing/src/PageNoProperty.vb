@@ -33,7 +33,7 @@ Partial Friend NotInheritable Class PageNoProperty
   End Sub
 
  Friend Overrides Sub Parse(ByVal parser As Parser)
-    Dim token As IToken = PlaceholderScope.agm(parser.IdentificationTokens, ValueRange, CStr(PageNo))
+    Dim token As IToken = PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, ValueRange, CStr(PageNo))
     If Identifier.TryBindObjectNumber(ObjectType.Page, token) Then
       If Not Me.Valid() Then
         parser.AddError(token, ErrorMessage)

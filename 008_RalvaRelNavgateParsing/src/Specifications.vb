@@ -612,15 +612,15 @@ Partial Public NotInheritable Class Specifications
         entity = New SimpleEntity
         entity.EntityType = References.Entities.EntityType.SystemGroup
         entity.Name = name
-        If objectTypeId <> 0 Then entity.Oc = objectTypeId
+        If objectTypeId <> 0 Then entity.ObjectType = objectTypeId
         functionInstance = New Identification.Instance
         functionInstance.Name = name
         functionInstance.Entity = entity
         functionInstance.Entity.SystemMembers = ReadSpecificationMembers(2)
         If inScope Then
-            References.SystemFunctionManager.SystemFunctionsInScope.boh.Add(name, functionInstance)
+            References.SystemFunctionManager.SystemFunctionsInScope.KeyedInstances.Add(name, functionInstance)
         Else
-            References.SystemFunctionManager.SystemFunctions.boh.Add(name, functionInstance)
+            References.SystemFunctionManager.SystemFunctions.KeyedInstances.Add(name, functionInstance)
         End If
     End Sub
 

@@ -11,7 +11,7 @@ Partial Friend NotInheritable Class TableElement2
     Private _isTemporary As Boolean
     Private _relatedTableNo As Integer
 
-    Private Property TableName As String
+    Friend Property TableName As String
         Get
             Return _tableName
         End Get

@@ -76,6 +76,19 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
         public ITextSnapshot OldSnapshot { get { return null; } }
     }
 
+    public enum PasteDragDropAction
+    {
+        Paste,
+        DragDrop
+    }
+
+    public class PasteDragDropEventArgs : RoutedEventArgs
+    {
+        public PasteDragDropAction Action { get { return default(PasteDragDropAction); } }
+        public IEditorView View { get { return null; } }
+        public string Text { get; set; }
+    }
+
     public class EditorViewSelectionEventArgs : RoutedEventArgs
     {
         public IEditorView View { get { return null; } }

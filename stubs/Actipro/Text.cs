@@ -54,6 +54,7 @@ namespace ActiproSoftware.Text
     public interface ITextSnapshotReader
     {
         ITextSnapshotLine SnapshotLine { get; }
+        char Character { get; }
     }
 
     public interface ITextChange

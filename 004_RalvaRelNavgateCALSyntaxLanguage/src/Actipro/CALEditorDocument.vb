@@ -120,9 +120,7 @@ Public NotInheritable Class CALEditorDocument
 #Region " DocumentDescription "
 
     Public Function DocumentDescription() As String
-        Dim Type = CType(Me.ObjectType, RalvaRel.Navgate.Parsing.CALObject.EnumObjectType)
-
-        Dim s = Type.ToString
+        Dim s = RalvaRel.Navgate.Parsing.CALObject.ObjectType.GetById(Me.ObjectType).Name
         Return String.Format("{1} {0} '{2}'", s, Me.ObjectNo, Me.ObjectName)
     End Function
 
@@ -160,7 +158,7 @@ Public NotInheritable Class CALEditorDocument
         If Me.Objs IsNot Nothing Then
             If Me.Objs.Count > 0 Then
                 Dim Obj = Me.Objs(0)
-                Return Obj.ObjectName
+                Return Obj.Name
             Else
                 Return Me.InitialObjectName
             End If
@@ -176,7 +174,7 @@ Public NotInheritable Class CALEditorDocument
     Public Sub AddBookmark(ByVal line As Integer, ByVal comment As String)
         If line >= 0 Then
             If String.IsNullOrEmpty(comment) Then
-                Dim bookmarkManager = CType(Me.IndicatorManager, ActiproSoftware.Windows.Controls.SyntaxEditor.Indicators.IBookmarkIndicatorManager)
+                Dim bookmarkManager = Me.IndicatorManager.Bookmarks
                 bookmarkManager.Add(Me.CurrentSnapshot.Lines(line))
             Else
                 'Create a tag to add
@@ -184,7 +182,7 @@ Public NotInheritable Class CALEditorDocument
                 Dim contentProvider As New ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementation.PlainTextContentProvider(comment)
                 indicatorTag.ContentProvider = contentProvider
 
-                Dim bookmarkManager = CType(Me.IndicatorManager, ActiproSoftware.Windows.Controls.SyntaxEditor.Indicators.IBookmarkIndicatorManager)
+                Dim bookmarkManager = Me.IndicatorManager.Bookmarks
                 Dim Snapshot = Me.CurrentSnapshot
                 bookmarkManager.Add(Snapshot.Lines(line), indicatorTag)
             End If
@@ -196,7 +194,7 @@ Public NotInheritable Class CALEditorDocument
 #Region " ClearBreakpoints "
 
     Public Sub ClearBreakpoints()
-        CType(Me.IndicatorManager, ActiproSoftware.Windows.Controls.SyntaxEditor.Indicators.IBreakpointIndicatorManager).Clear()
+        Me.IndicatorManager.Breakpoints.Clear()
     End Sub
 
 #End Region
@@ -204,7 +202,7 @@ Public NotInheritable Class CALEditorDocument
 #Region " BookmarksPresent "
 
     Public Function BookmarksPresent() As Boolean
-        Dim bookmarkIndicators = CType(Me.IndicatorManager, ActiproSoftware.Windows.Controls.SyntaxEditor.Indicators.IBookmarkIndicatorManager)
+        Dim bookmarkIndicators = Me.IndicatorManager.Bookmarks
 
         Dim findLine = Me.CurrentSnapshot.Lines(0)
         Dim bookmark = bookmarkIndicators.FindNext(findLine, New TagSearchOptions(Of BookmarkIndicatorTag))

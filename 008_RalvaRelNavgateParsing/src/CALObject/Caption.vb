@@ -13,7 +13,11 @@ Partial Public NotInheritable Class Caption
         Value = value2
     End Sub
 
-    Public WriteOnly Property LanguageCode As String
+    Public Property LanguageCode As String
+        Get
+            If LanguageIndex = 1 Then Return ""
+            Return CType(LanguageIndex, Language).ToString()
+        End Get
         Set(ByVal value As String)
             If value = "" Or value = "```" Then
                 LanguageIndex = 1

@@ -133,13 +133,13 @@ Namespace CALObject
         Friend Sub Parse(ByVal parser As Parser, ByVal relatedTableNo As Integer, ByVal filterTableNo As Integer)
             Dim identToken As IToken
             If Not String.IsNullOrEmpty(FieldName) Then
-                identToken = parser.IdentificationTokens.AddIdentification(RangeDeclare, FieldName)
+                identToken = PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, RangeDeclare, FieldName)
                 If Not Identifier.FindFieldByName(relatedTableNo, identToken) Then
                     parser.AddError(identToken, String.Format(String.Empty, FieldName))
                 End If
             End If
             If FilterType = FilterType.Field AndAlso Not String.IsNullOrEmpty(Value) Then
-                identToken = parser.IdentificationTokens.AddIdentification(ValueRange, Value)
+                identToken = PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, ValueRange, Value)
                 If Not Identifier.FindFieldByName(filterTableNo, identToken) Then
                     parser.AddError(identToken, String.Format(String.Empty, Value))
                 End If

@@ -29,11 +29,11 @@ Public NotInheritable Class Obj
     Friend Property BodyRange As New Range
     Friend Property CodeRange As New Range
     Friend Property EndRange As Range
-    Friend Property Range As New Range
+    Friend Property Range As New Range Implements IPropertyContainer.Range
     Friend Property Location As Location
     Public Property Documentation As String
     Public Property DocumentationRange As New Range
-    Friend Property Sections As New Collection(Of ISection)
+    Friend Property Sections As New Collection(Of ISection) Implements ISectionContainer.Sections
     Public Property Variables As New Collection(Of Variable) Implements IVariableContainer.Variables
     Public Property Procedures As New Collection(Of Procedure)
 
@@ -59,13 +59,13 @@ Public NotInheritable Class Obj
     End Function
 
     Public Function GetSectionBySectionType(sectionId As Integer) As SectionBase Implements ISectionContainer.GetSectionBySectionType
-        For Each pageSection In From s In Sections Where CType(s, SectionBase).Id = sectionId
+        For Each pageSection In From s In Sections Where CType(s, SectionBase).SectionId = sectionId
             Return CType(pageSection, SectionBase)
         Next
         Return Nothing
     End Function
 
-    Friend Property Properties As New Collection(Of IProperty)
+    Friend Property Properties As New Collection(Of IProperty) Implements IPropertyContainer.Properties
     Friend Function GetPropertyByPropertyType(propertyId As Integer) As IProperty Implements IPropertyContainer.GetPropertyByPropertyType
         Select Case propertyId
             Case PropertyType.ObjectType
@@ -109,7 +109,7 @@ Public NotInheritable Class Obj
         Return Replace(converter.CodeBuilder.ToString(), vbCrLf & vbCrLf, vbCrLf)
     End Function
 
-    Friend ReadOnly Property PropertyContainerDefinition(mainType As Boolean) As PropertyContainerDefinition
+    Friend ReadOnly Property PropertyContainerDefinition(mainType As Boolean) As PropertyContainerDefinition Implements IPropertyContainer.PropertyContainerDefinition
         Get
 
             If mainType Then

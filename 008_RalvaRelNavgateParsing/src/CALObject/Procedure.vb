@@ -24,7 +24,7 @@ Namespace CALObject
         Public Property IsEvent() As Boolean
         Friend Property Code() As String
         Public Property EventId() As String
-        Public Property Range() As Range = New Range
+        Public Property Range() As Range = New Range Implements IPropertyContainer.Range
         Public Property ProcedureNameRange() As Range = New Range
         Public Property CodeRange() As Range = New Range
         Public Property CompileUnit() As CompileUnit
@@ -252,7 +252,7 @@ Namespace CALObject
         Friend Sub Parse(parser As Parser)
 
             If IsNothing(Me.Name) = False Then
-                Dim nameToken As IToken = PlaceholderScope.CreateIdentificationToken(parser.IdentificationTokens, Me.ProcedureNameRange, Me.Name)
+                Dim nameToken As IToken = PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, Me.ProcedureNameRange, Me.Name)
                 Identifier.BindInstanceMember(parser.ActiveParseObject.Globals, parser.ActiveParseObject.Obj, nameToken)
             End If
             'The compile unit contains information that is global to the procedure
@@ -300,13 +300,13 @@ Namespace CALObject
 
 #Region "Properties"
 
-        Friend ReadOnly Property PropertyContainerDefinition(mainType As Boolean) As PropertyContainerDefinition
+        Friend ReadOnly Property PropertyContainerDefinition(mainType As Boolean) As PropertyContainerDefinition Implements IPropertyContainer.PropertyContainerDefinition
             Get
                 Return Specifications.ElementContainer
             End Get
         End Property
 
-        Friend Property Properties() As Collection(Of IProperty)
+        Friend Property Properties() As Collection(Of IProperty) Implements IPropertyContainer.Properties
 
         Public Function DefaultValue(propertyId As Integer) As Object Implements IPropertyContainer.DefaultValue
             Return CALObject.Properties.PropertyContainerDefinition.ResolveDefaultValue(Me, propertyId)

@@ -160,7 +160,7 @@ Public NotInheritable Class Relation
         If TableName Is Nothing Then Return
 
         Dim token As IToken =
-            PlaceholderScope.GetToken(parser.IdentificationTokens, SourceRange, TableName)
+            PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, SourceRange, TableName)
         If Not Identifier.ResolveTableReference(token) Then
             parser.AddError(token, "" & TableName)
             Return
@@ -173,7 +173,7 @@ Public NotInheritable Class Relation
 
         If FieldName IsNot Nothing Then
             token =
-                PlaceholderScope.GetToken(parser.IdentificationTokens, TargetRange, FieldName)
+                PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, TargetRange, FieldName)
             If Not Identifier.FindFieldByName(tableNo, token) Then
                 parser.AddError(token, "" & FieldName)
                 Return

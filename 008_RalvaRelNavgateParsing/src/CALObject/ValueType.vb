@@ -81,6 +81,10 @@ Public Enum ValueType
   FilterPageBuilder
   RecordRecordRef
   FieldOrInteger
+  Key
+  Table
+  Label
+  Undefined
 End Enum
 
 End Namespace

@@ -207,7 +207,7 @@ Namespace Compiler
           CurrentNode.AddToken(token)
           ' A string literal whose last character is not the expected terminator is flagged;
           ' AddMessage may still drop it.
-          If token.Id = Tokens.TokenId.StringLiteral AndAlso Right(token.Text, 1) <> StaticInitializer.awo(ChrW(24)) Then
+          If token.Id = Tokens.TokenId.Text AndAlso Right(token.Text, 1) <> StaticInitializer.awo(ChrW(24)) Then
             AddMessage(token, StaticInitializer.awo("kZGK" & ChrW(31) & "VL" & ChrW(31) & "QPK" & ChrW(31) & "\SPLZ[" & ChrW(17)))
           End If
         End If
@@ -266,7 +266,7 @@ Namespace Compiler
       Dim token As Tokens.IToken = Nothing
       ' The line is tokenized on its own, so its offsets start at zero and are shifted below.
       Dim lineCursor As New SourceCursor(line & StaticInitializer.awo("25"))
-      Dim lineSyntaxNode = NodeBeforeOffset(SyntaxNodeMain, SyntaxNodes.NodeType.SyntaxNodeProcedure, offset)
+      Dim lineSyntaxNode = NodeBeforeOffset(SyntaxNodeMain, SyntaxNodes.NodeType.Procedure, offset)
       If lineSyntaxNode Is Nothing Then Return
 
       For Each withScopeItem In WithScopes
@@ -369,7 +369,7 @@ Namespace Compiler
       ' the last reported offset are dropped, and since the field starts at 0, a token at offset 0
       ' is never reported.
       If token.StartOffset > _lastMessageOffset Then
-        CodeMessages.Add(Parsing.MessageType.CriticalCompileError, token, text, ActiveParseObject.Obj)
+        CodeMessages.Add(Parsing.MessageType.Error, token, text, ActiveParseObject.Obj)
         _lastMessageOffset = token.StartOffset
       End If
     End Sub

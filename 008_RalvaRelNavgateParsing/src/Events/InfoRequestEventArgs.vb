@@ -4,14 +4,14 @@ Namespace Events
 Public NotInheritable Class InfoRequestEventArgs
     Inherits System.EventArgs
 
-    Public Sub New(ByVal infoRequestType2 As Parsing.Events.InfoRequestType, ByVal objectType2 As Integer, ByVal objectNo2 As Integer)
+    Public Sub New(ByVal infoRequestType2 As InfoRequestType, ByVal objectType2 As Integer, ByVal objectNo2 As Integer)
         MainThread = Settings.MainThreadId = Threading.Thread.CurrentThread.ManagedThreadId
         InfoRequestType = infoRequestType2
         ObjectType = objectType2
         ObjectNo = objectNo2
     End Sub
 
-    Public Sub New(ByVal infoRequestType2 As Parsing.Events.InfoRequestType, ByVal objectType2 As Integer, ByVal objectName2 As String)
+    Public Sub New(ByVal infoRequestType2 As InfoRequestType, ByVal objectType2 As Integer, ByVal objectName2 As String)
         MainThread = Settings.MainThreadId = Threading.Thread.CurrentThread.ManagedThreadId
         InfoRequestType = infoRequestType2
         ObjectType = objectType2

@@ -23,7 +23,7 @@ Public NotInheritable Class Instances
 
     Friend Sub IndexMembers(ByVal Members As Members)
         If IsNothing(Members) Then Return
-        For Each mbr As Parsing.References.Entities.IEntity In Members.Items.Values
+        For Each mbr As References.Entities.IEntity In Members.Items.Values
             If Not IsNothing(mbr.Name) Then
                 Dim tInst As New Instance
                 With tInst
@@ -37,7 +37,7 @@ Public NotInheritable Class Instances
 
     Friend Sub RebuildIndex(ByVal Members As Members)
         If IsNothing(Members) Then Return
-        For Each mbr As Parsing.References.Entities.IEntity In Members.Items.Values
+        For Each mbr As References.Entities.IEntity In Members.Items.Values
             If Not IsNothing(mbr.Name) Then
                 Dim tInst As New Instance
                 With tInst
@@ -51,9 +51,9 @@ Public NotInheritable Class Instances
 
     Friend Sub AddProcedureInstances(ByVal Obj As CALObject.Obj, ByVal Procedure As CALObject.Procedure)
         'Add the variables from the procedure
-        Dim procEntities As Collection(Of Parsing.References.Entities.IEntity) = New ObjectEntities().GetEntities(Obj, Procedure)
+        Dim procEntities As Collection(Of References.Entities.IEntity) = New ObjectEntities().GetEntities(Obj, Procedure)
         If Not IsNothing(procEntities) Then
-            For Each var As Parsing.References.Entities.IEntity In procEntities
+            For Each var As References.Entities.IEntity In procEntities
                 If Not IsNothing(var.Name) Then
                     Dim tInst As New Instance
                     tInst.Name = var.Name

@@ -35,6 +35,11 @@ Public Interface IObjectNode
 
   Function GetBestPropertyContainer() As IPropertyContainer
 
+  ''' <summary>
+  ''' The property container the node stands for, or Nothing.
+  ''' </summary>
+  Property PropertyContainer() As IPropertyContainer
+
   Sub Parse(parser As Parser)
 
   Function FindDescendantNode(offset As Integer) As IObjectNode

@@ -22,7 +22,7 @@ Namespace ObjectTree
 
         Public Property Children() As Collection(Of IObjectNode) = New Collection(Of IObjectNode) Implements IObjectNode.Children
 
-        Friend Overridable Property PropertyContainer() As CALObject.Properties.IPropertyContainer
+        Friend Overridable Property PropertyContainer() As CALObject.Properties.IPropertyContainer Implements IObjectNode.PropertyContainer
             Get
                 Return Nothing
             End Get

@@ -343,11 +343,11 @@ Namespace Parsing
         ''' the message.
         ''' </summary>
         Friend Sub AddError(token As Compiler.Tokens.IToken, message As String)
-            Me.CodeMessages.Add(MessageType.ErrorMessage, token, message, Me.ActiveParseObject.Obj)
+            Me.CodeMessages.Add(MessageType.Error, token, message, Me.ActiveParseObject.Obj)
         End Sub
 
         Friend Sub AddError(token As Compiler.Tokens.IToken, message As String, codeError As Errors.IError)
-            Me.CodeMessages.Add(MessageType.ErrorMessage, token, message, Me.ActiveParseObject.Obj, codeError)
+            Me.CodeMessages.Add(MessageType.Error, token, message, Me.ActiveParseObject.Obj, codeError)
         End Sub
 
         Public Function ObjAtOffset(offset As Integer) As CALObject.Obj
@@ -364,7 +364,7 @@ Namespace Parsing
         Friend Sub RegisterIdentifiers()
             ' The object's name token spans from the start of the object's range up to its
             ' Location.
-            Dim Token As IToken = PlaceholderScope.agm(Me.IdentificationTokens, New Navigate.Range(Me.ActiveParseObject.Obj.Range.StartLocation, Me.ActiveParseObject.Obj.Location), Me.ActiveParseObject.Obj.Name)
+            Dim Token As IToken = PlaceholderScope.AddIdentificationToken(Me.IdentificationTokens, New Navigate.Range(Me.ActiveParseObject.Obj.Range.StartLocation, Me.ActiveParseObject.Obj.Location), Me.ActiveParseObject.Obj.Name)
             Identifier.BindObjectReference(Me.ActiveParseObject.Obj, Token)
             For Each Container As Identification.Instance In Me.ActiveParseObject.Globals.KeyedInstances.Values
                 If Not IsNothing(Container.Entity) Then
@@ -373,7 +373,7 @@ Namespace Parsing
                     If Container.Entity.GetType Is GetType(EntityVariable) Then
                         Dim Entity As EntityVariable = DirectCast(Container.Entity, EntityVariable)
                         If Entity.Variable IsNot Nothing Then
-                            Dim VariableToken As IToken = PlaceholderScope.agm(Me.IdentificationTokens, Entity.Variable.NameRange, Entity.Variable.Name)
+                            Dim VariableToken As IToken = PlaceholderScope.AddIdentificationToken(Me.IdentificationTokens, Entity.Variable.NameRange, Entity.Variable.Name)
                             Identifier.BindEntity(Entity, VariableToken)
                         End If
                     End If

@@ -210,7 +210,7 @@ Namespace References
 
         Public Shared Function GetObjectName(objectType As Integer, objectNo As Integer) As String
 
-            Return ReferenceBox.GetEntry(objectType, objectNo).apj
+            Return ReferenceBox.GetEntry(objectType, objectNo).GetName()
 
         End Function
 

@@ -91,7 +91,7 @@ Partial Public NotInheritable Class XmlToObj
         ' These three blocks are tested once each, in this order, so the file must list them in
         ' the same order. A block that comes out of order is not read.
         If reader.Name = StaticInitializer.awo("i^MV^]SZL") Then
-            ReadVariables(ret, CALObject.Variables.VariableType.Globals, reader.Depth)
+            ReadVariables(ret, CALObject.Variables.VariableType.GlobalVariable, reader.Depth)
         End If
 
         If reader.Name = StaticInitializer.awo("oMP\Z[JMZL") Then
@@ -125,7 +125,7 @@ Partial Public NotInheritable Class XmlToObj
                     Dim propertyId As Integer = CALObject.Properties.PropertyType.GetPropertyId(propertyContainer, reader.Name)
 
                     Select Case CALObject.Properties.PropertyType.GetById(propertyId).PropertyValueType
-                        Case CALObject.Properties.PropertyValueType.Procedure
+                        Case CALObject.Properties.PropertyValueType.Trigger
                             Dim procedureProperty As New CALObject.Properties.PropertyProcedure
                             procedureProperty.PropertyId = propertyId
                             ReadPropertyProcedure(procedureProperty, reader.Depth)
@@ -259,7 +259,7 @@ Partial Public NotInheritable Class XmlToObj
 
     Private Function ReadElement(ByVal container As CALObject.Elements.IElementContainer, ByVal elementId As Integer, ByVal depth As Integer) As CALObject.Elements.IElement
 
-        Dim ret As CALObject.Elements.IElement = CALObject.Elements.ElementType.GetById(elementId).oz(container)
+        Dim ret As CALObject.Elements.IElement = CALObject.Elements.ElementType.GetById(elementId).CreateElement(container)
 
         For i As Integer = 0 To reader.AttributeCount - 1
             reader.MoveToAttribute(i)
@@ -282,7 +282,7 @@ Partial Public NotInheritable Class XmlToObj
         Next
         ' The reader may still sit on an attribute here. XmlReader.Read moves from an attribute to
         ' the next node after the element.
-        ReadSectionsAndProperties(ret, ret, ret.ElementDefinition.DG, depth)
+        ReadSectionsAndProperties(ret, ret, ret.ElementDefinition.Sections, depth)
 
         Return ret
     End Function

@@ -21,9 +21,9 @@ Namespace CALObject.Elements
 
         Public Property Name() As String Implements IElement.Name
 
-        Public Property Properties() As Collections.ObjectModel.Collection(Of IProperty) = New Collections.ObjectModel.Collection(Of IProperty)()
+        Public Property Properties() As Collections.ObjectModel.Collection(Of IProperty) = New Collections.ObjectModel.Collection(Of IProperty)() Implements IPropertyContainer.Properties
 
-        Public Property Range() As Range = New Range()
+        Public Property Range() As Range = New Range() Implements IPropertyContainer.Range
 
         Public Property ElementDefinition() As ElementDefinition Implements IElement.ElementDefinition
 
@@ -41,7 +41,7 @@ Namespace CALObject.Elements
             Return True
         End Function
 
-        Public Property Sections() As Collections.ObjectModel.Collection(Of ISection)
+        Public Property Sections() As Collections.ObjectModel.Collection(Of ISection) Implements ISectionContainer.Sections
 
         Public Function GetSectionBySectionType(ByVal sectionId As Integer) As SectionBase Implements ISectionContainer.GetSectionBySectionType
             If Sections IsNot Nothing Then
@@ -102,7 +102,7 @@ Namespace CALObject.Elements
             Return Replace(cb.Code.ToString, "2", "")
         End Function
 
-        Public ReadOnly Property PropertyContainerDefinition(ByVal mainType As Boolean) As RalvaRel.Navgate.Parsing.CALObject.Properties.PropertyContainerDefinition
+        Public ReadOnly Property PropertyContainerDefinition(ByVal mainType As Boolean) As RalvaRel.Navgate.Parsing.CALObject.Properties.PropertyContainerDefinition Implements IPropertyContainer.PropertyContainerDefinition
             Get
                 If mainType Then
                     With Me

@@ -136,7 +136,7 @@ Namespace CALObject.Elements
 		Public Overrides Sub Parse(parser As Parser)
 			' Reports an error on the name token when the active object has no field with this
 			' name.
-			Dim nameToken = PlaceholderScope.agm(parser.IdentificationTokens, NameRange, Name)
+			Dim nameToken = PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, NameRange, Name)
 
 			If Not Identifier.FindFieldByName(parser.ActiveParseObject.Bg, nameToken) Then
 				parser.AddError(nameToken, StaticInitializer.awo("yVZS[" & ChrW(31) & "QPK" & ChrW(31) & "YPJQ[" & ChrW(17)))

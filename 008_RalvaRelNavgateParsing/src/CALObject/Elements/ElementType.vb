@@ -78,7 +78,7 @@ Public NotInheritable Class ElementType
     Private Shared Sub Add(ByVal elementId As Integer, ByVal elementName As String)
         Dim pro As New ElementDefinition(elementId, elementName)
         ElementLookupById.Add(elementId, pro)
-        ElementLookupByName.Add(elementName, pro)
+        ElementLookupByName(elementName) = pro
     End Sub
 
     ''' <summary>

@@ -23,5 +23,8 @@ Public Interface IElementContainer
   ''' </summary>
   Sub ParseElementContainer(parser As Parser)
 
+  ''' <summary>   The elements held, in C/AL order.   </summary>
+  Property Elements() As System.Collections.ObjectModel.Collection(Of IElement)
+
 End Interface
 End Namespace

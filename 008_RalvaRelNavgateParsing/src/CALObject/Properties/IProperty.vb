@@ -59,5 +59,20 @@ Public Interface IProperty
   ''' <summary>   Return true if a property can be defined for the section.  </summary>
   Function PropertyInContainer(parser As Parser) As Boolean
 
+  ''' <summary>   The property value as written in C/AL, after the separator.   </summary>
+  Property Text() As String
+
+  ''' <summary>   The id given by <see cref="PropertyType"/>.   </summary>
+  Property PropertyId() As Integer
+
+  ''' <summary>   The value shown in and taken from the property grid.   </summary>
+  Property PropertyGridValue() As Object
+
+  ''' <summary>   The characters holding the value only.   </summary>
+  Property ValueRange() As Range
+
+  ''' <summary>   The message reported when the value is not valid.   </summary>
+  ReadOnly Property ErrorMessage() As String
+
 End Interface
 End Namespace

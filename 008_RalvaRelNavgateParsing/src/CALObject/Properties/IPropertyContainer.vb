@@ -37,6 +37,18 @@ Public Interface IPropertyContainer
 
   Function CanResetProperty(propertyId As Integer) As Boolean
 
+  ''' <summary>   The properties held, in C/AL order.   </summary>
+  Property Properties() As System.Collections.ObjectModel.Collection(Of IProperty)
+
+  ''' <summary>   The characters of the container.   </summary>
+  Property Range() As Navigate.Range
+
+  ''' <summary>
+  ''' The properties allowed here. mainType True gives the main definition of the kind, False the
+  ''' one that applies to this container.
+  ''' </summary>
+  Default ReadOnly Property PropertyContainerDefinition(mainType As Boolean) As PropertyContainerDefinition
+
 End Interface
 
 ''' <summary>
@@ -89,5 +101,8 @@ Public Enum PropertyValueType
   AccessByPermission
   XmlNamespace
   NamespacePrefix
+  Code
+  System_Version
+  XSDBoolean
 End Enum
 End Namespace

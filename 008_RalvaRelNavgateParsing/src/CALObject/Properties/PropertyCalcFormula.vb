@@ -92,7 +92,7 @@ Namespace CALObject.Properties
 				loPopReader.GotoFirstCharacter()
 				lsWork = loPopReader.BaMid(loPopReader.OffSet, 5)
 				If lsWork = Chr(SpecialCharacters.ShiftIn) Then
-					PGalFilters(loPopReader, Filters)
+					StaticHolder.GetCALFilter(loPopReader, Filters)
 				End If
 				Exit Do
 			Loop
@@ -133,7 +133,7 @@ Namespace CALObject.Properties
 			Dim liObjectNo As Integer
 			Dim ltToken As IToken
 
-			ltToken = CollIo.Add(parser.IdentificationTokens, TableNameRange, msTableName)
+			ltToken = PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, TableNameRange, msTableName)
 			If Not Identifier.ResolveTableReference(ltToken) Then
 				parser.AddError(ltToken, "" & msTableName)
 				Exit Sub
@@ -146,7 +146,7 @@ Namespace CALObject.Properties
 			End If
 
 			If Not IsNothing(msFieldName) Then
-				ltToken = CollIo.Add(parser.IdentificationTokens, lcFieldNameRange, msFieldName)
+				ltToken = PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, lcFieldNameRange, msFieldName)
 				If Not Identifier.FindFieldByName(liObjectNo, ltToken) Then
 					parser.AddError(ltToken, "" & msFieldName)
 					Exit Sub

@@ -47,7 +47,7 @@ Public NotInheritable Class PropertyContainer
 
 	End Function
 
-	Public Property Sections As Collection(Of ISection)
+	Public Property Sections As Collection(Of ISection) Implements ISectionContainer.Sections
 
 	''' <summary>
 	''' Both table numbers come from the parent.

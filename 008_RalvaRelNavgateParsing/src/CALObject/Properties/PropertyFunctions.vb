@@ -5,7 +5,7 @@ Public NotInheritable Class PropertyFunctions
 #Region "| PUBLIC METHODS |"
 
     Public Shared Function PropertyInContainerDefinition(propertyContainer As IPropertyContainer, propertyId As Integer) As Boolean
-        Return propertyContainer.ContainerDefinition(False).Properties.Contains(propertyId)
+        Return propertyContainer.PropertyContainerDefinition(False).Properties.Contains(propertyId)
     End Function
 
     Public Shared Function PropertyInContainer(propertyContainer As IPropertyContainer, propertyId As Integer) As Boolean
@@ -24,7 +24,7 @@ Public NotInheritable Class PropertyFunctions
             DirectCast(prop, PropertyProcedure).Procedure = New Procedure(prop)
         End If
 
-        Dim propertyIndex As Integer = propertyContainer.ContainerDefinition(False).Properties.IndexOf(propertyId)
+        Dim propertyIndex As Integer = propertyContainer.PropertyContainerDefinition(False).Properties.IndexOf(propertyId)
 
         If propertyContainer.Properties Is Nothing Then
             propertyContainer.Properties = New Collection(Of IProperty)
@@ -37,7 +37,7 @@ Public NotInheritable Class PropertyFunctions
 
             idx += 1
 
-            Dim sortIndex As Integer = propertyContainer.ContainerDefinition(False).Properties.IndexOf(property_.PropertyId)
+            Dim sortIndex As Integer = propertyContainer.PropertyContainerDefinition(False).Properties.IndexOf(property_.PropertyId)
 
             If sortIndex > propertyIndex Then
                 nextProperty = property_

@@ -97,7 +97,7 @@ Public NotInheritable Class PropertyLink
 
                 Dim tableNoElmt = DirectCast(element, TableElement2)
 
-                If String.Compare(tableNoElmt.Fb, propTable.Text, True) = 0 Then
+                If String.Compare(tableNoElmt.TableName, propTable.Text, True) = 0 Then
                     Return tableNoElmt.TableNo
                 End If
 

@@ -20,7 +20,7 @@ Namespace CALObject.Properties
             line = reader.ReadLine()
             ProcedureName = ""
             If line = "i~m" Then
-                AddVariableDecl(reader, Procedure, startBodyPos + 2, VariableType.Local)
+                AddVariableDecl(reader, Procedure, startBodyPos + 2, VariableType.LocalVariable)
                 reader.SkipLineEnding()
             ElseIf line <> "" Then
                 ProcedureName = line

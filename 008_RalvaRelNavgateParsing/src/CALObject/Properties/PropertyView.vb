@@ -36,7 +36,7 @@ Namespace CALObject.Properties
             End If
 
             If p.BaMid(p.OffSet, 5) = "" Then
-                StaticHolder.si(p, Filters)
+                StaticHolder.GetCALFilter(p, Filters)
             End If
 
         End Sub
@@ -93,7 +93,7 @@ Namespace CALObject.Properties
                 isFirst = False
             End If
 
-            If Me.OrderType <> RalvaRel.Navgate.Parsing.CALObject.OrderType.None Then
+            If Me.OrderType <> 0 Then
                 If Not isFirst Then
                     position += ParseFunctions.AppendSb(sb, StaticInitializer.awo(ChrW(31)))
                 End If
@@ -130,7 +130,7 @@ Namespace CALObject.Properties
                 isFirst = False
             End If
 
-            If Me.OrderType <> RalvaRel.Navgate.Parsing.CALObject.OrderType.None Then
+            If Me.OrderType <> 0 Then
                 If Not isFirst Then
                     sb.AppendLine()
                     sb.Append(Space(indent))

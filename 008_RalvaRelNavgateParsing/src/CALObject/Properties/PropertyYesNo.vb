@@ -85,10 +85,18 @@ Public NotInheritable Class PropertyYesNo
 		End Get
 	End Property
 
-	Friend Overrides ReadOnly Property PropertyGridValue As Object
+	Friend Overrides Property PropertyGridValue As Object
 		Get
 			Return Me.Value
 		End Get
+		Set(value As Object)
+			If value Is Nothing Then
+				Me.Value = Nothing
+			Else
+				Me.Value = CBool(value)
+			End If
+			_isvalid = True
+		End Set
 	End Property
 End Class
 End Namespace

@@ -22,6 +22,9 @@ Public Interface ISectionContainer
   ''' </summary>
   Function GetSectionBySectionType(sectionId As Integer) As SectionBase
 
+  ''' <summary>   The sections held, in C/AL order.   </summary>
+  Property Sections() As System.Collections.ObjectModel.Collection(Of ISection)
+
 End Interface
 
 ''' <summary>

@@ -42,7 +42,7 @@ Namespace CALObject.Sections
         ''' <value></value>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Friend Property Range As Range = New Range
+        Friend Property Range As Range = New Range Implements ISection.Range
         ''' <summary>
         ''' General section type definition
         ''' </summary>
@@ -83,7 +83,7 @@ Namespace CALObject.Sections
         ''' <param name="elementId">Object id</param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Function GetElementById(elementId As Integer) As IElement
+        Public Function GetElementById(elementId As Integer) As IElement Implements IElementContainer.GetElementById
             For Each element As IElement In Elements
                 If element.Id = elementId Then
                     Return element
@@ -98,7 +98,7 @@ Namespace CALObject.Sections
         ''' <param name="elementName">Key</param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Function GetElementByName(elementName As String) As IElement
+        Public Function GetElementByName(elementName As String) As IElement Implements IElementContainer.GetElementByName
             For Each element As IElement In Elements
                 If element.Name = elementName Then
                     Return element
@@ -169,7 +169,7 @@ Namespace CALObject.Sections
 
                 For j As Integer = i - 1 To 0 Step -1
                     If Me.Elements(j).Id = Me.Elements(i).Id Then
-                        Dim headToken As IToken = PlaceholderScope.RemoveToken(parser.IdentificationTokens, Me.Elements(i).IdRange, "V[")
+                        Dim headToken As IToken = PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, Me.Elements(i).IdRange, "V[")
                         parser.AddError(headToken, "V[" & Me.Elements(i).Id, New ElementCorrectableError(Me.Elements(i)))
                     End If
                 Next
@@ -180,7 +180,7 @@ Namespace CALObject.Sections
 
                 For j As Integer = 0 To section.Elements.Count - 1
                     If section.Elements(j).Id = Me.Elements(i).Id Then
-                        Dim headToken As IToken = PlaceholderScope.RemoveToken(parser.IdentificationTokens, Me.Elements(i).IdRange, "V[")
+                        Dim headToken As IToken = PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, Me.Elements(i).IdRange, "V[")
                         parser.AddError(headToken, "V[" & Me.Elements(i).Id, New ElementCorrectableError(Me.Elements(i)))
                     End If
                 Next

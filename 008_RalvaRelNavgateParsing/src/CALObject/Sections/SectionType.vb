@@ -70,7 +70,7 @@ Namespace CALObject.Sections
 
         Private Shared Sub Add(ByVal sectionId As Integer, ByVal key As String)
             KeysById.Add(sectionId, key)
-            IdsByKey.Add(key, sectionId)
+            IdsByKey(key) = sectionId
         End Sub
 
         Friend Shared Sub Reset()

@@ -35,6 +35,8 @@ Public Enum VariableType
   Parameter
   ExitValue
   LocalVariable
+  ''' <summary>   Parameters and local variables of a procedure read together.   </summary>
+  ProcedureLocalParams
 End Enum
 
 End Namespace

@@ -50,6 +50,24 @@ Namespace Compiler.SyntaxNodes
     ''' </summary>
     Function GetNodeBeforeOffset(nodeType As NodeType, offset As Integer) As ISyntaxNode
 
+    Property ParentNode() As ISyntaxNode
+
+    ReadOnly Property Tokens() As ObjectModel.Collection(Of IToken)
+
+    ReadOnly Property ChildNodes() As ObjectModel.Collection(Of ISyntaxNode)
+
+    Property StartOffset() As Integer
+
+    ''' <summary>
+    ''' 0 while the node is still open.
+    ''' </summary>
+    Property EndOffset() As Integer
+
+    ''' <summary>
+    ''' The token that stands for this node inside the tree.
+    ''' </summary>
+    ReadOnly Property NodeToken() As TokenNode
+
   End Interface
   ''' <summary>
   ''' Values are implicit, starting with Begin = 0. The order is alphabetical except for Dimension.
@@ -80,6 +98,10 @@ Namespace Compiler.SyntaxNodes
     Variable
     [While]
     [With]
+    ' Appended, so the numbers above stay as they are.
+    Assignment
+    Factor
+    Switch
   End Enum
 
 End Namespace

@@ -20,15 +20,15 @@ Namespace Compiler.SyntaxNodes
         Friend Overrides Sub Prepare(ByVal token As Tokens.IToken)
             If Not ExitPrepare(token) Then
                 Select Case token.Id
-                    Case Tokens.TokenId.Operators,
-                         Tokens.TokenId.Period,
-                         Tokens.TokenId.Identifier
+                    Case TokenId.Operators,
+                         TokenId.Dot,
+                         TokenId.Identifier
                         With DirectCast(CreateNewNode(NodeType.Glued, token), SyntaxNodeGlued)
                             .LastToken = .MoveTrailingToken()
                             .ParentInstance = ParentInstance
                         End With
 
-                    Case Tokens.TokenId.OpenParenthesis
+                    Case TokenId.OpenParenthesis
                         CreateParenthesisNode(token)
 
                     Case Else
@@ -40,7 +40,7 @@ Namespace Compiler.SyntaxNodes
         End Sub
 
         Friend Overrides Sub AddToken(ByVal token As Tokens.IToken)
-            If token.Id = Tokens.TokenId.Identifier Then
+            If token.Id = TokenId.Identifier Then
                 Identifier.Assign(CompileUnit, token)
             End If
             AddTokenToCollection(token)

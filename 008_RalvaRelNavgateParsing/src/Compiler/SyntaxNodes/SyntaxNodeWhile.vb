@@ -32,7 +32,7 @@ Namespace Compiler.SyntaxNodes
             AddTokenToCollection(token)
             If mTokenCount = 2 Then
                 Select Case token.Id
-                    Case Tokens.TokenId.Do
+                    Case TokenId.Do
                     Case Else
                         CompileUnit.AddMessage(token, ErrorLang.ExpectedDoFound)
                 End Select
@@ -41,13 +41,13 @@ Namespace Compiler.SyntaxNodes
 
         Friend Overrides Sub Finish(ByVal token As Tokens.IToken)
             Select Case token.Id
-                Case Tokens.TokenId.SemiColon : CloseAndFinish(token)
+                Case TokenId.SemiColon : CloseAndFinish(token)
             End Select
         End Sub
 
         Friend Overrides Function ReturnToken(ByVal token As Tokens.IToken) As Boolean
             Select Case token.Id
-                Case Tokens.TokenId.Do
+                Case TokenId.Do
                     Return (mTokenCount = 1)
                 Case Else
                     Return False

@@ -39,7 +39,7 @@ Namespace Compiler.SyntaxNodes
             Select Case mTokenCount
                 Case 2
                     CompileUnit.ActiveParseObject.Scope.AddVariable(CompileUnit, mVariable.NodeToken)
-                    If token.Id <> Tokens.TokenId.Do Then
+                    If token.Id <> TokenId.Do Then
                         CompileUnit.AddMessage(token, ErrorLang.ExpectedToIteratorFoundOther)
                     End If
             End Select
@@ -47,7 +47,7 @@ Namespace Compiler.SyntaxNodes
 
         Friend Overrides Function ReturnToken(ByVal token As Tokens.IToken) As Boolean
             Select Case token.Id
-                Case Tokens.TokenId.Do
+                Case TokenId.Do
                     Return (mTokenCount = 1)
                 Case Else
                     Return False

@@ -15,6 +15,23 @@ Namespace Compiler.Tokens
 
     Property Text() As String
 
+    Property StartLocation() As Navigate.Location
+    Property EndLocation() As Navigate.Location
+    Property Type() As TokenType
+    Property Id() As TokenId
+    Property Identity() As Identification.Identity
+
+    ReadOnly Property StartOffset() As Integer
+    ReadOnly Property StartLine() As Integer
+    ReadOnly Property StartCharacter() As Integer
+    ReadOnly Property EndOffset() As Integer
+    ReadOnly Property EndCharacter() As Integer
+
+    ''' <summary>
+    ''' True when the token has the given TokenId.
+    ''' </summary>
+    Function Is_(id2 As TokenId) As Boolean
+
   End Interface
 
   ''' <summary>
@@ -88,6 +105,13 @@ Namespace Compiler.Tokens
     'When calling Preapre we experience unexcepted tokens being fed. For example an semi-colon inside variable definitions.
     AssertError
     [Break]
+
+    'Appended after Break, so the numbers above stay as documented.
+    DataType
+    [Function]
+    Variable
+    OpenProperty
+    Operators
 
   End Enum
 

@@ -8,9 +8,9 @@ Namespace References.Entities
         Implements IEntity
 
         Friend Property ObjectType As Integer
-        Friend Property ObjectNo As Integer
+        Friend Property ObjectNo As Integer Implements IEntity.ObjectNo
 
-        Friend Property EntityType As EntityType
+        Friend Property EntityType As EntityType Implements IEntity.EntityType
         Public Overridable Property Name As String Implements IEntity.Name
         Friend Overridable ReadOnly Property Id As Integer
             Get
@@ -56,7 +56,7 @@ Namespace References.Entities
         End Function
 
         Friend Overridable Property Members As Members
-        Friend Overridable Property SystemMembers As Members
+        Friend Overridable Property SystemMembers As Members Implements IEntity.SystemMembers
 
         Friend Overridable Function GetAnyMember(memberName As String) As IEntity Implements IEntity.GetAnyMember
             If IsNothing(memberName) Then

@@ -14,6 +14,9 @@ Public Interface IEntity
   Property Name() As String
   Property Parameters() As Parameters
   Property ReturnValue() As Value
+  Property EntityType() As EntityType
+  Property ObjectNo() As Integer
+  Property SystemMembers() As Members
 
   ''' <summary>
   ''' All three lookups take a member name and return an IEntity. A returned member can be looked up

@@ -1,0 +1,43 @@
+#Region "Namespaces"
+
+Imports ActiproSoftware.Text.Analysis
+Imports ActiproSoftware.Text.Lexing
+Imports ActiproSoftware.Text.Lexing.Implementation
+Imports ActiproSoftware.Text.Parsing
+Imports ActiproSoftware.Windows.Controls.SyntaxEditor
+Imports ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt
+Imports ActiproSoftware.Windows.Controls.SyntaxEditor.Outlining
+
+#End Region
+
+Namespace Actipro
+
+''' <summary>
+''' The C/AL syntax language: registers the lexer, the parser and the editor services.
+''' </summary>
+Public NotInheritable Class CAL
+    Inherits ActiproSoftware.Text.Implementation.SyntaxLanguage
+
+    Public Sub New()
+        MyBase.New(GetType(CAL).Name)
+
+        Me.RegisterService(Of ILexer)(New NullLexer())
+        Me.RegisterService(Of LexicalStateIdProviderBase)(New CalLexicalStateIds())
+        Me.RegisterService(Of IParser)(New CALParser())
+        Me.RegisterService(Of IOutliner)(New Outliner())
+        Me.RegisterService(Of IIndentProvider)(New IndentProvider())
+        Me.RegisterService(Of IStructureMatcher)(New CALStructureMatcher())
+        Me.RegisterService(Of ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementation.QuickInfoProviderBase)(New CALQuickInfoProvider())
+
+        Dim parameterInfoProvider As New ParameterInfoProvider()
+        Me.RegisterService(Of IParameterInfoProvider)(parameterInfoProvider)
+        Me.RegisterService(Of IEditorDocumentTextChangeEventSink)(parameterInfoProvider)
+        Me.RegisterService(Of IEditorViewSelectionChangeEventSink)(parameterInfoProvider)
+
+        Me.RegisterService(Of INavigableSymbolProvider)(New NavigableSymbolProvider())
+        Me.RegisterService(Of IEditorViewMouseInputEventSink)(New MouseInputSink())
+    End Sub
+
+End Class
+
+End Namespace

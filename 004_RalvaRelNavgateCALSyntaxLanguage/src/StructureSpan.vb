@@ -1,0 +1,18 @@
+Imports ActiproSoftware.Text
+Imports ActiproSoftware.Text.Analysis
+
+''' <summary>
+''' One highlighted token span of a structure match, with the style it is drawn in.
+''' </summary>
+Friend NotInheritable Class StructureSpan
+    Implements IStructureMatchResult
+
+    Public ReadOnly Property Range As TextSnapshotRange
+    Public ReadOnly Property StyleType As String
+
+    Public Sub New(ByVal range2 As TextSnapshotRange, ByVal styleType2 As String)
+        Me.Range = range2
+        Me.StyleType = styleType2
+    End Sub
+
+End Class

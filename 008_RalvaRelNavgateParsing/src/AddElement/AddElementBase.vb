@@ -1,0 +1,32 @@
+Namespace AddElement
+
+    ''' <summary>
+    ''' An entry of the "add element" menu: Header is its text, Execute adds the element and Path
+    ''' then names where it went.
+    ''' </summary>
+    Public MustInherit Class AddElementBase
+        Implements IAddElement
+
+        Private mOffset As Integer
+
+        Public MustOverride Function Execute() As Object Implements IAddElement.Execute
+
+        Public MustOverride ReadOnly Property Path As String Implements IAddElement.Path
+
+        Public MustOverride ReadOnly Property Header As String
+
+        ''' <summary>
+        ''' The editor offset the menu was opened at; the new element goes after the one there.
+        ''' </summary>
+        Public Property Offset As Integer
+            Get
+                Return mOffset
+            End Get
+            Set(value As Integer)
+                mOffset = value
+            End Set
+        End Property
+
+    End Class
+
+End Namespace

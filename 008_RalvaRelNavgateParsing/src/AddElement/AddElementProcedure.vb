@@ -1,0 +1,77 @@
+Namespace AddElement
+Public NotInheritable Class AddElementProcedure
+    Inherits AddElementBase
+
+    Sub New(ByVal obj2 As CALObject.Obj)
+        Obj = obj2
+    End Sub
+
+    Private Property Obj As CALObject.Obj
+
+    Public Overrides ReadOnly Property Header As String
+        Get
+            Throw New NotImplementedException("[P5]")
+        End Get
+    End Property
+
+    Public Overrides Function Execute() As Object
+        Throw New NotImplementedException("[P5]")
+    End Function
+
+    Public Overrides ReadOnly Property Path As String
+        Get
+            Throw New NotImplementedException("[P5]")
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' baseName when no procedure of the object has that name (case ignored), else baseName
+    ''' followed by the first counter from 2 up that makes it unused.
+    ''' </summary>
+    Public Shared Function NewName(ByVal obj As CALObject.Obj, ByVal baseName As String) As String
+        Dim newCounter As Integer = 1
+        Do While NameExists(obj, NewName(baseName, newCounter))
+            newCounter += 1
+        Loop
+        Return NewName(baseName, newCounter)
+    End Function
+
+    Private Shared Function NewName(ByVal baseName As String, ByVal counter As Integer) As String
+        If counter = 1 Then Return baseName
+
+        Return baseName & CStr(counter)
+    End Function
+
+    Private Shared Function NameExists(ByVal obj As CALObject.Obj, ByVal name As String) As Boolean
+        For Each child As CALObject.Procedure In obj.Procedures
+            If String.Equals(child.Name, name, StringComparison.OrdinalIgnoreCase) Then Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' The first id from Settings.UIDOffset (at least 1000) that no procedure of the object uses.
+    ''' </summary>
+    Public Function NewId() As Integer
+        Dim found As Boolean = False
+        Dim retval As Integer = Settings.UIDOffset
+        If retval < 1000 Then retval = 1000
+
+        Do Until found
+            Dim isFree As Boolean = True
+            For Each child As CALObject.Procedure In Obj.Procedures
+                If child.Id = retval Then
+                    isFree = False
+                End If
+            Next
+            If isFree Then
+                found = True
+            Else
+                retval += 1
+            End If
+        Loop
+        Return retval
+    End Function
+
+End Class
+End Namespace

@@ -1,0 +1,40 @@
+Imports System.Text
+Imports RalvaRel.Navgate.Parsing.CALObject.Properties
+Imports RalvaRel.Navgate.Parsing.Conversion
+
+Namespace CALObject
+
+    Partial Public NotInheritable Class Procedure
+
+        ''' <summary>   Writes the return value of the header, after its closing parenthesis.   </summary>
+        Private Sub WriteReturnTypeCode(code As StringBuilder)
+            Throw New NotImplementedException("[P4]")
+        End Sub
+
+        ''' <summary>   Reads the return value of the header into ExitValue.   </summary>
+        Private Sub ParseReturnType(reader As ObjReader)
+            Throw New NotImplementedException("[P2]")
+        End Sub
+
+        Friend Function GetPropertyByPropertyType(propertyId As Integer) As IProperty Implements IPropertyContainer.GetPropertyByPropertyType
+            Select Case propertyId
+                Case PropertyType.ID
+                    Return PropertyType.CreateNew(Me, propertyId, CStr(Me.Id))
+                Case PropertyType.Name
+                    Return PropertyType.CreateNew(Me, propertyId, Me.Name)
+                Case PropertyType.Local
+                    Return PropertyType.CreateNew(Me, propertyId, Me.Local.ToString())
+            End Select
+            If Me.Properties IsNot Nothing Then
+                For Each p As IProperty In Me.Properties
+                    If p.PropertyId = propertyId Then
+                        Return p
+                    End If
+                Next
+            End If
+            Return Nothing
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,301 @@
+Namespace Compiler.SyntaxNodes
+
+    ''' <summary>
+    ''' Base of every syntax node. A node collects the tokens fed to it by the compile unit and
+    ''' creates child nodes; the compile unit always feeds the node held in CurrentNode.
+    ''' </summary>
+    Public MustInherit Class SyntaxNodeBase
+        Implements ISyntaxNode
+
+#Region " Member variables "
+
+        Private ReadOnly mCompileUnit As CompileUnit
+        Private mParentNode As ISyntaxNode
+        Private ReadOnly mTokens As New ObjectModel.Collection(Of Compiler.Tokens.IToken)
+        Private ReadOnly mChildNodes As New ObjectModel.Collection(Of ISyntaxNode)
+        Private mStartOffset As Integer
+        Private mEndOffset As Integer
+        Private ReadOnly mNodeToken As Compiler.Tokens.TokenNode
+
+#End Region
+
+#Region " Construction "
+
+        ''' <summary>
+        ''' Start a new syntax node below the given parent (Nothing for a main node).
+        ''' </summary>
+        Protected Sub New(compileUnit2 As CompileUnit, parentNode2 As ISyntaxNode)
+            mCompileUnit = compileUnit2
+            mParentNode = parentNode2
+            mNodeToken = New Compiler.Tokens.TokenNode
+            mNodeToken.Node = Me
+            mNodeToken.ParentNode = Me
+            mNodeToken.Id = Compiler.Tokens.TokenId.Node
+        End Sub
+
+#End Region
+
+#Region " Public properties "
+
+        ''' <summary>
+        ''' Node type
+        ''' </summary>
+        Public MustOverride Property Type As NodeType Implements ISyntaxNode.Type
+
+        Friend ReadOnly Property CompileUnit As CompileUnit
+            Get
+                Return mCompileUnit
+            End Get
+        End Property
+
+        Friend Property ParentNode As ISyntaxNode Implements ISyntaxNode.ParentNode
+            Get
+                Return mParentNode
+            End Get
+            Set(value As ISyntaxNode)
+                mParentNode = value
+            End Set
+        End Property
+
+        Friend ReadOnly Property Tokens As ObjectModel.Collection(Of Compiler.Tokens.IToken) Implements ISyntaxNode.Tokens
+            Get
+                Return mTokens
+            End Get
+        End Property
+
+        Friend ReadOnly Property ChildNodes As ObjectModel.Collection(Of ISyntaxNode) Implements ISyntaxNode.ChildNodes
+            Get
+                Return mChildNodes
+            End Get
+        End Property
+
+        Friend Property StartOffset As Integer Implements ISyntaxNode.StartOffset
+            Get
+                Return mStartOffset
+            End Get
+            Set(value As Integer)
+                mStartOffset = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' 0 while the node is still open.
+        ''' </summary>
+        Friend Property EndOffset As Integer Implements ISyntaxNode.EndOffset
+            Get
+                Return mEndOffset
+            End Get
+            Set(value As Integer)
+                mEndOffset = value
+            End Set
+        End Property
+
+        Friend ReadOnly Property NodeToken As Compiler.Tokens.TokenNode Implements ISyntaxNode.NodeToken
+            Get
+                Return mNodeToken
+            End Get
+        End Property
+
+#End Region
+
+#Region " Node hooks "
+
+        ''' <summary>
+        ''' Default: hand the token back to the parent when the parent asks for it.
+        ''' </summary>
+        Friend Overridable Sub Prepare(token As Compiler.Tokens.IToken) Implements ISyntaxNode.Prepare
+            ExitPrepare(token)
+        End Sub
+
+        Friend Overridable Sub AddToken(token As Compiler.Tokens.IToken) Implements ISyntaxNode.AddToken
+            AddTokenToCollection(token)
+        End Sub
+
+        Friend Overridable Sub Finish(token As Compiler.Tokens.IToken) Implements ISyntaxNode.Finish
+        End Sub
+
+        Friend Overridable Sub Close(token As Compiler.Tokens.IToken) Implements ISyntaxNode.Close
+        End Sub
+
+        ''' <summary>
+        ''' True when this node takes the token back from the child that is current.
+        ''' </summary>
+        Friend Overridable Function ReturnToken(token As Compiler.Tokens.IToken) As Boolean Implements ISyntaxNode.ReturnToken
+            Return False
+        End Function
+
+#End Region
+
+#Region " Navigation "
+
+        ''' <summary>
+        ''' The deepest node whose range holds the offset (StartOffset &lt;= offset &lt; EndOffset; an open
+        ''' node reaches to the end).
+        ''' </summary>
+        Friend Function NodeAtOffset(offset As Integer) As ISyntaxNode Implements ISyntaxNode.NodeAtOffset
+            For Each childNode In ChildNodes
+                If HoldsOffset(childNode, offset) Then
+                    Return childNode.NodeAtOffset(offset)
+                End If
+            Next
+            Return Me
+        End Function
+
+        ''' <summary>
+        ''' The token whose text holds the offset, searching the child nodes first; a NoneToken when
+        ''' there is none.
+        ''' </summary>
+        Friend Function TokenAtOffset(offset As Integer) As Compiler.Tokens.IToken Implements ISyntaxNode.TokenAtOffset
+            For Each childNode In ChildNodes
+                If HoldsOffset(childNode, offset) Then
+                    Dim found = childNode.TokenAtOffset(offset)
+                    If found.Id <> Compiler.Tokens.TokenId.None Then Return found
+                End If
+            Next
+            For Each token In Tokens
+                If token.Type = Compiler.Tokens.TokenType.Node Then Continue For
+                If token.StartOffset <= offset AndAlso offset < token.EndOffset Then
+                    Return token
+                End If
+            Next
+            Return New NoneToken
+        End Function
+
+        Friend Function FullTree2(indent As Integer) As String Implements ISyntaxNode.FullTree2
+            Dim sb As New System.Text.StringBuilder
+            sb.Append(New String(" "c, indent))
+            sb.Append(String.Format("{0} [{1}..{2}]", Type, StartOffset, EndOffset))
+            sb.AppendLine()
+            For Each childNode In ChildNodes
+                sb.Append(childNode.FullTree2(indent + 2))
+            Next
+            Return sb.ToString
+        End Function
+
+        ''' <summary>
+        ''' The nearest node of the given type, this node or one of its parents, that starts at or
+        ''' before the offset.
+        ''' </summary>
+        Friend Function GetNodeBeforeOffset(nodeType2 As NodeType, offset As Integer) As ISyntaxNode Implements ISyntaxNode.GetNodeBeforeOffset
+            Dim node As ISyntaxNode = Me
+            While node IsNot Nothing
+                If node.Type = nodeType2 AndAlso node.StartOffset <= offset Then
+                    Return node
+                End If
+                node = node.ParentNode
+            End While
+            Return Nothing
+        End Function
+
+        Private Shared Function HoldsOffset(node As ISyntaxNode, offset As Integer) As Boolean
+            If node.StartOffset > offset Then Return False
+            Return node.EndOffset = 0 OrElse offset < node.EndOffset
+        End Function
+
+#End Region
+
+#Region " Protected helpers "
+
+        ''' <summary>
+        ''' Creates a child node of the given type, makes it the current node and prepares it with
+        ''' the token that opened it.
+        ''' </summary>
+        Protected Function CreateNewNode(type2 As NodeType, token As Compiler.Tokens.IToken) As SyntaxNodeBase
+            Dim node As SyntaxNodeBase
+            Select Case type2
+                Case NodeType.Begin
+                    node = New SyntaxNodeBegin(CompileUnit, Me)
+                Case NodeType.Break
+                    node = New SyntaxNodeBreak(CompileUnit, Me)
+                Case NodeType.Case
+                    node = New SyntaxNodeCase(CompileUnit, Me)
+                Case NodeType.CaseItem
+                    node = New SyntaxNodeCaseItem(CompileUnit, Me)
+                Case NodeType.Expression
+                    node = New SyntaxNodeExpression(CompileUnit, Me)
+                Case NodeType.For
+                    node = New SyntaxNodeFor(CompileUnit, Me)
+                Case NodeType.ForEach
+                    node = New SyntaxNodeForEach(CompileUnit, Me)
+                Case NodeType.Glued
+                    node = New SyntaxNodeGlued(CompileUnit, Me)
+                Case NodeType.Statements
+                    node = New SyntaxNodeStatements(CompileUnit, Me)
+                Case NodeType.Variable
+                    node = New SyntaxNodeVariable(CompileUnit, Me)
+                Case NodeType.While
+                    node = New SyntaxNodeWhile(CompileUnit, Me)
+                Case NodeType.With
+                    node = New SyntaxNodeWith(CompileUnit, Me)
+                Case Else
+                    ' Statement, List, Assignment, Factor, Parenthesis, If, Repeat, Exit, In,
+                    ' Dimension, Procedure and Switch nodes have no class yet.
+                    Throw New NotImplementedException("[P3]")
+            End Select
+            node.StartOffset = token.StartOffset
+            ChildNodes.Add(node)
+            CompileUnit.CurrentNode = node
+            node.Prepare(token)
+            Return node
+        End Function
+
+        Protected Function CreateParenthesisNode(token As Compiler.Tokens.IToken) As SyntaxNodeBase
+            Return CreateNewNode(NodeType.Parenthesis, token)
+        End Function
+
+        ''' <summary>
+        ''' True when the node must not count the token: an empty token (whitespace, comment, new
+        ''' line) is passed over, and a token the parent's ReturnToken asks for is handed back (this
+        ''' node is closed and the parent is prepared with the token).
+        ''' </summary>
+        Protected Function ExitPrepare(token As Compiler.Tokens.IToken) As Boolean
+            If token.Type = Compiler.Tokens.TokenType.Empty Then Return True
+            If ParentNode IsNot Nothing AndAlso ParentNode.ReturnToken(token) Then
+                CloseAndPrepare(token)
+                Return True
+            End If
+            Return False
+        End Function
+
+        ''' <summary>
+        ''' Closes this node before the token (the token is not part of it) and prepares the parent
+        ''' with it.
+        ''' </summary>
+        Protected Sub CloseAndPrepare(token As Compiler.Tokens.IToken)
+            EndOffset = token.StartOffset
+            Close(token)
+            If ParentNode Is Nothing Then Return
+            CompileUnit.CurrentNode = ParentNode
+            ParentNode.Prepare(token)
+        End Sub
+
+        ''' <summary>
+        ''' Closes this node after the token (the token is its last one) and lets the parent finish
+        ''' on it.
+        ''' </summary>
+        Protected Sub CloseAndFinish(token As Compiler.Tokens.IToken)
+            EndOffset = token.EndOffset
+            Close(token)
+            If ParentNode Is Nothing Then Return
+            CompileUnit.CurrentNode = ParentNode
+            ParentNode.Finish(token)
+        End Sub
+
+        ''' <summary>
+        ''' Ends this node with the token, without closing it, and makes the parent current.
+        ''' </summary>
+        Protected Sub ActivateParent(token As Compiler.Tokens.IToken)
+            EndOffset = token.EndOffset
+            If ParentNode Is Nothing Then Return
+            CompileUnit.CurrentNode = ParentNode
+        End Sub
+
+        Protected Sub AddTokenToCollection(token As Compiler.Tokens.IToken)
+            Tokens.Add(token)
+        End Sub
+
+#End Region
+
+    End Class
+
+End Namespace

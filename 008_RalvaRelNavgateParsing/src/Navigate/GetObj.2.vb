@@ -1,0 +1,30 @@
+Imports RalvaRel.Navgate.Parsing.CALObject.Properties
+Imports RalvaRel.Navgate.Parsing.CALObject.Sections
+Imports RalvaRel.Navgate.Parsing.CALObject.Variables
+
+Namespace Navigate
+Partial Public NotInheritable Class GetObj
+
+    ''' <summary>
+    ''' The object a section container belongs to: an object, an element or a container property.
+    ''' </summary>
+    Private Shared Function FromContainer(ByVal CurObj As ISectionContainer) As CALObject.Obj
+        Throw New NotImplementedException("[P5]")
+    End Function
+
+    ''' <summary>
+    ''' The object a property container belongs to: an object, an element, a procedure or a variable.
+    ''' </summary>
+    Private Shared Function FromContainer(ByVal CurObj As IPropertyContainer) As CALObject.Obj
+        Throw New NotImplementedException("[P5]")
+    End Function
+
+    ''' <summary>
+    ''' The object a variable container belongs to: an object or a procedure.
+    ''' </summary>
+    Private Shared Function FromContainer(ByVal CurObj As IVariableContainer) As CALObject.Obj
+        Throw New NotImplementedException("[P5]")
+    End Function
+
+End Class
+End Namespace

@@ -1,0 +1,19 @@
+Imports RalvaRel.Navgate.Parsing.CALObject.Properties
+
+''' <summary>
+''' Picks the XML wrapper of a property.
+''' </summary>
+Friend NotInheritable Class PropertyWrapperFactory
+
+    Private Sub New()
+
+    End Sub
+
+    ''' <summary>
+    ''' The wrapper for the value kind of the property (a ___codefort.PropertyWrapper).
+    ''' </summary>
+    Friend Shared Function atn(propertyId As Integer, prop As IProperty) As IXmlPersistable
+        Throw New NotImplementedException("[P5]")
+    End Function
+
+End Class

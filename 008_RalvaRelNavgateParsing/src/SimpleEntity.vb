@@ -1,0 +1,10 @@
+Imports RalvaRel.Navgate.Parsing.References.Entities
+
+''' <summary>
+''' A group of system functions from the specification. ObjectType holds the object type the
+''' group belongs to, 0 for none.
+''' </summary>
+Friend NotInheritable Class SimpleEntity
+    Inherits EntityBase
+
+End Class

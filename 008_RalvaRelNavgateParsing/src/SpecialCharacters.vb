@@ -1,0 +1,4 @@
+''' <summary>   Control characters the readers test for.   </summary>
+Friend Enum SpecialCharacters
+    ShiftIn = 15
+End Enum

@@ -1,0 +1,22 @@
+Imports RalvaRel.Navgate.Parsing
+Imports RalvaRel.Navgate.Parsing.References.Entities
+Namespace Global.___codefort
+Partial Friend NotInheritable Class FieldEntry
+
+    ''' <summary>
+    ''' The field as a member of the table numbered context.
+    ''' </summary>
+    Public Function ToEntity(context As Int32) As IEntity
+        Dim entity As New FieldEntity
+        With entity
+            .Name = Name
+            .EntityType = EntityType.Field
+            .ReturnValue = Value
+            .ObjectType = RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table
+            .ObjectNo = context
+        End With
+        Return entity
+    End Function
+
+End Class
+End Namespace

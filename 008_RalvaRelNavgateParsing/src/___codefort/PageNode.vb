@@ -1,0 +1,26 @@
+Imports RalvaRel.Navgate.Parsing
+Imports RalvaRel.Navgate.Parsing.References.Entities
+Namespace Global.___codefort
+Partial Friend NotInheritable Class PageNode
+
+    ''' <summary>
+    ''' The number of the table the node describes.
+    ''' </summary>
+    Public Property Context As Int32
+
+    ''' <summary>
+    ''' The node as a table entity.
+    ''' </summary>
+    Public Function ToEntity() As IEntity
+        Dim entity As New ObjectEntity
+        With entity
+            .Name = Name
+            .EntityType = EntityType.[Object]
+            .ObjectType = RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table
+            .ObjectNo = Context
+        End With
+        Return entity
+    End Function
+
+End Class
+End Namespace

@@ -1,0 +1,18 @@
+Imports RalvaRel.Navgate.Parsing
+Namespace Global.___codefort
+''' <summary>
+''' Converts member names into the form they are stored under.
+''' </summary>
+Friend NotInheritable Class SingletonGroup02
+
+    ''' <summary>
+    ''' Upper case, the form of member keys.
+    ''' </summary>
+    Friend Const Fifth As VbStrConv = VbStrConv.Uppercase
+
+    Friend Shared Function Transform(name As String, mode As VbStrConv) As String
+        Return StrConv(name, mode)
+    End Function
+
+End Class
+End Namespace

@@ -1,0 +1,20 @@
+Imports RalvaRel.Navgate.Parsing
+Imports RalvaRel.Navgate.Parsing.CALObject
+Imports RalvaRel.Navgate.Parsing.CALObject.Properties
+Imports RalvaRel.Navgate.Parsing.CALObject.Sections
+
+''' <summary>
+''' Loading the shipped specification fills the object, property and section registries.
+''' </summary>
+Public Class SpecificationTests
+
+    <Fact>
+    Public Sub ShippedSpecificationLoadsDefinitions()
+        Settings.SpecificationFile = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Specification.xml")
+        Assert.Equal(ObjectType.Table, ObjectType.GetById(ObjectType.Table).Id)
+        Assert.NotNull(ObjectType.GetById(ObjectType.Page))
+        Assert.NotNull(PropertyType.GetById(PropertyType.CalcFormula))
+        Assert.Equal("yVZS[L", SectionType.GetById(SectionType.Fields))
+    End Sub
+
+End Class
