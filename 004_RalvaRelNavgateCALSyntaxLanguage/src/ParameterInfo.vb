@@ -62,7 +62,7 @@ Partial Public NotInheritable Class ParameterInfo
     ' Only the cursor's line is recompiled. Its start offset is passed so that node and token
     ' offsets line up with snapshot offsets.
     e.AnalyzeLine(reader.SnapshotLine.Text, reader.SnapshotLine.StartOffset)
-    Dim mainNode As SyntaxNodeMainProcedure = e.SyntaxNodeLine
+    Dim mainNode As ISyntaxNode = e.SyntaxNodeLine
     Dim node As ISyntaxNode = mainNode.GetNodeBeforeOffset(NodeType.FunctionCall, offset)
     If node Is Nothing Then
       Return Nothing

@@ -102,6 +102,7 @@ Namespace Compiler.SyntaxNodes
     Assignment
     Factor
     Switch
+    FunctionCall
   End Enum
 
 End Namespace
