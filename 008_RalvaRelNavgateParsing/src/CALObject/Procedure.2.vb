@@ -8,7 +8,16 @@ Namespace CALObject
 
         ''' <summary>   Writes the return value of the header, after its closing parenthesis.   </summary>
         Private Sub WriteReturnTypeCode(code As StringBuilder)
-            Throw New NotImplementedException("[P4]")
+            Dim returnValue As CALObject.Variables.Variable = Me.ExitValue
+            ' A return value added from the menu stands among the variables.
+            If returnValue Is Nothing Then
+                returnValue = Me.Variables.FirstOrDefault(Function(v) v.VariableType = CALObject.Variables.VariableType.ExitValue)
+            End If
+            If returnValue Is Nothing OrElse returnValue.Value Is Nothing Then
+                Return
+            End If
+            code.Append(" ")
+            returnValue.AppendDefinition(code, 0)
         End Sub
 
         ''' <summary>   Reads the return value of the header into ExitValue.   </summary>

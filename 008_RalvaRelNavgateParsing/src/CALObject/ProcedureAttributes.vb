@@ -10,7 +10,16 @@ Friend NotInheritable Class ProcedureAttributes
 
     ''' <summary>   Writes the attribute lines of the procedure's properties.   </summary>
     Friend Shared Sub WriteProcedureAttributes(procedure As Procedure, codeBuilder As CodeBuilder)
-        Throw New NotImplementedException("[P4]")
+        ' One line a property, opened as the reader expects ("d"), then the header at the column of
+        ' the procedures.
+        For Each item As Properties.IProperty In procedure.Properties
+            codeBuilder.Code.Append("d" & DirectCast(item, Properties.PropertyBase).PropertyName)
+            If Not String.IsNullOrEmpty(item.Text) Then
+                codeBuilder.Code.Append("(" & item.PromotedCALCode() & ")")
+            End If
+            codeBuilder.Code.AppendLine("]")
+            codeBuilder.Code.Append(Space(4))
+        Next
     End Sub
 
     ''' <summary>

@@ -74,7 +74,17 @@ Public Module ParseFunctions
 
     ''' <summary>   Writes the lines of a procedure body, indented by startPos.   </summary>
     Friend Sub WriteCode(codeBuilder As CodeBuilder, code As String, startPos As Integer)
-        Throw New NotImplementedException("[P4]")
+        If String.IsNullOrEmpty(code) Then Return
+        Dim lines As String() = Split(Replace(code, vbCrLf, vbLf), vbLf)
+        ' The last line break ends the body: the empty text after it is no line.
+        Dim lastLine As Integer = If(Right(code, 1) = vbLf, lines.Length - 2, lines.Length - 1)
+        For index As Integer = 0 To lastLine
+            If lines(index) = "" Then
+                codeBuilder.Code.AppendLine("")
+            Else
+                codeBuilder.Code.AppendLine(Space(startPos + 2) & lines(index))
+            End If
+        Next
     End Sub
 
 End Module

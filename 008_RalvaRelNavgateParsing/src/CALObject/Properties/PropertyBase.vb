@@ -108,16 +108,28 @@ Public MustInherit Class PropertyBase
         Throw New NotImplementedException("[P2]")
     End Sub
 
+    ''' <summary>
+    ''' Writes "Name=value;" and ends the line. With afterPromoted the line is left open, with no
+    ''' ';' or line end, for the element that holds the property to close.
+    ''' </summary>
     Friend Overridable Sub Write(ByVal codeBuilder As Conversion.CodeBuilder, ByVal startPos As Integer, ByVal afterPromoted As Boolean, ByVal addSpaces As Boolean) Implements IProperty.Write
-        Throw New NotImplementedException("[P4]")
+        If addSpaces Then
+            codeBuilder.Code.Append(Space(startPos))
+        End If
+        codeBuilder.Code.Append(PropertyName & ObjCode.colSep & PromotedCALCode())
+        If afterPromoted Then
+            Return
+        End If
+        codeBuilder.Code.AppendLine(";")
     End Sub
 
     Friend Overridable Sub ReadPromoted(ByVal propValue As String) Implements IProperty.ReadPromoted
         Throw New NotImplementedException("[P2]")
     End Sub
 
+    ''' <summary>   The value as written in C/AL, as a property or in a column of its element.   </summary>
     Friend Overridable Function PromotedCALCode() As String Implements IProperty.PromotedCALCode
-        Throw New NotImplementedException("[P4]")
+        Return Text
     End Function
 
     ''' <summary>   A plain property refers to no object.   </summary>
@@ -186,8 +198,20 @@ Public MustInherit Class PropertyBase
         Return provider.FilterTableNo()
     End Function
 
+    ''' <summary>
+    ''' Writes Text as the value of a trigger that holds no procedure, then ';' and the line end.
+    ''' Each later line of the text is indented to startPos + 2, the column after "Name=".
+    ''' </summary>
     Protected Sub AddCALCodeProperty(ByVal sb As System.Text.StringBuilder, ByVal startPos As Integer)
-        Throw New NotImplementedException("[P4]")
+        Dim lines As String() = Split(Replace(Text & "", vbCrLf, vbLf), vbLf)
+        For index As Integer = 0 To lines.Length - 1
+            If index > 0 Then
+                sb.AppendLine()
+                sb.Append(Space(startPos + 2))
+            End If
+            sb.Append(lines(index))
+        Next
+        sb.AppendLine(";")
     End Sub
 
     ''' <summary>

@@ -96,6 +96,7 @@ Public NotInheritable Class PropertyYesNo
 				Me.Value = CBool(value)
 			End If
 			_isvalid = True
+			RebuildText()
 		End Set
 	End Property
 End Class

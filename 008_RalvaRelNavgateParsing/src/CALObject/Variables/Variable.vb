@@ -42,7 +42,35 @@ Public NotInheritable Class Variable
 
     ''' <summary>   Writes the declaration, indented by startPos.   </summary>
     Friend Sub AppendDefinition(sb As StringBuilder, startPos As Integer)
-        Throw New NotImplementedException("[P4]")
+        sb.Append(Space(startPos))
+        ' A return value without a name is written as its type alone.
+        If Not String.IsNullOrEmpty(Name) Then
+            sb.Append(ParseFunctions.EscapeName(Name) & "@" & Id & " ")
+        End If
+        sb.Append(": ")
+        If Value Is Nothing Then
+            Return
+        End If
+        If Value.Dimensions IsNot Nothing Then
+            sb.Append("ARRAY [" & String.Join(",", Value.Dimensions) & "] OF ")
+        End If
+        If Value.ValueType = ValueType.Option AndAlso Options IsNot Nothing AndAlso Options.Count > 0 Then
+            sb.Append("'" & Replace(String.Join(",", Options), "'", "''") & "'")
+            Return
+        End If
+        sb.Append(Value.ValueType.ToString())
+        If Value.ObjectNo <> 0 Then
+            sb.Append(" " & Value.ObjectNo)
+        ElseIf Value.Length > 0 Then
+            sb.Append("[" & Value.Length & "]")
+        End If
+        If Captions IsNot Nothing AndAlso Captions.Items.Count > 0 Then
+            Dim texts As New List(Of String)
+            For Each item As Caption In Captions.Items
+                texts.Add(item.LanguageCode & ObjCode.colSep2 & item.Value)
+            Next
+            sb.Append(" '" & Replace(String.Join(";", texts), "'", "''") & "'")
+        End If
     End Sub
 
 #End Region
