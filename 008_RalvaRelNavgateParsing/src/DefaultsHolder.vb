@@ -14,7 +14,14 @@ Friend NotInheritable Class DefaultsHolder
     ''' Reads one caption element into caption and moves the reader past it.
     ''' </summary>
     Friend Shared Sub ave(caption As Caption, reader As XmlReader)
-        Throw New NotImplementedException("[P5]")
+        ' Read like an option, by the position of its attributes: the language code, then the
+        ' text. The two reads after it assume a caption element with no children.
+        reader.MoveToAttribute(0)
+        caption.LanguageCode = reader.Value
+        reader.MoveToAttribute(1)
+        caption.Value = reader.Value
+        reader.Read()
+        reader.Read()
     End Sub
 
 End Class

@@ -13,7 +13,10 @@ Friend NotInheritable Class PropertyWrapperFactory
     ''' The wrapper for the value kind of the property (a ___codefort.PropertyWrapper).
     ''' </summary>
     Friend Shared Function atn(propertyId As Integer, prop As IProperty) As IXmlPersistable
-        Throw New NotImplementedException("[P5]")
+        If TypeOf prop Is PropertyYesNo Then
+            Return New ___codefort.YesNoPropertyView(prop)
+        End If
+        Return New ___codefort.PropertyWrapper(prop)
     End Function
 
 End Class

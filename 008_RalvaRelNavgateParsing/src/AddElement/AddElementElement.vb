@@ -8,19 +8,37 @@ Public NotInheritable Class AddElementElement
 
     Private Property Section As CALObject.Sections.ISection
 
-    Public Overrides ReadOnly Property Header As String
+    Private ReadOnly Property SectionDefinition As CALObject.Sections.SectionDefinition
         Get
-            Throw New NotImplementedException("[P5]")
+            Return DirectCast(Section, CALObject.Sections.SectionBase).SectionDefinition
         End Get
     End Property
 
+    Public Overrides ReadOnly Property Header As String
+        Get
+            Return CALObject.Elements.ElementType.GetById(SectionDefinition.ElementId).Name
+        End Get
+    End Property
+
+    Private Property CreatedElement As CALObject.Elements.IElement
+
     Public Overrides Function Execute() As Object
-        Throw New NotImplementedException("[P5]")
+        CreatedElement = SectionDefinition.CreateElement(Section)
+        CreatedElement.Id = NewId()
+
+        For i As Integer = 0 To Section.Elements.Count - 1
+            If Section.Elements(i).Range.OffsetInRange(Offset) Then
+                Section.Elements.Insert(i + 1, CreatedElement)
+                Return Section
+            End If
+        Next
+        Section.Elements.Add(CreatedElement)
+        Return Section
     End Function
 
     Public Overrides ReadOnly Property Path As String
         Get
-            Throw New NotImplementedException("[P5]")
+            Return Navigate.GetPath.ElementPath(CreatedElement)
         End Get
     End Property
 

@@ -10,17 +10,30 @@ Public NotInheritable Class AddElementProcedure
 
     Public Overrides ReadOnly Property Header As String
         Get
-            Throw New NotImplementedException("[P5]")
+            Return Specifications.ElementContainer.Name
         End Get
     End Property
 
+    Private Property CreatedProcedure As CALObject.Procedure
+
     Public Overrides Function Execute() As Object
-        Throw New NotImplementedException("[P5]")
+        CreatedProcedure = New CALObject.Procedure(Obj)
+        CreatedProcedure.Id = NewId()
+        CreatedProcedure.Name = NewName(Obj, Header)
+
+        For i As Integer = 0 To Obj.Procedures.Count - 1
+            If Obj.Procedures(i).Range.OffsetInRange(Offset) Then
+                Obj.Procedures.Insert(i + 1, CreatedProcedure)
+                Return Obj
+            End If
+        Next
+        Obj.Procedures.Add(CreatedProcedure)
+        Return Obj
     End Function
 
     Public Overrides ReadOnly Property Path As String
         Get
-            Throw New NotImplementedException("[P5]")
+            Return Navigate.GetPath.ProcedurePath(CreatedProcedure)
         End Get
     End Property
 

@@ -11,26 +11,26 @@ Partial Public NotInheritable Class GetPath
     End Function
 
     Private Shared Function ContainerPath(ByVal CurObj As CALObject.Sections.ISection) As String
-        Return ContainerPath(CurObj.Parent) & "." & CurObj.Parent.Sections.IndexOf(CurObj)
+        Return ContainerPath(CurObj.Parent) & ".l" & CurObj.Parent.Sections.IndexOf(CurObj)
     End Function
 
     Friend Shared Function ElementPath(ByVal CurObj As CALObject.Elements.IElement) As String
-        Return ContainerPath(CurObj.Parent) & "." & CurObj.Parent.Elements.IndexOf(CurObj)
+        Return ContainerPath(CurObj.Parent) & ".z" & CurObj.Parent.Elements.IndexOf(CurObj)
     End Function
 
     Private Shared Function PropertyPath(ByVal CurObj As CALObject.Properties.IProperty) As String
-        Return ContainerPath(CurObj.Parent) & "." & CurObj.Parent.Properties.IndexOf(CurObj)
+        Return ContainerPath(CurObj.Parent) & ".o" & CurObj.Parent.Properties.IndexOf(CurObj)
     End Function
 
     Friend Shared Function ProcedurePath(cureObj As CALObject.Procedure) As String
         If cureObj.ParentProperty IsNot Nothing Then
             Return PropertyPath(cureObj.ParentProperty)
         End If
-        Return ContainerPath(cureObj.Obj) & "." & cureObj.Obj.Procedures.IndexOf(cureObj)
+        Return ContainerPath(cureObj.Obj) & ".j" & cureObj.Obj.Procedures.IndexOf(cureObj)
     End Function
 
     Friend Shared Function VariablePath(CurObj As CALObject.Variables.Variable) As String
-        Return ContainerPath(CurObj.Parent) & "." & CurObj.Parent.Variables.IndexOf(CurObj)
+        Return ContainerPath(CurObj.Parent) & ".i" & CurObj.Parent.Variables.IndexOf(CurObj)
     End Function
 
     Private Shared Function ContainerPath(ByVal CurObj As CALObject.Elements.IElementContainer) As String

@@ -4,10 +4,10 @@ Imports RalvaRel.Navgate.Parsing.CALObject.Properties
 Namespace Global.___codefort
 
     ''' <summary>
-    ''' Reads and writes the value of one property in the XML export. A subclass exists per kind of
-    ''' property value.
+    ''' Reads and writes the value of one property in the XML export as its C/AL text. A subclass
+    ''' reads a kind of value that the export writes in another form.
     ''' </summary>
-    Friend MustInherit Class PropertyWrapper
+    Friend Class PropertyWrapper
         Implements IXmlPersistable
 
         ''' <summary>
@@ -17,7 +17,7 @@ Namespace Global.___codefort
 
 #Region " Construction/Destruction "
 
-        Protected Sub New(ByVal prop2 As IProperty)
+        Public Sub New(ByVal prop2 As IProperty)
             gj = prop2
         End Sub
 
@@ -25,20 +25,37 @@ Namespace Global.___codefort
 
 #Region " IXmlPersistable "
 
+        ''' <summary>
+        ''' Reads the value from the text of the property's element, as the code of a procedure is
+        ''' read, and moves the reader past the element and the whitespace after it.
+        ''' </summary>
         Public Overridable Sub ReadXml(reader As XmlReader, depth As Integer) Implements IXmlPersistable.ReadXml
-            Throw New NotImplementedException("[P5]")
+            reader.Read()
+            If reader.NodeType = XmlNodeType.Text Then
+                JJ = reader.Value
+                reader.Read()
+                reader.Read()
+            End If
+            reader.Read()
         End Sub
 
+        ''' <summary>
+        ''' Writes the value as the text of the element the writer is in.
+        ''' </summary>
         Public Overridable Sub WriteXml(writer As XmlWriter) Implements IXmlPersistable.WriteXml
-            Throw New NotImplementedException("[P5]")
+            writer.WriteString(JJ)
         End Sub
 
+        ''' <summary>
+        ''' The value as the property's C/AL text; setting it parses the text.
+        ''' </summary>
         Public Overridable Property JJ As String Implements IXmlPersistable.JJ
             Get
-                Throw New NotImplementedException("[P5]")
+                Return gj.Text
             End Get
             Set(value As String)
-                Throw New NotImplementedException("[P5]")
+                gj.Text = value
+                gj.ParseText()
             End Set
         End Property
 

@@ -12,10 +12,23 @@ Namespace Global.___codefort
             MyBase.New(prop2)
             ' Throws InvalidCastException unless prop2 is a PropertyYesNo, so pass only yes/no
             ' properties.
-            gj = DirectCast(prop2, PropertyYesNo)
+            mPropertyYesNo = DirectCast(prop2, PropertyYesNo)
         End Sub
 
 #End Region
+
+        ''' <summary>
+        ''' The value as an XML boolean; setting it rebuilds the property's C/AL text.
+        ''' </summary>
+        Public Overrides Property JJ As String
+            Get
+                Return System.Xml.XmlConvert.ToString(CBool(mPropertyYesNo.Value))
+            End Get
+            Set(value As String)
+                mPropertyYesNo.PropertyGridValue = CBool(value)
+                mPropertyYesNo.RebuildText()
+            End Set
+        End Property
 
     End Class
 
