@@ -35,4 +35,11 @@ Friend NotInheritable Class FieldEntity
         End Set
     End Property
 
+    ''' <summary>
+    ''' The field in its table.
+    ''' </summary>
+    Friend Overrides Function ObjectPosition() As Navigate.ObjectPosition
+        Return New Navigate.ObjectPosition(ObjectType, ObjectNo, Field.Range.StartLocation)
+    End Function
+
 End Class

@@ -7,4 +7,11 @@ Imports RalvaRel.Navgate.Parsing.References.Entities
 Friend NotInheritable Class ObjectEntity
     Inherits EntityBase
 
+    ''' <summary>
+    ''' The start of the object.
+    ''' </summary>
+    Friend Overrides Function ObjectPosition() As Navigate.ObjectPosition
+        Return New Navigate.ObjectPosition(ObjectType, ObjectNo, New Navigate.Position(0, 0))
+    End Function
+
 End Class

@@ -18,7 +18,7 @@ Namespace Global.___codefort
 #End Region
 
         ''' <summary>
-        ''' The value as an XML boolean; setting it rebuilds the property's C/AL text.
+        ''' The value as an XML boolean.
         ''' </summary>
         Public Overrides Property JJ As String
             Get
@@ -26,7 +26,6 @@ Namespace Global.___codefort
             End Get
             Set(value As String)
                 mPropertyYesNo.PropertyGridValue = CBool(value)
-                mPropertyYesNo.RebuildText()
             End Set
         End Property
 

@@ -19,6 +19,13 @@ Namespace References.Entities
             End Set
         End Property
 
+        ''' <summary>
+        ''' The declaration of the variable in its object.
+        ''' </summary>
+        Friend Overrides Function ObjectPosition() As Navigate.ObjectPosition
+            Return New Navigate.ObjectPosition(ObjectType, ObjectNo, Variable.Range.StartLocation)
+        End Function
+
     End Class
 
 End Namespace
