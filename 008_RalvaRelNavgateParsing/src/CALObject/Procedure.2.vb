@@ -1,6 +1,7 @@
 Imports System.Text
 Imports RalvaRel.Navgate.Parsing.CALObject.Properties
 Imports RalvaRel.Navgate.Parsing.Conversion
+Imports RalvaRel.Navgate.Parsing.CALObject.Variables
 
 Namespace CALObject
 
@@ -20,9 +21,16 @@ Namespace CALObject
             returnValue.AppendDefinition(code, 0)
         End Sub
 
-        ''' <summary>   Reads the return value of the header into ExitValue.   </summary>
+        ''' <summary>
+        ''' Reads the return value of the header into ExitValue: " : Type" or " Name@Id : Type",
+        ''' from the space after the closing parenthesis; the reader stops on the ';'.
+        ''' </summary>
         Private Sub ParseReturnType(reader As ObjReader)
-            Throw New NotImplementedException("[P2]")
+            Dim exitVariable As New Variable
+            exitVariable.VariableType = VariableType.ExitValue
+            reader.OffSet += 1
+            exitVariable.Parse(Me, reader)
+            Me.ExitValue = exitVariable
         End Sub
 
         Friend Function GetPropertyByPropertyType(propertyId As Integer) As IProperty Implements IPropertyContainer.GetPropertyByPropertyType

@@ -104,8 +104,15 @@ Public MustInherit Class PropertyBase
     Friend Overridable Sub RebuildText() Implements IProperty.RebuildText
     End Sub
 
+    ''' <summary>
+    ''' Reads the value at the reader (up to the ';' or the space before the closing brace, over
+    ''' several lines where it goes on) into Text, and parses it.
+    ''' </summary>
     Friend Overridable Sub Read(ByVal reader As Conversion.ObjReader) Implements IProperty.Read
-        Throw New NotImplementedException("[P2]")
+        ValueRange.StartLocation = reader.Location
+        Text = reader.ReadReference()
+        ValueRange.EndLocation = reader.Location
+        ParseText()
     End Sub
 
     ''' <summary>
@@ -123,8 +130,10 @@ Public MustInherit Class PropertyBase
         codeBuilder.Code.AppendLine(";")
     End Sub
 
+    ''' <summary>   Takes the value of an element column as Text, and parses it.   </summary>
     Friend Overridable Sub ReadPromoted(ByVal propValue As String) Implements IProperty.ReadPromoted
-        Throw New NotImplementedException("[P2]")
+        Text = propValue
+        ParseText()
     End Sub
 
     ''' <summary>   The value as written in C/AL, as a property or in a column of its element.   </summary>

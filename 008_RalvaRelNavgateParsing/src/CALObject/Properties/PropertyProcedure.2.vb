@@ -3,7 +3,10 @@ Namespace CALObject.Properties
 
         ''' <summary>   Reads one variable declaration line into the container.   </summary>
         Friend Shared Sub AddVariable(ByVal reader As Conversion.ObjReader, ByVal variableContainer As Variables.IVariableContainer, ByVal [type] As Variables.VariableType)
-            Throw New NotImplementedException("[P2]")
+            Dim newVariable As New Variables.Variable
+            newVariable.VariableType = [type]
+            newVariable.Parse(variableContainer, reader)
+            variableContainer.Variables.Add(newVariable)
         End Sub
 
     End Class

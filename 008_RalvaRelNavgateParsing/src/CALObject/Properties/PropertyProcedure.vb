@@ -35,6 +35,7 @@ Namespace CALObject.Properties
                 Return
             End If
 
+            Procedure.CodeRange.StartLocation = reader.Location + 1
             Do
                 If reader.AtLineEnd() Then
                     buf.AppendLine("")
@@ -42,6 +43,7 @@ Namespace CALObject.Properties
                 Else
                     reader.Character = startBodyPos
                     If reader.ActiveCharacter() = 69 Then
+                        Procedure.CodeRange.EndLocation = reader.Location - 1
                         localBodySetup = True
                         reader.SkipLineEnding()
                     Else

@@ -30,9 +30,121 @@ Public NotInheritable Class Variable
 
 #Region "Reading and writing"
 
-    ''' <summary>   Reads one declaration of container from the C/AL text at the reader.   </summary>
+    ''' <summary>
+    ''' Reads one declaration of container from the C/AL text at the reader: Name@Id : Type, after
+    ''' any words before the name (such as the by-reference mark), or ": Type" for an unnamed return
+    ''' value. The type runs up to ';', ')' or the line end outside quotes and brackets; the reader
+    ''' stops there, past the ';' of a parameter.
+    ''' </summary>
     Friend Sub Parse(container As IVariableContainer, reader As ObjReader)
-        Throw New NotImplementedException("[P2]")
+        Parent = container
+        Range.StartLocation = reader.Location
+        If reader.ActiveCharacter() <> 58 Then
+            Dim nameStart As Location = reader.Location
+            Name = reader.GetEscaped(34, 64, 32, 59, 41)
+            Do While reader.ActiveCharacter() = 32 AndAlso reader.CALCode(reader.OffSet + 1) <> 58
+                AddModifier(Name)
+                reader.SkipSpace()
+                nameStart = reader.Location
+                Name = reader.GetEscaped(34, 64, 32, 59, 41)
+            Loop
+            NameRange = New Range(nameStart, reader.Location)
+            If reader.ActiveCharacter() = 64 Then
+                reader.OffSet += 1
+                Integer.TryParse(reader.ReadTill(32, 58), Id)
+            End If
+            reader.ReadTill(58, 59, 41, -1)
+        End If
+
+        Dim typeStart As Integer = reader.OffSet
+        If reader.ActiveCharacter() = 58 Then
+            reader.SkipSpace()
+            typeStart = reader.OffSet
+            Dim quote As Byte = 0
+            Dim depth As Integer = 0
+            Do Until reader.AtLineEnd()
+                Dim character As Byte = reader.ActiveCharacter()
+                If quote <> 0 Then
+                    If character = quote Then quote = 0
+                ElseIf character = 34 OrElse character = 39 Then
+                    quote = character
+                ElseIf character = 40 OrElse character = 91 Then
+                    depth += 1
+                ElseIf character = 41 OrElse character = 93 Then
+                    If depth = 0 Then Exit Do
+                    depth -= 1
+                ElseIf character = 59 AndAlso depth = 0 Then
+                    Exit Do
+                End If
+                reader.OffSet += 1
+            Loop
+        End If
+        ReadType(Trim(Encoding.Default.GetString(reader.CALCode, typeStart, reader.OffSet - typeStart)))
+        Range.EndLocation = reader.Location
+        If VariableType = VariableType.Parameter AndAlso reader.ActiveCharacter() = 59 Then reader.OffSet += 1
+    End Sub
+
+    ''' <summary>
+    ''' The value of a type text: the type word with its [length], object number, option values
+    ''' ('a,b'), text constant ('ENU=...') or array dimensions (ARRAY [n] OF type); the words after it
+    ''' that the specification names become properties.
+    ''' </summary>
+    Private Sub ReadType(text As String)
+        If text.StartsWith("'") Then
+            Value = New Value(ValueType.Option)
+            Options = New Collection(Of String)
+            For Each item As String In Split(Replace(Mid(text, 2, Len(text) - 2), "''", "'"), ",")
+                Options.Add(item)
+            Next
+            Return
+        End If
+
+        Dim wordEnd As Integer = InStr(text, " ")
+        Dim bracket As Integer = InStr(text, "[")
+        If bracket > 0 AndAlso (wordEnd = 0 OrElse bracket < wordEnd) Then wordEnd = bracket
+        Dim rest As String = If(wordEnd = 0, "", LTrim(Mid(text, wordEnd)))
+        Dim kind As ValueType
+        If Not [Enum].TryParse(If(wordEnd = 0, text, Left(text, wordEnd - 1)), True, kind) Then kind = ValueType.Unknown
+        Value = New Value(kind)
+
+        If rest.StartsWith("[") Then
+            Dim dimensions As String = Mid(rest, 2, InStr(rest, "]") - 2)
+            rest = LTrim(Mid(rest, InStr(rest, "]") + 1))
+            If kind = ValueType.Array Then
+                ReadType(Mid(rest, InStr(rest, " ") + 1))
+                Value.AddDimensions(dimensions)
+                Return
+            End If
+            Integer.TryParse(dimensions, Value.Length)
+        End If
+
+        If rest.StartsWith("'") OrElse rest.StartsWith("""") Then
+            Dim quote As String = Left(rest, 1)
+            Dim closing As Integer = InStrRev(rest, quote)
+            Dim quoted As String = Replace(Mid(rest, 2, closing - 2), quote & quote, quote)
+            rest = LTrim(Mid(rest, closing + 1))
+            If kind = ValueType.TextConst Then
+                Captions = New Captions
+                Captions.ParseText(quoted)
+            End If
+        End If
+
+        For Each word As String In Split(rest, " ")
+            If IsNumeric(word) AndAlso Value.ObjectNo = 0 Then
+                Value.ObjectNo = CInt(word)
+            Else
+                AddModifier(word)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A word of the declaration that the specification names as a property (such as the
+    ''' by-reference or temporary mark) becomes that property, set to Yes.
+    ''' </summary>
+    Private Sub AddModifier(word As String)
+        Dim definition As PropertyDefinition = PropertyType.GetByKey(word)
+        If definition IsNot Nothing Then Properties.Add(PropertyType.CreateNew(Me, definition.Id, "Yes"))
     End Sub
 
     ''' <summary>   Checks the types the declaration refers to.   </summary>
