@@ -65,7 +65,7 @@ Public NotInheritable Partial Class Tabber
     ''' <summary>
     ''' A selection ending at the very start of a line does not take that line in.
     ''' </summary>
-    Private Shared Function LastLineIndex(ByVal snapshotRange As TextSnapshotRange) As Integer
+    Public Shared Function LastLineIndex(ByVal snapshotRange As TextSnapshotRange) As Integer
         If snapshotRange.EndLine.Index > snapshotRange.StartLine.Index AndAlso snapshotRange.EndOffset = snapshotRange.EndLine.StartOffset Then
             Return snapshotRange.EndLine.Index - 1
         End If
@@ -75,7 +75,7 @@ Public NotInheritable Partial Class Tabber
     ''' <summary>
     ''' One change for all lines, its offsets taken from the unchanged snapshot, keeping the selection.
     ''' </summary>
-    Private Shared Function NewLinesChange(ByVal snapshot As ITextSnapshot) As ITextChange
+    Public Shared Function NewLinesChange(ByVal snapshot As ITextSnapshot) As ITextChange
         Dim options As New ActiproSoftware.Text.Implementation.TextChangeOptions()
         options.RetainSelection = True
         options.OffsetDelta = TextChangeOffsetDelta.SequentialOnly

@@ -127,12 +127,12 @@ Public NotInheritable Class CALEditor
     End Sub
 #End Region
 
-    Dim _CALDockSite As CalDockHost
-    Public Property CALDockSite As CalDockHost
+    Dim _CALDockSite As CALDockSite
+    Public Property CALDockSite As CALDockSite
         Get
             Return _CALDockSite
         End Get
-        Set(ByVal value As CalDockHost)
+        Set(ByVal value As CALDockSite)
             _CALDockSite = value
         End Set
     End Property
@@ -281,11 +281,11 @@ Public NotInheritable Class CALEditor
             temp = Mid(temp, 8)
             Dim values() As String = Split(temp, " ")
 
-            Parsing.CALObject.ObjectType.Initialize()
+            Parsing.Specifications.Initialize()
 
             ' The first word is the object type key and the second word is the object number, so
             ' the header needs at least two words after the skipped prefix.
-            Me.CALEditorDocument.InitialObjectType = Parsing.CALObject.ObjectType.TryGetByKey(values(0)).Id
+            Me.CALEditorDocument.InitialObjectType = Parsing.CALObject.ObjectType.GetByKey(values(0)).Id
             ' If the second word is not a whole number, TryParse stores 0 in InitialObjectNo.
             Integer.TryParse(values(1), Me.CALEditorDocument.InitialObjectNo)
             ' The name starts after both words and their two separating spaces. For example, "Abc
@@ -686,6 +686,49 @@ Public NotInheritable Class CALEditor
     Public Sub Print()
         Me.CALSyntaxEditor.ShowPrintDialog()
     End Sub
+
+#Region "Document"
+
+    Public ReadOnly Property TabItem As Controls.TabItem
+        Get
+            Return New Controls.TabItem(Me)
+        End Get
+    End Property
+
+    Public ReadOnly Property ObjectType As Integer
+        Get
+            Return Me.CALEditorDocument.ObjectType()
+        End Get
+    End Property
+
+    Public ReadOnly Property ObjectNo As Integer
+        Get
+            Return Me.CALEditorDocument.ObjectNo()
+        End Get
+    End Property
+
+    Public Property DocumentModified As Boolean
+        Get
+            Return Me.CALSyntaxEditor.Document.IsModified
+        End Get
+        Set(value As Boolean)
+            Me.CALSyntaxEditor.Document.IsModified = value
+        End Set
+    End Property
+
+    Public Sub Undo()
+        EditorCommands.Undo.Execute(Nothing, Me.CALSyntaxEditor)
+    End Sub
+
+    Public Sub GoToNextBookMark()
+        Me._commandNext.Execute(Nothing)
+    End Sub
+
+    Public Sub GoToPreviousBookMark()
+        Me._commandPrevious.Execute(Nothing)
+    End Sub
+
+#End Region
 
 #Region "Keybindings"
 

@@ -123,7 +123,7 @@ Public NotInheritable Class KeyEditor
     Private Sub Fields_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
         Try
             Dim fieldsDialog As FieldListWindow = New FieldListWindow()
-            Dim fieldList As Properties.PropertyFieldList = New Properties.PropertyFieldList()
+            Dim fieldList As CALObject.Properties.PropertyFieldList = New CALObject.Properties.PropertyFieldList()
 
             fieldList.FieldsString = FieldsString
             fieldsDialog.PropertyFieldList = fieldList
@@ -169,7 +169,7 @@ Public NotInheritable Class KeyEditor
                 Dim first As Boolean = True
                 Dim keyText As String = ""
 
-                For Each keyField As CALObject.Field In key.FieldList
+                For Each keyField As CALObject.Field In key.Fields
                     If (first) Then
                         keyText = keyField.Name
                         first = False

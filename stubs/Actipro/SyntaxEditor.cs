@@ -1,10 +1,15 @@
-// Compile-level stand-in for Actipro's WPF SyntaxEditor control and its view/indicator types (ActiproSoftware.Windows.Controls.SyntaxEditor, .Indicators), which no registry serves; it draws and computes nothing: members return defaults.
+// Compile-level stand-in for Actipro's WPF SyntaxEditor control and its view/indicator types (ActiproSoftware.Windows.Controls.SyntaxEditor, .Indicators, .EditActions, .Implementation, .Primitives), which no registry serves; it draws and computes nothing: members return defaults.
+using System;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
+using System.Windows.Markup;
 using ActiproSoftware.Text;
 using ActiproSoftware.Text.Tagging;
 using ActiproSoftware.Text.Tagging.Implementation;
+
+[assembly: XmlnsDefinition("http://schemas.actiprosoftware.com/winfx/xaml/syntaxeditor", "ActiproSoftware.Windows.Controls.SyntaxEditor")]
+[assembly: XmlnsDefinition("http://schemas.actiprosoftware.com/winfx/xaml/syntaxeditor", "ActiproSoftware.Windows.Controls.SyntaxEditor.Primitives")]
 
 namespace ActiproSoftware.Windows.Controls.SyntaxEditor
 {
@@ -13,6 +18,40 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
         public SyntaxEditor() { }
         public IEditorView ActiveView { get { return null; } }
         public IHitTestResult HitTest(Point location) { return null; }
+        public IEditorDocument Document { get; set; }
+        public Duration ZoomAnimationDuration { get; set; }
+        public double ZoomLevel { get; set; }
+        public string Text { get; set; }
+        public IIntelliPromptManager IntelliPrompt { get { return null; } }
+        public ICaret Caret { get { return null; } }
+        public void ShowPrintDialog() { }
+        public event EventHandler<EditorViewSelectionEventArgs> ViewSelectionChanged;
+        public event EventHandler<EditorSnapshotChangedEventArgs> DocumentTextChanged;
+        public event EventHandler<EditorSnapshotChangingEventArgs> DocumentTextChanging;
+        public event EventHandler<PasteDragDropEventArgs> PasteDragDrop;
+        public event RoutedEventHandler UserInterfaceUpdate;
+        public event RoutedEventHandler DocumentParseDataChanged;
+    }
+
+    public interface IEditorDocument : ITextDocument
+    {
+        bool IsModified { get; set; }
+        bool IsReadOnly { get; set; }
+        ActiproSoftware.Text.Parsing.IParseData ParseData { get; set; }
+        void QueueParseRequest();
+        Indicators.IIndicatorManager IndicatorManager { get; }
+        Outlining.IOutliningManager OutliningManager { get; }
+    }
+
+    public interface IIntelliPromptManager
+    {
+        System.Collections.Generic.ICollection<object> Sessions { get; }
+    }
+
+    public interface ICaret
+    {
+        TextPosition Position { get; }
+        int Offset { get; set; }
     }
 
     public interface IEditorView
@@ -21,6 +60,19 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
         ITextSnapshot CurrentSnapshot { get; }
         ITextViewSelection Selection { get; }
         IEditorViewScroller Scroller { get; }
+        ITextViewLine CurrentViewLine { get; }
+        IEditorViewIntelliPrompt IntelliPrompt { get; }
+        string SelectedText { get; }
+    }
+
+    public interface ITextViewLine
+    {
+        TextPosition StartPosition { get; }
+    }
+
+    public interface IEditorViewIntelliPrompt
+    {
+        void RequestInsertSnippetSession();
     }
 
     public interface ITextViewSelection
@@ -29,6 +81,24 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
         int EndOffset { get; }
         TextSnapshotRange SnapshotRange { get; }
         TextPosition CaretPosition { get; set; }
+        TextPosition StartPosition { get; set; }
+        TextSnapshotOffset EndSnapshotOffset { get; }
+    }
+
+    public static class EditorCommands
+    {
+        public static readonly RoutedCommand Undo = new RoutedCommand();
+        public static readonly RoutedCommand Redo = new RoutedCommand();
+        public static readonly RoutedCommand CutToClipboard = new RoutedCommand();
+        public static readonly RoutedCommand CopyToClipboard = new RoutedCommand();
+        public static readonly RoutedCommand PasteFromClipboard = new RoutedCommand();
+        public static readonly RoutedCommand Delete = new RoutedCommand();
+        public static readonly RoutedCommand SelectAll = new RoutedCommand();
+    }
+
+    public class EditActionCommand : RoutedCommand
+    {
+        public EditActions.IEditAction Action { get { return null; } }
     }
 
     public interface IEditorViewScroller
@@ -74,6 +144,7 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
     public class EditorSnapshotChangingEventArgs : RoutedEventArgs
     {
         public ITextSnapshot OldSnapshot { get { return null; } }
+        public bool Cancel { get; set; }
     }
 
     public enum PasteDragDropAction
@@ -136,6 +207,74 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Indicators
 
     public interface IBreakpointIndicatorManager
     {
+        void Add(ITextSnapshotLine line);
         void Clear();
+    }
+}
+
+namespace ActiproSoftware.Windows.Controls.SyntaxEditor.EditActions
+{
+    public interface IEditAction
+    {
+    }
+
+    public class IncrementalSearchAction : IEditAction
+    {
+    }
+
+    public class ReverseIncrementalSearchAction : IEditAction
+    {
+    }
+}
+
+namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Implementation
+{
+    public class EditorSearchOptions
+    {
+        public EditorSearchOptions() { }
+        public string FindText { get; set; }
+    }
+}
+
+namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Primitives
+{
+    // The code names the modes Find, Replace and Search; the stand-in follows the code.
+    public enum EditorSearchMode
+    {
+        Find,
+        Replace,
+        Search
+    }
+
+    public class NavigableSymbolSelector : Control
+    {
+        public static readonly DependencyProperty SyntaxEditorProperty = DependencyProperty.Register("SyntaxEditor", typeof(SyntaxEditor), typeof(NavigableSymbolSelector));
+        public SyntaxEditor SyntaxEditor
+        {
+            get { return (SyntaxEditor)GetValue(SyntaxEditorProperty); }
+            set { SetValue(SyntaxEditorProperty, value); }
+        }
+    }
+
+    public class EditorSearchView : Control
+    {
+        public static readonly DependencyProperty SyntaxEditorProperty = DependencyProperty.Register("SyntaxEditor", typeof(SyntaxEditor), typeof(EditorSearchView));
+        public static readonly DependencyProperty ModeProperty = DependencyProperty.Register("Mode", typeof(EditorSearchMode), typeof(EditorSearchView));
+        public static readonly DependencyProperty SearchOptionsProperty = DependencyProperty.Register("SearchOptions", typeof(Implementation.EditorSearchOptions), typeof(EditorSearchView));
+        public SyntaxEditor SyntaxEditor
+        {
+            get { return (SyntaxEditor)GetValue(SyntaxEditorProperty); }
+            set { SetValue(SyntaxEditorProperty, value); }
+        }
+        public EditorSearchMode Mode
+        {
+            get { return (EditorSearchMode)GetValue(ModeProperty); }
+            set { SetValue(ModeProperty, value); }
+        }
+        public Implementation.EditorSearchOptions SearchOptions
+        {
+            get { return (Implementation.EditorSearchOptions)GetValue(SearchOptionsProperty); }
+            set { SetValue(SearchOptionsProperty, value); }
+        }
     }
 }

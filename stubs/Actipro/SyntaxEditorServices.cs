@@ -133,6 +133,12 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementa
 
 namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Outlining
 {
+    public interface IOutliningManager
+    {
+        void CollapseAll();
+        void ExpandAll();
+    }
+
     public interface IOutliner
     {
         AutomaticOutliningUpdateTrigger UpdateTrigger { get; }

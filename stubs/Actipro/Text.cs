@@ -34,6 +34,17 @@ namespace ActiproSoftware.Text
         ITextChange CreateTextChange(ITextChangeType type, ITextChangeOptions options);
         TextPosition OffsetToPosition(int offset);
         int PositionToOffset(TextPosition position);
+        ITextVersion Version { get; }
+    }
+
+    public interface ITextVersion
+    {
+        int Number { get; }
+    }
+
+    public interface ITextVersionRange
+    {
+        TextSnapshotRange Translate(ITextSnapshot snapshot);
     }
 
     public interface ITextSnapshotLineCollection : IEnumerable<ITextSnapshotLine>
@@ -94,6 +105,7 @@ namespace ActiproSoftware.Text
 
     public enum TextOffsetTrackingMode
     {
+        Normal,
         Negative,
         Positive
     }
@@ -103,6 +115,7 @@ namespace ActiproSoftware.Text
         public TextPosition(int line, int character) { Line = line; Character = character; }
         public int Line { get; }
         public int Character { get; }
+        public int DisplayLine { get { return 0; } }
     }
 
     public struct TextRange
@@ -117,6 +130,7 @@ namespace ActiproSoftware.Text
         public TextSnapshotOffset(ITextSnapshot snapshot, int offset) { Snapshot = snapshot; Offset = offset; }
         public ITextSnapshot Snapshot { get; }
         public int Offset { get; }
+        public ITextSnapshotLine Line { get { return null; } }
         public TextSnapshotOffset TranslateTo(ITextSnapshot snapshot, TextOffsetTrackingMode trackingMode) { return default(TextSnapshotOffset); }
     }
 
@@ -133,9 +147,14 @@ namespace ActiproSoftware.Text
 
 namespace ActiproSoftware.Text.Implementation
 {
-    public class EditorDocument : ITextDocument
+    public class EditorDocument : ActiproSoftware.Windows.Controls.SyntaxEditor.IEditorDocument
     {
         public EditorDocument() { }
+        public bool IsModified { get; set; }
+        public bool IsReadOnly { get; set; }
+        public void QueueParseRequest() { }
+        public event EventHandler IsModifiedChanged;
+        public ActiproSoftware.Windows.Controls.SyntaxEditor.Outlining.IOutliningManager OutliningManager { get { return null; } }
         public ISyntaxLanguage Language { get; set; }
         public int TabSize { get; set; }
         public bool AutoConvertTabsToSpaces { get; set; }

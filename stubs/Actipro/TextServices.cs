@@ -174,6 +174,7 @@ namespace ActiproSoftware.Text.Tagging
     public class TagVersionRange<T> where T : ITag
     {
         public T Tag { get { return default(T); } }
+        public ITextVersionRange VersionRange { get { return null; } }
     }
 }
 
@@ -188,5 +189,7 @@ namespace ActiproSoftware.Text.Tagging.Implementation
     public class TagSearchOptions<T> : ITagSearchOptions<T> where T : ITag
     {
         public TagSearchOptions() { }
+        public bool CanWrap { get; set; }
+        public bool SearchUp { get; set; }
     }
 }

@@ -11,7 +11,7 @@ Namespace Classes
 
         Friend Shared Property CommandGoBack As CommandGoBack = New CommandGoBack
         Friend Shared Property CommandGoForward As CommandGoForward = New CommandGoForward
-        Public Shared CALDockSite As CalDockHost
+        Public Shared CALDockSite As CALDockSite
 
 #End Region
 
@@ -36,7 +36,7 @@ Namespace Classes
         ''' </summary>
         Public Shared Property EditorSearchOptions As New ActiproSoftware.Windows.Controls.SyntaxEditor.Implementation.EditorSearchOptions
 
-        Friend Shared UserWindowsSettings As WindowsSettings
+        Friend Shared UserWindowsSettings As New WindowsSettings
 
         Friend Shared Property ProgressbarAllowed As Boolean
 

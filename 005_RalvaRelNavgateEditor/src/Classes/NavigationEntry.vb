@@ -50,7 +50,7 @@ Namespace Classes
             'Translate the offset of the location in the stored snapshot to its offset in 
             '  the current snapshot
             Dim textSnapshotOffset As New ActiproSoftware.Text.TextSnapshotOffset(Me.Snapshot, Me.Offset)
-            versionedOffset = textSnapshotOffset.TranslateTo(currentSnapshot, ActiproSoftware.Text.TextOffsetTrackingMode.Normal)
+            versionedOffset = textSnapshotOffset.TranslateTo(currentSnapshot, ActiproSoftware.Text.TextOffsetTrackingMode.Normal).Offset
             Return currentSnapshot.OffsetToPosition(versionedOffset)
         End Function
 

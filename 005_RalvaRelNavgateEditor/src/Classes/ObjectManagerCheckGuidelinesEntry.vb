@@ -13,7 +13,7 @@ Namespace Classes
         ''' <summary>
         ''' ObjectType and ObjectNo come from the document, since they are not parameters here.
         ''' </summary>
-        Public Sub New(calDockSite2 As CalDockHost, calEditorDocument As RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALEditorDocument, objectName2 As String, displayLine2 As Integer, displayCharacter2 As Integer, comment2 As String, type2 As String, commentNo2 As Integer, known2 As Boolean, critical2 As Boolean)
+        Public Sub New(calDockSite2 As CALDockSite, calEditorDocument As RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALEditorDocument, objectName2 As String, displayLine2 As Integer, displayCharacter2 As Integer, comment2 As String, type2 As String, commentNo2 As Integer, known2 As Boolean, critical2 As Boolean)
             MyBase.New(calDockSite2, calEditorDocument, displayLine2, displayCharacter2)
             Me.ObjectName = objectName2
             Me.Comment = comment2

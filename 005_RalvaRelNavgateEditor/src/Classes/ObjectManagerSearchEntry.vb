@@ -5,7 +5,7 @@ Namespace Classes
     Public NotInheritable Class ObjectManagerSearchEntry
         Inherits ObjectManagerToolWindowEntryBase
 
-        Public Sub New(calDockSite2 As CalDockHost, calEditorDocument As RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALEditorDocument, displayLine2 As Integer, displayCharacter2 As Integer)
+        Public Sub New(calDockSite2 As CALDockSite, calEditorDocument As RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALEditorDocument, displayLine2 As Integer, displayCharacter2 As Integer)
             MyBase.New(calDockSite2, calEditorDocument, displayLine2, displayCharacter2)
         End Sub
 

@@ -25,13 +25,13 @@ Namespace Classes
 
         Private Property Snapshot As ActiproSoftware.Text.ITextSnapshot
 
-        Public Property CALDockSite As CalDockHost
+        Public Property CALDockSite As CALDockSite
 
 #End Region
 
 #Region "constructor"
 
-        Protected Sub New(calDockSite2 As CalDockHost, calEditorDocument As RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALEditorDocument, displayLine2 As Integer, displayCharacter2 As Integer)
+        Protected Sub New(calDockSite2 As CALDockSite, calEditorDocument As RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALEditorDocument, displayLine2 As Integer, displayCharacter2 As Integer)
             Me.CALDockSite = calDockSite2
             SetOffset(calEditorDocument, displayLine2, displayCharacter2)
         End Sub
@@ -73,7 +73,7 @@ Namespace Classes
 
         Public ReadOnly Property ObjectTypeName As String
             Get
-                Return RalvaRel.Navgate.Parsing.CALObject.ObjectType.TryGetById(Me.ObjectType).Name
+                Return RalvaRel.Navgate.Parsing.CALObject.ObjectType.GetById(Me.ObjectType).Name
             End Get
         End Property
 
@@ -85,7 +85,7 @@ Namespace Classes
             'Translate the offset of the location in the stored snapshot to its offset in 
             '  the current snapshot
             Dim textSnapshotOffset As New ActiproSoftware.Text.TextSnapshotOffset(Me.Snapshot, Me.Offset)
-            versionedOffset = textSnapshotOffset.TranslateTo(currentSnapshot, ActiproSoftware.Text.TextOffsetTrackingMode.Normal)
+            versionedOffset = textSnapshotOffset.TranslateTo(currentSnapshot, ActiproSoftware.Text.TextOffsetTrackingMode.Normal).Offset
             Return currentSnapshot.OffsetToPosition(versionedOffset)
         End Function
 

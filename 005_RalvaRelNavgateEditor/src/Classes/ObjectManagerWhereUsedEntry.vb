@@ -8,7 +8,7 @@ Namespace Classes
 
 #Region "constructor"
 
-        Public Sub New(calDockSite2 As CalDockHost, calEditorDocument As RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALEditorDocument, objectType2 As Integer, objectNo2 As Integer, objectName2 As String, displayLine2 As Integer, displayCharacter2 As Integer, comment2 As String, type2 As String, name2 As String, temporary2 As Boolean, filled2 As Boolean, validated2 As Boolean)
+        Public Sub New(calDockSite2 As CALDockSite, calEditorDocument As RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALEditorDocument, objectType2 As Integer, objectNo2 As Integer, objectName2 As String, displayLine2 As Integer, displayCharacter2 As Integer, comment2 As String, type2 As String, name2 As String, temporary2 As Boolean, filled2 As Boolean, validated2 As Boolean)
             MyBase.New(calDockSite2, calEditorDocument, displayLine2, displayCharacter2)
             ' These values replace the ObjectType and ObjectNo the base took from the document.
             Me.ObjectType = objectType2

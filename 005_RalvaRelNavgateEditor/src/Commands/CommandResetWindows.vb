@@ -14,9 +14,9 @@ Namespace Commands
     ''' </summary>
     Friend NotInheritable Class CommandResetWindows : Implements ICommand
 
-        Private Property CALDockSite As CalDockHost
+        Private Property CALDockSite As CALDockSite
 
-        Public Sub New(ByVal calDockSite2 As CalDockHost)
+        Public Sub New(ByVal calDockSite2 As CALDockSite)
             CALDockSite = calDockSite2
         End Sub
 

@@ -13,9 +13,9 @@ Namespace Commands
     ''' </summary>
     Friend NotInheritable Class CommandResetZoom : Implements ICommand
 
-        Private Property CALDockSite As CalDockHost
+        Private Property CALDockSite As CALDockSite
 
-        Public Sub New(ByVal calDockSite2 As CalDockHost)
+        Public Sub New(ByVal calDockSite2 As CALDockSite)
             CALDockSite = calDockSite2
         End Sub
 

@@ -4,6 +4,6 @@ Namespace Events
         ''' <summary>
         ''' Says which dock site got Escape, so other sites can ignore it.
         ''' </summary>
-        Public Property DockSiteUniqueId As Guid
+        Public Property DockSiteId As Integer
     End Class
 End Namespace

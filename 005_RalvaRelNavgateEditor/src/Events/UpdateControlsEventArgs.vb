@@ -1,6 +1,6 @@
 Namespace Events
     ''' <summary>
-    ''' Editor state for refreshing toolbars; DockSiteUniqueId says which dock site sent it.
+    ''' Editor state for refreshing toolbars; DockSiteId says which dock site sent it.
     ''' </summary>
     Public NotInheritable Class UpdateControlsEventArgs
         Inherits EventArgs
@@ -8,6 +8,6 @@ Namespace Events
         Public Property AnyModified As Boolean
         Public Property BookmarksPresent As Boolean
         Public Property DocumentEditable As Boolean
-        Public Property DockSiteUniqueId As Guid
+        Public Property DockSiteId As Integer
     End Class
 End Namespace

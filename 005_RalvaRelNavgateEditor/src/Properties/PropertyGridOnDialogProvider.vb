@@ -52,9 +52,9 @@ Namespace Properties
                 captions = captionDialog.ObjectsCaptions()
                 ' Clearing first makes the result exactly the dialog's list, with no old captions
                 ' left over or duplicated.
-                propertyCaption.Captions.Captions.Clear()
-                For Each caption In captions.Captions
-                    propertyCaption.Captions.Captions.Add(caption)
+                propertyCaption.Captions.Items.Clear()
+                For Each caption In captions.Items
+                    propertyCaption.Captions.Items.Add(caption)
                 Next
                 Return True
             End If
@@ -202,9 +202,9 @@ Namespace Properties
                 Dim namespaces As CALObject.Namespaces
                 Dim namespaceObj As CALObject.XmlNamespace
                 namespaces = namespacesDialog.ObjectsNamespaces()
-                propertyNamespace.Namespaces.Namespaces.Clear()
-                For Each namespaceObj In namespaces.Namespaces
-                    propertyNamespace.Namespaces.Namespaces.Add(namespaceObj)
+                propertyNamespace.Namespaces.XmlNamespaces.Clear()
+                For Each namespaceObj In namespaces.XmlNamespaces
+                    propertyNamespace.Namespaces.XmlNamespaces.Add(namespaceObj)
                 Next
                 Return True
             End If

@@ -112,15 +112,15 @@ Namespace Dialogs.Classes
             FieldName = reader.Read(61)
             Dim filterTypeString As String = reader.Read(40)
             Select Case filterTypeString.ToLower
-                Case Is = "0" : FilterType = FilterType.Constant
+                Case Is = "0" : FilterType = FilterType.[Const]
                 Case Is = "1" : FilterType = FilterType.Filter
-                Case Is = "2" : FilterType = FilterType.Fieldfilter
+                Case Is = "2" : FilterType = FilterType.Field
 
                 ' A type may be given as any prefix: "c", "fil" and "fie" all match. An empty
                 ' token matches Constant, because Left(...,0) is "".
-                Case Is = Left("const", Len(filterTypeString)) : FilterType = FilterType.Constant
+                Case Is = Left("const", Len(filterTypeString)) : FilterType = FilterType.[Const]
                 Case Is = Left("filter", Len(filterTypeString)) : FilterType = FilterType.Filter
-                Case Is = Left("field", Len(filterTypeString)) : FilterType = FilterType.Fieldfilter
+                Case Is = Left("field", Len(filterTypeString)) : FilterType = FilterType.Field
                 Case Else : Return String.Format("'{0}' is not an option." & vbCrLf & vbCrLf & "The existing options are:" & vbCrLf & vbCrLf & "CONST, FILTER", filterTypeString)
             End Select
             ' The keyword is 10 characters long; the step of 11 also skips the character after it.
@@ -172,7 +172,7 @@ Namespace Dialogs.Classes
         ''' </summary>
         Public ReadOnly Property FilterValueControlVisible() As Visibility
             Get
-                If FilterType = Parsing.CALObject.FilterType.Fieldfilter Then
+                If FilterType = Parsing.CALObject.FilterType.Field Then
                     Return Visibility.Collapsed
                 End If
                 Return Visibility.Visible
@@ -180,7 +180,7 @@ Namespace Dialogs.Classes
         End Property
         Public ReadOnly Property FieldNameControlVisible() As Visibility
             Get
-                If FilterType = Parsing.CALObject.FilterType.Fieldfilter Then
+                If FilterType = Parsing.CALObject.FilterType.Field Then
                     Return Visibility.Visible
                 End If
                 Return Visibility.Collapsed

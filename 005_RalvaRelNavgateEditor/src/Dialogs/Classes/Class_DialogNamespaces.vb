@@ -6,7 +6,7 @@ Namespace Dialogs.Classes
     Public NotInheritable Class DialogNamespaces
         Public Sub New(ByVal propertyXmlNamespace As Parsing.CALObject.Properties.PropertyNamespace)
             NamespaceItems = New ObservableCollection(Of DialogNamespace)
-            For Each namespacev In propertyXmlNamespace.Namespaces.Namespaces
+            For Each namespacev In propertyXmlNamespace.Namespaces.XmlNamespaces
                 Me.NamespaceItems.Add(New DialogNamespace(namespacev))
             Next
         End Sub
@@ -19,7 +19,7 @@ Namespace Dialogs.Classes
             For Each item In NamespaceItems
                 Dim newNamespace As Parsing.CALObject.XmlNamespace = item.XmlNamespace
                 If IsNothing(newNamespace) = False Then
-                    result.Namespaces.Add(newNamespace)
+                    result.XmlNamespaces.Add(newNamespace)
                 End If
             Next
             Return result

@@ -6,7 +6,7 @@ Namespace Dialogs.Classes
     Public NotInheritable Class DialogCaptions
         Public Sub New(ByVal propertyCaption As Parsing.CALObject.Properties.PropertyCaption)
             CaptionItems = New ObservableCollection(Of DialogCaption)
-            For Each caption In propertyCaption.Captions.Captions
+            For Each caption In propertyCaption.Captions.Items
                 CaptionItems.Add(New DialogCaption(caption))
             Next
         End Sub
@@ -19,7 +19,7 @@ Namespace Dialogs.Classes
             For Each item In CaptionItems
                 Dim newCaption As Parsing.CALObject.Caption = item.Caption
                 If IsNothing(newCaption) = False Then
-                    result.Captions.Add(newCaption)
+                    result.Items.Add(newCaption)
                 End If
             Next
             Return result

@@ -8,6 +8,14 @@ Public NotInheritable Class PropertyFunctions
         Return propertyContainer.PropertyContainerDefinition(False).Properties.Contains(propertyId)
     End Function
 
+    ''' <summary>   The type of the value the property grid edits: Boolean for yes/no properties, else String.   </summary>
+    Public Shared Function PropertyValueType2(propertyId As Integer) As Type
+        If PropertyType.GetById(propertyId).PropertyValueType = PropertyValueType.YesNo Then
+            Return GetType(Boolean)
+        End If
+        Return GetType(String)
+    End Function
+
     Public Shared Function PropertyInContainer(propertyContainer As IPropertyContainer, propertyId As Integer) As Boolean
         Return Not (propertyContainer.GetPropertyByPropertyType(propertyId) Is Nothing)
     End Function

@@ -151,6 +151,9 @@ Public NotInheritable Class PropertyType
             Case PropertyValueType.Integer : result = New TryParseValidator
             Case PropertyValueType.FormNo : result = New FormNoProperty
             Case PropertyValueType.Permissions : result = New PropertyPermissions
+            Case PropertyValueType.FieldList : result = New PropertyFieldList
+            Case PropertyValueType.AccessByPermission : result = New PropertyAccessByPermission
+            Case PropertyValueType.XmlNamespace : result = New PropertyNamespace
             Case PropertyValueType.OptionString : result = New PropertyOptionString
             Case PropertyValueType.TableNo : result = New TableReferenceProperty
             Case PropertyValueType.Unknown : result = New PropertyUnknown
