@@ -16,10 +16,12 @@ Public Class ReaderTests
 {
   OBJECT-PROPERTIES
   {
+    Date=15.12.26;
     Time=12:00:00;
+    Modified=Yes;
     VersionList=EXT1.00;
   }
-  PROPERTIES
+
   {
     CaptionML=ENU=Customer;
     OnInsert=
@@ -67,6 +69,8 @@ Public Class ReaderTests
         Assert.Equal(ObjectType.Table, obj.ObjectType)
         Assert.Equal(50000, obj.ObjectNo)
         Assert.Equal("Customer Ext", obj.Name)
+        Assert.Equal(#12/15/2026#, obj.ObjectDate)
+        Assert.True(obj.Modified)
         Assert.Equal("EXT1.00", obj.VersionList)
         Assert.Equal("Customer extension.", obj.Documentation)
 
@@ -75,8 +79,8 @@ Public Class ReaderTests
         Dim caption = Assert.IsType(Of PropertyCaption)(properties(0))
         Assert.Equal("Customer", Assert.Single(caption.Captions.Items).Value)
         Dim trigger = Assert.IsType(Of PropertyProcedure)(properties(1))
-        Assert.Equal(11, trigger.Procedure.CodeRange.StartLocation.Position.Line)
-        Assert.Equal(12, trigger.Procedure.CodeRange.EndLocation.Position.Line)
+        Assert.Equal(13, trigger.Procedure.CodeRange.StartLocation.Position.Line)
+        Assert.Equal(14, trigger.Procedure.CodeRange.EndLocation.Position.Line)
 
         Dim fields = DirectCast(obj.GetSectionBySectionType(SectionType.Fields), IElementContainer).Elements
         Assert.Equal({1, 2}, fields.Select(Function(f) f.Id))
@@ -96,15 +100,15 @@ Public Class ReaderTests
         Assert.Equal(1, check.Id)
         Assert.Equal({"Value", "Limit"}, check.Variables.Select(Function(v) v.Name))
         Assert.Equal(New VariableType() {VariableType.Parameter, VariableType.LocalVariable}, check.Variables.Select(Function(v) v.VariableType).ToArray())
-        Assert.Equal(34, check.CodeRange.StartLocation.Position.Line)
-        Assert.Equal(36, check.CodeRange.EndLocation.Position.Line)
+        Assert.Equal(36, check.CodeRange.StartLocation.Position.Line)
+        Assert.Equal(38, check.CodeRange.EndLocation.Position.Line)
     End Sub
 
     <Fact>
     Public Sub TwoObjectsReadIntoTwo()
         Dim parser = ParseHelper.Parse(Table & "OBJECT Codeunit 50001 Customer Tools
 {
-  PROPERTIES
+
   {
   }
   CODE
@@ -117,7 +121,7 @@ Public Class ReaderTests
 
         Assert.Equal({"Customer Ext", "Customer Tools"}, parser.Objs.Select(Function(o) o.Name))
         Assert.Equal(ObjectType.GetByKey("Codeunit").Id, parser.Objs(1).ObjectType)
-        Assert.Equal(45, DirectCast(parser.Objs(1), IPropertyContainer).Range.StartLocation.Position.Line)
+        Assert.Equal(47, DirectCast(parser.Objs(1), IPropertyContainer).Range.StartLocation.Position.Line)
     End Sub
 
     <Theory>

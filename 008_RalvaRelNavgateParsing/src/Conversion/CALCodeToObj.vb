@@ -16,17 +16,17 @@ Namespace Conversion
     ''' </summary>
     ''' <remarks>
     ''' Layout read: "OBJECT type no name", then a braced body holding OBJECT-PROPERTIES (Name=value;
-    ''' lines), PROPERTIES (properties), a section per key of the object type's specification (one
-    ''' element a line: "{ column ;column ;... ;Name=value;" with more properties on the next lines
-    ''' and a closing brace) and CODE: VAR blocks, procedure headers (Name@Id(parameters), after
-    ''' their attribute lines) with their body as Procedure reads it, and the braced documentation.
+    ''' lines), the properties (under the word SectionType keeps for them), a section per key of the
+    ''' object type's specification (one element a line: "{ column ;column ;... ;Name=value;" with
+    ''' more properties on the next lines and a closing brace) and CODE: VAR blocks, procedure
+    ''' headers (Name@Id(parameters), after their attribute lines) with their body as Procedure
+    ''' reads it, and the braced documentation.
     ''' </remarks>
     Public NotInheritable Class CALCodeToObj
 
         ' Words of the format that no literal of the code stands for.
         Private Const ObjectWord As String = "OBJECT"
         Private Const ObjectPropertiesWord As String = "OBJECT-PROPERTIES"
-        Private Const PropertiesWord As String = "PROPERTIES"
         Private Const CodeWord As String = "CODE"
         ' The words Procedure reads for a VAR block, an event header and an attribute line.
         Private Const VarWord As String = "i~m"
@@ -106,11 +106,13 @@ Namespace Conversion
                 SkipBlank()
                 If mReader.ActiveCharacter() = 125 Then Exit Do
                 start = mReader.Location
-                word = Trim(mReader.ReadLine())
+                ' The word of the properties is the one SectionType keeps for them; where it is
+                ' empty the block follows at once.
+                word = If(mReader.ActiveCharacter() = 123, "", Trim(mReader.ReadLine()))
                 Select Case word
                     Case ObjectPropertiesWord
                         ReadObjectProperties(obj)
-                    Case PropertiesWord
+                    Case SectionType.GetById(SectionType.Properties)
                         ReadProperties(obj)
                     Case CodeWord
                         ReadCode(obj, start)
@@ -125,7 +127,10 @@ Namespace Conversion
             obj.Range.EndLocation = obj.BodyRange.EndLocation
         End Sub
 
-        ''' <summary>   Name=value lines, the names given by the specification.   </summary>
+        ''' <summary>
+        ''' Name=value lines, the names given by the specification: the date (dd.MM.yy), the time
+        ''' (HH:mm:ss), Modified (Yes) and the others as the property grid takes them.
+        ''' </summary>
         Private Sub ReadObjectProperties(obj As Obj)
             Dim name As String = Nothing
             Dim value As String = Nothing
@@ -134,7 +139,17 @@ Namespace Conversion
                 SkipBlank()
                 If mReader.ActiveCharacter() = 125 Then Exit Do
                 mReader.ReadAttribute(name, value, 59)
-                obj.SetPropertyGridValue(PropertyType.GetPropertyId(obj, name), value)
+                Dim propertyId As Integer = PropertyType.GetPropertyId(obj, name)
+                Select Case propertyId
+                    Case PropertyType.Date
+                        Date.TryParseExact(value, "dd\.MM\.yy", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, obj.ObjectDate)
+                    Case PropertyType.Time
+                        Date.TryParseExact(value, "HH\:mm\:ss", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, obj.ObjectTime)
+                    Case PropertyType.Modified
+                        obj.Modified = (value = "Yes")
+                    Case Else
+                        obj.SetPropertyGridValue(propertyId, value)
+                End Select
                 If mReader.ActiveCharacter() = 59 Then mReader.OffSet += 1
             Loop
             mReader.OffSet += 1
@@ -202,7 +217,7 @@ Namespace Conversion
             Dim section As New SectionBase(container)
             section.SectionId = definition.SectionId
             section.SectionDefinition = definition
-            section.StartPos = start.Position.Character - 2
+            section.StartPos = start.Position.Character
             section.Range.StartLocation = start
             Open()
             Do
