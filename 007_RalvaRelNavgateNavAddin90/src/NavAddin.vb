@@ -37,6 +37,34 @@ Public NotInheritable Class NavAddin
         ClearCacheTimer = New DispatcherTimer()
     End Sub
 
+    ''' <summary>
+    ''' The client asks for the control once: the dock site in a Windows Forms host. The handlers
+    ''' are attached first, so the site's first events reach the page.
+    ''' </summary>
+    Protected Overrides Function CreateControl() As System.Windows.Forms.Control
+        Parsing.Settings.MainThreadId = System.Threading.Thread.CurrentThread.ManagedThreadId
+        ClearCacheTimer.Interval = TimeSpan.FromMinutes(1)
+        AddHandler ClearCacheTimer.Tick, AddressOf ClearCacheFromTimer
+        AddHandler DockEvents.InfoRequest, AddressOf InfoRequestHandler
+        AddHandler DockEvents.ProcessInfoRequests, AddressOf ProcessInfoRequestsHandler
+        AddHandler DockEvents.EditDocument, AddressOf EditDocumentHandler
+        AddHandler DockEvents.SaveDocument, AddressOf SaveDocumentHandler
+        AddHandler DockEvents.ToggleBreakpoint, AddressOf ToggleBreakpoint
+        AddHandler DockEvents.BubbleKeyStroke, AddressOf BubbleKeyStroke
+        AddHandler DockEvents.EscapePressed, AddressOf EscapePressed
+        AddHandler DockEvents.DocumentLoaded, AddressOf FocusChanges
+        AddHandler DockEvents.DockSiteLoaded, AddressOf ClearCache
+
+        _dockSite = New CALDockSite()
+        DockSiteId = _dockSite.Id
+        AddHandler _dockSite.Loaded, AddressOf OnLoadCompleted
+
+        Dim host As New System.Windows.Forms.Integration.ElementHost()
+        host.Dock = System.Windows.Forms.DockStyle.Fill
+        host.Child = _dockSite
+        Return host
+    End Function
+
     <ApplicationVisible()>
     Public Property SaveDocuments() As Boolean
         Get
@@ -90,7 +118,7 @@ Public NotInheritable Class NavAddin
     <ApplicationVisible()>
     Public ReadOnly Property ActiveObjectType() As Integer
         Get
-            ActiveObjectType = _dockSite.ActiveEditorControl.ObjectType
+            ActiveObjectType = _dockSite.ActiveCALEditor.ObjectType
         End Get
     End Property
 
@@ -106,7 +134,7 @@ Public NotInheritable Class NavAddin
     <ApplicationVisible()>
     Public ReadOnly Property ActiveObjectNo() As Integer
         Get
-            ActiveObjectNo = _dockSite.ActiveEditorControl.ObjectNo
+            ActiveObjectNo = _dockSite.ActiveCALEditor.ObjectNo
         End Get
     End Property
 
@@ -125,7 +153,7 @@ Public NotInheritable Class NavAddin
     <ApplicationVisible()>
     Public Property EditDocument() As Boolean
         Get
-            EditDocument = _dockSite.ActiveEditorControl.EditDocument
+            EditDocument = _dockSite.ActiveCALEditor.EditDocument <> 2
         End Get
         Set
             If EditDocumentEventArgs IsNot Nothing Then EditDocumentEventArgs.EditDocument = Value
@@ -138,10 +166,10 @@ Public NotInheritable Class NavAddin
     <ApplicationVisible()>
     Public Property DocumentSaved() As Boolean
         Get
-            DocumentSaved = SaveDocumentEventArgs.DocumentSaved
+            DocumentSaved = SaveDocumentEventArgs.Succeeded
         End Get
         Set
-            SaveDocumentEventArgs.DocumentSaved = Value
+            SaveDocumentEventArgs.Succeeded = Value
         End Set
     End Property
 
@@ -150,14 +178,14 @@ Public NotInheritable Class NavAddin
     ''' </summary>
     Private Sub InfoRequestHandler(ByVal sender As Object, ByVal e As InfoRequestEventArgs)
         Try
-            Select Case e.RequestType
+            Select Case e.InfoRequestType
                 Case InfoRequestType.ObjectNo
                     ProcessInfoRequest(e, New InfoRequest(1, e.ObjectType, e.ObjectName))
                 Case InfoRequestType.ObjectName
                     ProcessInfoRequest(e, New InfoRequest(2, e.ObjectType, e.ObjectNo))
                 Case InfoRequestType.CALCode
                     ProcessInfoRequest(e, New InfoRequest(3, e.ObjectType, e.ObjectNo))
-                Case InfoRequestType.CALCodeByName
+                Case InfoRequestType.ObjectNoOfInputName
                     ProcessInfoRequest(e, New InfoRequest(4, e.ObjectType, e.ObjectName))
             End Select
             ResetClearCacheTimer()
@@ -251,16 +279,16 @@ Public NotInheritable Class NavAddin
 
     <ApplicationVisible()>
     Public Function Code(ByVal documentNo As Integer) As String
-        Code = _dockSite.TabControl.DocumentGroup(documentNo - 1).TabItem.ActiveEditorControl.CodeEditor.Document.Text
+        Code = _dockSite.TabControl.DocumentGroup(documentNo - 1).TabItem.ActiveEditorControl.Code
     End Function
 
     <ApplicationVisible()>
     Public Property ActiveModified() As Boolean
         Get
-            ActiveModified = _dockSite.ActiveEditorControl.DocumentModified
+            ActiveModified = _dockSite.ActiveCALEditor.DocumentModified
         End Get
         Set
-            _dockSite.ActiveEditorControl.DocumentModified = Value
+            _dockSite.ActiveCALEditor.DocumentModified = Value
         End Set
     End Property
 
@@ -294,7 +322,7 @@ Public NotInheritable Class NavAddin
     ''' </summary>
     <ApplicationVisible()>
     Public Sub Undo()
-        _dockSite.ActiveEditorControl.Undo()
+        _dockSite.ActiveCALEditor.Undo()
     End Sub
 
     <ApplicationVisible()>
@@ -354,10 +382,10 @@ Public NotInheritable Class NavAddin
     <ApplicationVisible()>
     Public Property UIDOffset() As Integer
         Get
-            UIDOffset = LineIdentity.UIDOffset
+            UIDOffset = Parsing.Settings.UIDOffset
         End Get
         Set
-            LineIdentity.UIDOffset = Value
+            Parsing.Settings.UIDOffset = Value
         End Set
     End Property
 
@@ -466,6 +494,14 @@ Public NotInheritable Class NavAddin
     End Sub
 
     ''' <summary>
+    ''' The page saves document e.DocumentNo and answers through DocumentSaved
+    ''' </summary>
+    Private Sub SaveDocumentHandler(ByVal sender As Object, ByVal e As SaveDocumentEventArgs)
+        SaveDocumentEventArgs = e
+        RaiseControlAddInEvent(7, CStr(e.DocumentNo))
+    End Sub
+
+    ''' <summary>
     ''' Handles the InfoRequests from the addin threads. The main thread should not wait for these results
     ''' </summary>
     Public Sub ProcessInfoRequestsHandler(ByVal sender As Object, ByVal e As EventArgs)
@@ -511,7 +547,7 @@ Public NotInheritable Class NavAddin
     ''' </summary>
     <ApplicationVisible()>
     Public Sub NextBookmark()
-        _dockSite.ActiveEditorControl.GoToNextBookMark()
+        _dockSite.ActiveCALEditor.GoToNextBookMark()
     End Sub
 
     ''' <summary>
@@ -519,7 +555,7 @@ Public NotInheritable Class NavAddin
     ''' </summary>
     <ApplicationVisible()>
     Public Sub PreviousBookmark()
-        _dockSite.ActiveEditorControl.GoToPreviousBookMark()
+        _dockSite.ActiveCALEditor.GoToPreviousBookMark()
     End Sub
 
     ''' <summary>
@@ -527,7 +563,7 @@ Public NotInheritable Class NavAddin
     ''' </summary>
     <ApplicationVisible()>
     Public Sub Print()
-        _dockSite.ActiveEditorControl.Print()
+        _dockSite.ActiveCALEditor.Print()
     End Sub
 
     ''' <summary>
@@ -578,7 +614,7 @@ Public NotInheritable Class NavAddin
     Public Sub OnAfterGetRecord()
         CALDockSite.CloseProgressbar()
         _dockSite.Cursor = Nothing
-        _dockSite.ActiveEditorControl.Cursor = Nothing
+        _dockSite.ActiveCALEditor.Cursor = Nothing
     End Sub
 
     <ApplicationVisible()>
@@ -593,10 +629,10 @@ Public NotInheritable Class NavAddin
     ''' When a breakpoint is changed
     ''' </summary>
     Private Sub ToggleBreakpoint(ByVal sender As Object, ByVal e As ToggleBreakpointEventArgs)
-        If e.AddBreakpoint Then
-            RaiseControlAddInEvent(8, String.Format("", e.DisplayLine))
+        If e.Add Then
+            RaiseControlAddInEvent(8, String.Format("", e.DisplayLineNo))
         Else
-            RaiseControlAddInEvent(8, String.Format("", e.DisplayLine))
+            RaiseControlAddInEvent(8, String.Format("", e.DisplayLineNo))
         End If
     End Sub
 
@@ -606,12 +642,12 @@ Public NotInheritable Class NavAddin
     ''' <param name="e">The controls return an infoRequestID back to the caller, for the calling thread to be held on a readWritelock</param>
     Public Sub ProcessInfoRequest(ByVal e As InfoRequestEventArgs, ByVal infoRequest As InfoRequest)
         If Not _infoRequests.GetInfo(infoRequest) Then ' first time request
-            If e.AddNewRequest Then
+            If e.MainThread Then
                 ProcessMainThreadRequest(infoRequest)
                 e.Info = MainThreadRequest.Info
             Else
                 _infoRequests.AddRequest(infoRequest)
-                e.Wait = True
+                e.DelayedAnswer = True
             End If
         Else
             e.Info = _infoRequests.ExistingInfo
@@ -654,19 +690,13 @@ Public NotInheritable Class NavAddin
         objectType = currIdentity.Entity.ObjectType
         objectNo = currIdentity.Entity.ObjectNo
 
-        Select Case currIdentity.Entity.Type
-            Case EntityType.CALObject
+        Select Case currIdentity.Entity.EntityType
+            Case EntityType.[Object]
                 type = 0
-            Case EntityType.Table
-                type = 4
-                id = currIdentity.Entity.ID
             Case EntityType.Field
                 type = 5
                 id = currIdentity.Entity.ID
-            Case EntityType.Codeunit
-                type = 6
-                id = currIdentity.Entity.ID
-            Case EntityType.Variable
+            Case EntityType.GlobalVariable
                 type = 7
                 setIDForSymbol = True
             Case EntityType.LocalVariable
@@ -677,14 +707,14 @@ Public NotInheritable Class NavAddin
                 type = 9
                 setIDForSymbol = True
                 setParent = True
-            Case EntityType.Procedure
+            Case EntityType.GlobalProcedure, EntityType.LocalProcedure
                 type = 10
                 setParent = True
                 id = -1
-            Case EntityType.NavType
+            Case EntityType.SystemFunction
                 If currIdentity.Instance IsNot Nothing Then
-                    objectType = currIdentity.Instance.ObjectType
-                    objectNo = currIdentity.Instance.ObjectNo
+                    objectType = currIdentity.Instance.Entity.ReturnValue.ValueType
+                    objectNo = currIdentity.Instance.Entity.ReturnValue.ObjectNo
                 End If
                 Select Case currIdentity.Entity.Name
                     Case "vqlzmk", "mjq", ""
@@ -721,8 +751,8 @@ Public NotInheritable Class NavAddin
                 Exit Sub
             End If
 
-            If procedure.Trigger IsNot Nothing Then
-                Select Case procedure.Trigger.Name
+            If procedure.ParentProperty IsNot Nothing Then
+                Select Case Parsing.CALObject.Properties.PropertyType.GetById(procedure.ParentProperty.PropertyId).Name
                     Case "pQvQLZMK"
                         parentType = 1
                         parentId = 1
@@ -736,7 +766,7 @@ Public NotInheritable Class NavAddin
                         parentType = 1
                         parentId = 4
                 End Select
-            ElseIf Not procedure.EntireProcedure Then
+            ElseIf procedure.Local Then
                 parentType = 5
                 parentId = procedure.ID
             Else
@@ -747,7 +777,7 @@ Public NotInheritable Class NavAddin
 
         If setIDForSymbol Then
             variable = DirectCast(currIdentity.Entity, EntityVariable)
-            id = variable.Declaration.ID
+            id = variable.Variable.Id
         End If
 
         If type = -1 Then Beep()
@@ -756,20 +786,20 @@ Public NotInheritable Class NavAddin
     <ApplicationVisible()>
     Public Property ObjectCache() As Integer
         Get
-            ObjectCache = LineIdentity.ObjectCache
+            ObjectCache = Parsing.Settings.ObjectCache
         End Get
         Set
-            LineIdentity.ObjectCache = Value
+            Parsing.Settings.ObjectCache = Value
         End Set
     End Property
 
     <ApplicationVisible()>
     Public Property ErrorHandling() As Boolean
         Get
-            ErrorHandling = CALErrorException.ErrorHandling
+            ErrorHandling = Parsing.Settings.ErrorHandling
         End Get
         Set
-            CALErrorException.ErrorHandling = Value
+            Parsing.Settings.ErrorHandling = Value
         End Set
     End Property
 
@@ -801,7 +831,7 @@ Public NotInheritable Class NavAddin
     End Sub
 
     Private Sub BubbleKeyStroke(ByVal sender As Object, ByVal e As BubbleKeyStrokeEventArgs)
-        RaiseControlAddInEvent(9, e.KeyStroke)
+        RaiseControlAddInEvent(9, e.ToString())
     End Sub
 
 End Class

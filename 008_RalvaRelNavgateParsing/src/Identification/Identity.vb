@@ -16,13 +16,19 @@ Namespace Identification
         End Sub
 
         ''' <summary>
-        ''' Takes the entity of the instance. A missing instance gives an identity without entity.
+        ''' Takes the instance and its entity. A missing instance gives an identity without entity.
         ''' </summary>
         Public Sub New(inst As Instance)
+            Me.Instance = inst
             If inst IsNot Nothing Then
                 Me.Entity = inst.Entity
             End If
         End Sub
+
+        ''' <summary>
+        ''' The instance the identity was made from, when it was made from one.
+        ''' </summary>
+        Public Property Instance As Instance
 
         Public Property Entity As IEntity
             Get

@@ -7,12 +7,12 @@ Namespace References.Entities
     Public MustInherit Class EntityBase
         Implements IEntity
 
-        Friend Property ObjectType As Integer
+        Friend Property ObjectType As Integer Implements IEntity.ObjectType
         Friend Property ObjectNo As Integer Implements IEntity.ObjectNo
 
         Friend Property EntityType As EntityType Implements IEntity.EntityType
         Public Overridable Property Name As String Implements IEntity.Name
-        Friend Overridable ReadOnly Property Id As Integer
+        Friend Overridable ReadOnly Property Id As Integer Implements IEntity.Id
             Get
                 Return 0
             End Get

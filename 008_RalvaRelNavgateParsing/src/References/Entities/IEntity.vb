@@ -15,7 +15,9 @@ Public Interface IEntity
   Property Parameters() As Parameters
   Property ReturnValue() As Value
   Property EntityType() As EntityType
+  Property ObjectType() As Integer
   Property ObjectNo() As Integer
+  ReadOnly Property Id() As Integer
   Property SystemMembers() As Members
 
   ''' <summary>
