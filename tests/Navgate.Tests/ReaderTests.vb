@@ -106,7 +106,8 @@ Public Class ReaderTests
 
     <Fact>
     Public Sub TwoObjectsReadIntoTwo()
-        Dim parser = ParseHelper.Parse(Table & "OBJECT Codeunit 50001 Customer Tools
+        ' With the line breaks of an export file.
+        Dim parser = ParseHelper.Parse((Table & "OBJECT Codeunit 50001 Customer Tools
 {
 
   {
@@ -117,11 +118,117 @@ Public Class ReaderTests
     END.
   }
 }
-")
+").Replace(vbLf, vbCrLf))
 
         Assert.Equal({"Customer Ext", "Customer Tools"}, parser.Objs.Select(Function(o) o.Name))
         Assert.Equal(ObjectType.GetByKey("Codeunit").Id, parser.Objs(1).ObjectType)
         Assert.Equal(47, DirectCast(parser.Objs(1), IPropertyContainer).Range.StartLocation.Position.Line)
+    End Sub
+
+    <Fact>
+    Public Sub DeclarationsReadTheirTypesAndProcedureHeaders()
+        Dim parser = ParseHelper.Parse("OBJECT Codeunit 50003 Declarations
+{
+  OBJECT-PROPERTIES
+  {
+  }
+
+  {
+  }
+  CODE
+  {
+    i~m
+      Cust@1000 : Record 18;
+      ""Customer Name""@1001 : Text[30];
+      Status@1002 : 'Open,Released';
+      Greeting@1003 : TextConst 'ENU=Hello;DEU=Hallo';
+      Totals@1004 : ARRAY [2,3] OF Decimal;
+
+    dHandlerFunctions(MsgHandler)]
+    Check@1(VAR Rec@1000 : Record 18;Amount@1001 : Decimal) Result@1002 : Boolean;
+    i~m
+      Limit@1003 : Integer;
+    BEGIN
+      EXIT(Amount > Limit);
+    END;
+
+    BEGIN
+    END.
+  }
+}
+")
+
+        Dim obj = Assert.Single(parser.Objs)
+        Dim globals = obj.Variables
+        Assert.Equal({"Cust", "Customer Name", "Status", "Greeting", "Totals"}, globals.Select(Function(v) v.Name))
+        Assert.Equal({1000, 1001, 1002, 1003, 1004}, globals.Select(Function(v) v.Id))
+        Assert.Equal(ValueType.Record, globals(0).Value.ValueType)
+        Assert.Equal(18, globals(0).Value.ObjectNo)
+        Assert.Equal(ValueType.Text, globals(1).Value.ValueType)
+        Assert.Equal(30, globals(1).Value.Length)
+        Assert.Equal(ValueType.Option, globals(2).Value.ValueType)
+        Assert.Equal({"Open", "Released"}, globals(2).Options)
+        Assert.Equal({"Hello", "Hallo"}, globals(3).Captions.Items.Select(Function(c) c.Value))
+        Assert.Equal(ValueType.Decimal, globals(4).Value.ValueType)
+        Assert.Equal({2, 3}, globals(4).Value.Dimensions)
+
+        Dim check = Assert.Single(obj.Procedures)
+        Assert.Equal("Check", check.Name)
+        Dim attribute = Assert.Single(DirectCast(check, IPropertyContainer).Properties)
+        Assert.Equal(PropertyType.HandlerFunctions, attribute.PropertyId)
+        Assert.Equal("MsgHandler", attribute.Text)
+        Assert.Equal({"Rec", "Amount", "Limit"}, check.Variables.Select(Function(v) v.Name))
+        Assert.Equal(18, check.Variables(0).Value.ObjectNo)
+        Assert.Equal(ValueType.Decimal, check.Variables(1).Value.ValueType)
+        Assert.Equal(VariableType.LocalVariable, check.Variables(2).VariableType)
+        Assert.Equal(22, check.CodeRange.StartLocation.Position.Line)
+    End Sub
+
+    <Fact>
+    Public Sub PropertyValuesReadFiltersAndSections()
+        Dim parser = ParseHelper.Parse("OBJECT Table 50004 Ledger
+{
+  OBJECT-PROPERTIES
+  {
+  }
+
+  {
+  }
+  yVZS[L
+  {
+    { 1   ;   ;Customer No.        ;Code20        ;TableRelation=Customer hwzmz(Blocked=CONST(No),
+                                                                              Name=FIELD(Name)) }
+  }
+}
+OBJECT Page 50005 Ledger Card
+{
+  OBJECT-PROPERTIES
+  {
+  }
+
+  {
+    Sections=~\KVPQL
+    {
+      { 1       ;CaptionML=ENU=Post }
+      { 2       ;CaptionML=ENU=Print }
+    }
+    CaptionML=ENU=Ledger;
+  }
+}
+")
+
+        Assert.Equal(2, parser.Objs.Count)
+        Dim field = DirectCast(parser.Objs(0).GetSectionBySectionType(SectionType.Fields), IElementContainer).Elements(0)
+        Dim relation = Assert.Single(Assert.IsType(Of PropertyRelation)(Assert.Single(DirectCast(field, IPropertyContainer).Properties.Where(Function(p) TypeOf p Is PropertyRelation))).Relations)
+        Assert.Equal("Customer", relation.TableName)
+        Assert.Equal({"Blocked", "Name"}, relation.Filters.Select(Function(f) f.FieldName))
+        Assert.Equal({"No", "Name"}, relation.Filters.Select(Function(f) f.Value))
+        Assert.Equal(FilterType.Field, relation.Filters(1).FilterType)
+
+        Dim pageProperties = DirectCast(parser.Objs(1), IPropertyContainer).Properties
+        Assert.Equal(2, pageProperties.Count)
+        Dim actions = Assert.Single(Assert.IsType(Of PropertyContainer)(pageProperties(0)).Sections)
+        Assert.Equal({1, 2}, DirectCast(actions, IElementContainer).Elements.Select(Function(e) e.Id))
     End Sub
 
     <Theory>
