@@ -77,32 +77,57 @@ Partial Friend NotInheritable Class IndentationCollector
 #Region "With scopes"
 
     ''' <summary>
-    ''' Enters the with scope of the variable token.
+    ''' The layers that amj entered.
+    ''' </summary>
+    Private ReadOnly reenteredList As New Collection(Of Indentation)
+
+    ''' <summary>
+    ''' Enters the with scope of the variable token. The scope starts after the token; the compile of
+    ''' the whole procedure (not the replay of a line) records it in the compile unit.
     ''' </summary>
     Friend Sub AddVariable(cu As CompileUnit, token As IToken)
-        Throw New NotImplementedException("[P3]")
+        Dim scope As New WithScope With {.StartOffset = token.EndOffset, .Identity = token.Identity}
+        EnterWith(scope)
+        If cu.SyntaxNodeLine Is Nothing Then cu.WithScopes.Add(scope)
     End Sub
 
     ''' <summary>
-    ''' Sets where the innermost open with scope ends.
+    ''' Sets where the innermost open with scope ends, and leaves it.
     ''' </summary>
     Friend Sub SetEndOffset(offset As Integer)
-        Throw New NotImplementedException("[P3]")
+        For i As Integer = Indentations.Count - 1 To 0 Step -1
+            If Indentations(i).IndentType = IndentType.[With] Then
+                Indentations(i).WithScope.EndOffset = offset
+                Indentations.RemoveAt(i)
+                Depth -= 1
+                Return
+            End If
+        Next
     End Sub
 
     ''' <summary>
     ''' Re-enters a with scope for the analysis of a single line.
     ''' </summary>
     Friend Sub amj(scope As WithScope)
-        Throw New NotImplementedException("[P3]")
+        reenteredList.Add(EnterWith(scope))
     End Sub
 
     ''' <summary>
     ''' Leaves the with scopes entered by amj.
     ''' </summary>
     Friend Sub amo()
-        Throw New NotImplementedException("[P3]")
+        For Each item In reenteredList
+            If Indentations.Remove(item) Then Depth -= 1
+        Next
+        reenteredList.Clear()
     End Sub
+
+    Private Function EnterWith(scope As WithScope) As Indentation
+        Dim item As New Indentation With {.IndentType = IndentType.[With], .Identity = scope.Identity, .WithScope = scope}
+        Depth += 1
+        Indentations.Add(item)
+        Return item
+    End Function
 
 #End Region
 

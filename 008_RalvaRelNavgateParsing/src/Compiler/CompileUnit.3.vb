@@ -3,10 +3,15 @@ Namespace Compiler
 
 #Region "   Build Procedure"
     ''' <summary>
-    ''' Prepares the procedure scope before the procedure is tokenized.
+    ''' Prepares the procedure scope before the procedure is tokenized: in an object with a table,
+    ''' the record of that table is a local under the key MZ\ unless the procedure declares one.
     ''' </summary>
     Private Sub afh()
-      Throw New NotImplementedException("[P3]")
+      Dim tableNo As Integer = ActiveParseObject.Bg
+      Dim key As String = StaticInitializer.awo("MZ\")
+      If tableNo = 0 OrElse Locals.KeyedInstances.ContainsKey(key) Then Return
+      Dim record As New BasicEntity With {.Name = key, .TableNo = tableNo, .EntityType = References.Entities.EntityType.LocalVariable, .ReturnValue = New CALObject.Value(CALObject.ObjectType.Table, tableNo)}
+      Locals.KeyedInstances.Add(key, New Identification.Instance With {.Name = key, .Entity = record})
     End Sub
 #End Region
 

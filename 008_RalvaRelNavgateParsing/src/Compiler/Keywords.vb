@@ -37,6 +37,10 @@ Namespace Compiler
             KeywordTokens.Add(("With"), TokenId.With)
             KeywordTokens.Add(("While"), TokenId.While)
             KeywordTokens.Add(("Xor"), TokenId.Xor)
+            KeywordTokens.Add(("Div"), TokenId.Div)
+            KeywordTokens.Add(("In"), TokenId.In)
+            KeywordTokens.Add(("True"), TokenId.True)
+            KeywordTokens.Add(("Exit"), TokenId.Exit)
             _initialized = True
         End Sub
 

@@ -34,7 +34,26 @@ Namespace Identification
             Return entities
         End Function
 
-        Private Shared Function ToEntity(obj As Obj, var As Variable) As EntityVariable
+        ''' <summary>
+        ''' A procedure of the object as an entity: its name, its return value and its parameters.
+        ''' </summary>
+        Friend Shared Function ToEntity(obj As Obj, procedure As Procedure) As IEntity
+            Dim entity As New BasicEntity
+            With entity
+                .Name = procedure.Name
+                .EntityType = If(procedure.Local, EntityType.LocalProcedure, EntityType.GlobalProcedure)
+                .ReturnValue = If(procedure.ExitValue Is Nothing, New Value(ValueType.None), procedure.ExitValue.Value)
+                .Parameters = New References.Parameters
+                .ObjectType = obj.ObjectType
+                .ObjectNo = obj.ObjectNo
+            End With
+            For Each var As Variable In procedure.Variables
+                If var.VariableType = VariableType.Parameter Then entity.Parameters.AddParameter(var.Name, var.Value, References.RepeatableType.One, False)
+            Next
+            Return entity
+        End Function
+
+        Friend Shared Function ToEntity(obj As Obj, var As Variable) As EntityVariable
             Dim entity As New EntityVariable
             With entity
                 .Variable = var

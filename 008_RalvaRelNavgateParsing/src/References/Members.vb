@@ -1,6 +1,6 @@
 Namespace References
 Public NotInheritable Class Members
-    Public Property Items As New Dictionary(Of String, Entities.IEntity)
+    Public Property Items As New Dictionary(Of String, Entities.IEntity)(StringComparer.OrdinalIgnoreCase)
     Friend Sub AddEntity(name As String, ByVal entity As Entities.IEntity)
         ' The first entity added under a name wins; later duplicates are ignored instead of
         ' throwing.

@@ -1,5 +1,9 @@
 Imports RalvaRel.Navgate.Parsing
 Namespace Global.___codefort
+''' <summary>
+''' The tables read so far (name and fields), kept when ReferenceBox clears its cache: Nodes by
+''' table no., Indexes the table no. by name.
+''' </summary>
 Partial Friend NotInheritable Class NodeCache
 
     ''' <summary>
@@ -7,7 +11,9 @@ Partial Friend NotInheritable Class NodeCache
     ''' </summary>
     Friend Shared Function aqt(name As String) As Int32
         Dim objectNo As Int32
-        If name IsNot Nothing Then Indexes.TryGetValue(name, objectNo)
+        SyncLock Nodes
+            If name IsNot Nothing Then Indexes.TryGetValue(name, objectNo)
+        End SyncLock
         Return objectNo
     End Function
 
@@ -15,8 +21,29 @@ Partial Friend NotInheritable Class NodeCache
     ''' True when the table is cached.
     ''' </summary>
     Friend Shared Function aqq(tableNo As Int32) As Boolean
-        Return Nodes.ContainsKey(tableNo)
+        SyncLock Nodes
+            Return Nodes.ContainsKey(tableNo)
+        End SyncLock
     End Function
+
+    ''' <summary>
+    ''' The cached table, which must be there.
+    ''' </summary>
+    Friend Shared Function Node(tableNo As Int32) As PageNode
+        SyncLock Nodes
+            Return Nodes(tableNo)
+        End SyncLock
+    End Function
+
+    ''' <summary>
+    ''' Caches the table (its Context is its no.), replacing what was cached under its no. and name.
+    ''' </summary>
+    Friend Shared Sub Add(table As PageNode)
+        SyncLock Nodes
+            Nodes(table.Context) = table
+            If table.Name IsNot Nothing Then Indexes(table.Name) = table.Context
+        End SyncLock
+    End Sub
 
 End Class
 End Namespace

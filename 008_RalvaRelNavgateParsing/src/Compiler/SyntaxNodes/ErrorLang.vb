@@ -16,19 +16,65 @@ Namespace Compiler.SyntaxNodes
 
         Friend Shared ReadOnly Property ExpectedToIteratorFoundOther() As String
             Get
-                Return "Expected TO or DOWNTO, found another token."
+                Return "Expected DO after the record, found another token."
             End Get
         End Property
 
         Friend Shared ReadOnly Property ExpectedTo() As String
             Get
-                Return "Expected TO."
+                Return "Expected a record after WITH."
             End Get
         End Property
 
         Friend Shared ReadOnly Property ExpectedDo() As String
             Get
                 Return "Expected DO."
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property ExpectedThen() As String
+            Get
+                Return "Expected THEN."
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property ExpectedUntil() As String
+            Get
+                Return "Expected UNTIL."
+            End Get
+        End Property
+
+        Friend Shared ReadOnly Property ExpectedSemiColon() As String
+            Get
+                Return "Expected a semicolon."
+            End Get
+        End Property
+
+        ''' <summary>   {0}: the token.   </summary>
+        Friend Shared ReadOnly Property UnexpectedToken() As String
+            Get
+                Return "Unexpected '{0}'."
+            End Get
+        End Property
+
+        ''' <summary>   {0}: the name.   </summary>
+        Friend Shared ReadOnly Property UnknownIdentifier() As String
+            Get
+                Return "Unknown identifier '{0}'."
+            End Get
+        End Property
+
+        ''' <summary>   {0}: the member, {1}: the name it was looked up in.   </summary>
+        Friend Shared ReadOnly Property UnknownMember() As String
+            Get
+                Return "'{1}' has no member '{0}'."
+            End Get
+        End Property
+
+        ''' <summary>   {0}: the type found, {1}: the type expected.   </summary>
+        Friend Shared ReadOnly Property IncompatibleType() As String
+            Get
+                Return "Type {0} cannot be used as {1}."
             End Get
         End Property
 

@@ -2,7 +2,8 @@ Namespace Compiler.SyntaxNodes
 
     ''' <summary>
     ''' Base of every syntax node. A node collects the tokens fed to it by the compile unit and
-    ''' creates child nodes; the compile unit always feeds the node held in CurrentNode.
+    ''' creates child nodes; the compile unit always feeds the node held in CurrentNode. A child
+    ''' stands in its parent's tokens by its NodeToken.
     ''' </summary>
     Public MustInherit Class SyntaxNodeBase
         Implements ISyntaxNode
@@ -111,7 +112,12 @@ Namespace Compiler.SyntaxNodes
             AddTokenToCollection(token)
         End Sub
 
+        ''' <summary>
+        ''' Default: a semicolon ends the node and goes on to the parent's Finish, up to the first
+        ''' node that keeps it (a statement list).
+        ''' </summary>
         Friend Overridable Sub Finish(token As Compiler.Tokens.IToken) Implements ISyntaxNode.Finish
+            If token.Id = Compiler.Tokens.TokenId.SemiColon Then CloseAndFinish(token)
         End Sub
 
         Friend Overridable Sub Close(token As Compiler.Tokens.IToken) Implements ISyntaxNode.Close
@@ -197,8 +203,8 @@ Namespace Compiler.SyntaxNodes
 #Region " Protected helpers "
 
         ''' <summary>
-        ''' Creates a child node of the given type, makes it the current node and prepares it with
-        ''' the token that opened it.
+        ''' Creates a child node of the given type, adds its NodeToken to this node, makes it the
+        ''' current node and prepares it with the token that opened it.
         ''' </summary>
         Protected Function CreateNewNode(type2 As NodeType, token As Compiler.Tokens.IToken) As SyntaxNodeBase
             Dim node As SyntaxNodeBase
@@ -211,29 +217,41 @@ Namespace Compiler.SyntaxNodes
                     node = New SyntaxNodeCase(CompileUnit, Me)
                 Case NodeType.CaseItem
                     node = New SyntaxNodeCaseItem(CompileUnit, Me)
-                Case NodeType.Expression
+                Case NodeType.Expression, NodeType.Factor
                     node = New SyntaxNodeExpression(CompileUnit, Me)
                 Case NodeType.For
                     node = New SyntaxNodeFor(CompileUnit, Me)
                 Case NodeType.ForEach
                     node = New SyntaxNodeForEach(CompileUnit, Me)
-                Case NodeType.Glued
+                Case NodeType.Glued, NodeType.Switch
                     node = New SyntaxNodeGlued(CompileUnit, Me)
+                Case NodeType.If
+                    node = New SyntaxNodeIf(CompileUnit, Me)
+                Case NodeType.List
+                    node = New SyntaxNodeList(CompileUnit, Me)
+                Case NodeType.Parenthesis, NodeType.Dimension, NodeType.In
+                    node = New SyntaxNodeParenthesis(CompileUnit, Me)
+                Case NodeType.Procedure
+                    node = New SyntaxNodeProcedure(CompileUnit, Me)
+                Case NodeType.Repeat
+                    node = New SyntaxNodeRepeat(CompileUnit, Me)
+                Case NodeType.Statement, NodeType.Assignment
+                    node = New SyntaxNodeStatement(CompileUnit, Me)
                 Case NodeType.Statements
                     node = New SyntaxNodeStatements(CompileUnit, Me)
-                Case NodeType.Variable
+                Case NodeType.Variable, NodeType.Exit
                     node = New SyntaxNodeVariable(CompileUnit, Me)
                 Case NodeType.While
                     node = New SyntaxNodeWhile(CompileUnit, Me)
                 Case NodeType.With
                     node = New SyntaxNodeWith(CompileUnit, Me)
                 Case Else
-                    ' Statement, List, Assignment, Factor, Parenthesis, If, Repeat, Exit, In,
-                    ' Dimension, Procedure and Switch nodes have no class yet.
-                    Throw New NotImplementedException("[P3]")
+                    Throw New ArgumentOutOfRangeException(NameOf(type2))
             End Select
+            node.Type = type2
             node.StartOffset = token.StartOffset
             ChildNodes.Add(node)
+            AddToken(node.NodeToken)
             CompileUnit.CurrentNode = node
             node.Prepare(token)
             Return node
@@ -245,11 +263,13 @@ Namespace Compiler.SyntaxNodes
 
         ''' <summary>
         ''' True when the node must not count the token: an empty token (whitespace, comment, new
-        ''' line) is passed over, and a token the parent's ReturnToken asks for is handed back (this
-        ''' node is closed and the parent is prepared with the token).
+        ''' line) is passed over, and a token that the parent takes back, while this node does not
+        ''' take it from its own child, is handed back (this node is closed and the parent is
+        ''' prepared with it).
         ''' </summary>
         Protected Function ExitPrepare(token As Compiler.Tokens.IToken) As Boolean
             If token.Type = Compiler.Tokens.TokenType.Empty Then Return True
+            If ReturnToken(token) Then Return False
             If ParentNode IsNot Nothing AndAlso ParentNode.ReturnToken(token) Then
                 CloseAndPrepare(token)
                 Return True
@@ -261,7 +281,7 @@ Namespace Compiler.SyntaxNodes
         ''' Closes this node before the token (the token is not part of it) and prepares the parent
         ''' with it.
         ''' </summary>
-        Protected Sub CloseAndPrepare(token As Compiler.Tokens.IToken)
+        Protected Friend Sub CloseAndPrepare(token As Compiler.Tokens.IToken)
             EndOffset = token.StartOffset
             Close(token)
             If ParentNode Is Nothing Then Return
@@ -293,6 +313,17 @@ Namespace Compiler.SyntaxNodes
         Protected Sub AddTokenToCollection(token As Compiler.Tokens.IToken)
             Tokens.Add(token)
         End Sub
+
+        ''' <summary>
+        ''' True for the words that end a statement: a semicolon, END, UNTIL or ELSE.
+        ''' </summary>
+        Protected Shared Function EndsStatement(token As Compiler.Tokens.IToken) As Boolean
+            Select Case token.Id
+                Case Compiler.Tokens.TokenId.SemiColon, Compiler.Tokens.TokenId.End, Compiler.Tokens.TokenId.Until, Compiler.Tokens.TokenId.Else
+                    Return True
+            End Select
+            Return False
+        End Function
 
 #End Region
 

@@ -29,12 +29,15 @@ Namespace Compiler.SyntaxNodes
         End Sub
 
         'Overrides --------------------------------------------------
+        ''' <summary>
+        ''' The first token that is not empty opens the expression.
+        ''' </summary>
         Friend Overrides Sub Prepare(ByVal token As Tokens.IToken)
-            Throw New NotImplementedException("[P3]")
+            If token.Type <> TokenType.Empty AndAlso ChildNodes.Count = 0 Then CreateNewNode(NodeType.Expression, token)
         End Sub
 
         Friend Overrides Sub Close(ByVal token As Tokens.IToken)
-            Throw New NotImplementedException("[P3]")
+            If ChildNodes.Count > 0 Then DirectCast(ChildNodes(0), SyntaxNodeExpression).TestValue(New CALObject.Value(mValueType))
         End Sub
 
     End Class

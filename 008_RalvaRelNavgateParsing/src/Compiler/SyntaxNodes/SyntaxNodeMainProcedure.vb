@@ -28,8 +28,11 @@ Namespace Compiler.SyntaxNodes
         End Sub
 
         'Overrides --------------------------------------------------
+        ''' <summary>
+        ''' The first token opens the body.
+        ''' </summary>
         Friend Overrides Sub Prepare(ByVal token As Tokens.IToken)
-            Throw New NotImplementedException("[P3]")
+            If ChildNodes.Count = 0 Then CreateNewNode(NodeType.Procedure, token)
         End Sub
 
     End Class
