@@ -3,7 +3,7 @@ Namespace Parsing
     Partial Public NotInheritable Class ParseObject
 
         Private pBg As Integer
-        Private pSourceCode As New SourceCode
+        Private ReadOnly pSourceCode As New SourceCode(Me)
 
         ''' <summary>
         ''' The table no. of the object under check.

@@ -147,9 +147,15 @@ Public NotInheritable Class Variable
         If definition IsNot Nothing Then Properties.Add(PropertyType.CreateNew(Me, definition.Id, "Yes"))
     End Sub
 
-    ''' <summary>   Checks the types the declaration refers to.   </summary>
+    ''' <summary>
+    ''' Checks the types the declaration refers to: an object type with a number must name an
+    ''' object that exists.
+    ''' </summary>
     Friend Sub Parse(parser As Parser)
-        Throw New NotImplementedException("[P3]")
+        If Value Is Nothing OrElse Value.ObjectNo = 0 OrElse Value.ValueType <= ValueType.None OrElse Value.ValueType >= ValueType.Action Then Return
+        If References.ReferenceManager.GetObjectSnapshot(CInt(Value.ValueType), Value.ObjectNo) Is Nothing Then
+            parser.CodeMessages.Add(Range, String.Format(Compiler.SyntaxNodes.ErrorLang.UnknownObject, Value.ValueType, Value.ObjectNo), parser.ActiveParseObject.Obj)
+        End If
     End Sub
 
     ''' <summary>   Writes the declaration, indented by startPos.   </summary>

@@ -64,10 +64,10 @@ Namespace Compiler.SyntaxNodes
             End Get
         End Property
 
-        ''' <summary>   {0}: the member, {1}: the name it was looked up in.   </summary>
-        Friend Shared ReadOnly Property UnknownMember() As String
+        ''' <summary>   {0}: the object type, {1}: the number.   </summary>
+        Friend Shared ReadOnly Property UnknownObject() As String
             Get
-                Return "'{1}' has no member '{0}'."
+                Return "{0} {1} does not exist."
             End Get
         End Property
 

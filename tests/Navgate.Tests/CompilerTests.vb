@@ -1,0 +1,147 @@
+Imports RalvaRel.Navgate.Parsing.Events
+Imports RalvaRel.Navgate.Parsing.References
+Imports RalvaRel.Navgate.Parsing.References.Entities
+
+''' <summary>
+''' Checking the code of the objects (object tree, syntax nodes, identifier binding, references)
+''' through Parser.Parse. Procedures have a VAR block: after it Procedure reads the code whatever the
+''' BEGIN line holds.
+''' </summary>
+Public Class CompilerTests
+
+    Private Const Codeunit As String =
+"OBJECT Codeunit 50010 Counter
+{
+  PROPERTIES
+  {
+  }
+  CODE
+  {
+    i~m
+      Total@1000 : Integer;
+      Cust@1001 : Record 50000;
+
+    Add@1(Amount@1000 : Integer);
+    i~m
+      Step@1001 : Integer;
+    BEGIN
+      Total := Total + Amount;
+      FOR Step := 1 TO Amount DO
+        IF Step MOD 2 = 0 THEN
+          Total := Total - 1
+        ELSE BEGIN
+          Total := (Total + Step) * 2;
+        END;
+      WITH Cust DO
+        Name := ""No."";
+      REPEAT
+        CASE Total OF
+          1, 3..5: Total := 0;
+          ELSE
+            Cust.Name := Cust.""No."";
+        END;
+      UNTIL NOT (Total > 10);
+      Cust.Check(Total);
+    END;
+
+    BEGIN
+    END.
+  }
+}
+"
+
+    Private Shared Function Parse(text As String) As RalvaRel.Navgate.Parsing.Parsing.Parser
+        ReferenceBox.ClearCache()
+        ReferenceManager.WaitForAnswer = False
+        Return ParseHelper.Parse(text)
+    End Function
+
+    ''' <summary>
+    ''' The message starts at the line and character of the offset in the text.
+    ''' </summary>
+    Private Shared Sub AssertAt(text As String, offset As Integer, message As RalvaRel.Navgate.Parsing.Parsing.CodeMessage)
+        Assert.Equal(text.Substring(0, offset).Count(Function(c) c = vbLf), message.StartPosition.Line)
+        Assert.Equal(offset - text.LastIndexOf(vbLf, offset) - 1, message.StartPosition.Character)
+    End Sub
+
+    Private Shared Function OffsetOf(text As String, part As String) As Integer
+        Return text.IndexOf(part, StringComparison.Ordinal)
+    End Function
+
+    <Fact>
+    Public Sub WellFormedObjectsGiveNoMessage()
+        Dim parser = Parse(ReaderTests.Table & Codeunit)
+
+        Assert.Empty(parser.CodeMessages.Messages)
+        Assert.Equal(2, parser.ObjectTree.Children.Count)
+    End Sub
+
+    <Fact>
+    Public Sub UndeclaredIdentifierGivesMessageAtIt()
+        Dim text = ReaderTests.Table & Codeunit.Replace("Total := Total + Amount;", "Total := Totl + Amount;")
+        Dim parser = Parse(text)
+
+        Dim message = Assert.Single(parser.CodeMessages.Messages)
+        AssertAt(text, OffsetOf(text, "Totl"), message)
+        Assert.Equal("Unknown identifier 'Totl'.", message.Description)
+    End Sub
+
+    <Fact>
+    Public Sub UseOfVariableResolvesToItsEntityAndObject()
+        Dim text = ReaderTests.Table & Codeunit
+        Dim parser = Parse(text)
+        Dim offset = OffsetOf(text, "Total := Total + Amount") + 9
+
+        Dim entity = Assert.IsType(Of EntityVariable)(parser.GetIdentifierEntity(offset))
+        Assert.Same(parser.Objs(1).Variables(0), entity.Variable)
+        Assert.Same(parser.Objs(1), parser.ObjAtOffset(offset))
+        Assert.Same(parser.Objs(1).Procedures(0), Assert.Single(parser.ActivePropertyContainers(offset, offset)))
+        Dim field = parser.GetIdentifierEntity(OffsetOf(text, "Name := ""No."""))
+        Assert.Equal(EntityType.Field, field.EntityType)
+        Assert.Equal("Name", field.Name)
+    End Sub
+
+    <Theory>
+    <InlineData("FOR Step := 1 TO Amount DO", "FOR Step := 1 Amount DO", "Amount", Nothing)>
+    <InlineData("FOR Step := 1 TO Amount DO", "FOR Step := 1 TO Amount", "IF", Nothing)>
+    <InlineData("WITH Cust DO", "WITH Cust", ";", "Expected DO.")>
+    <InlineData("= 0 THEN", "= 0", "Total", "Expected THEN.")>
+    Public Sub StatementErrorGivesItsMessage(statement As String, faulty As String, at As String, description As String)
+        Dim text = ReaderTests.Table & Codeunit.Replace(statement, faulty)
+        Dim parser = Parse(text)
+
+        Dim message = parser.CodeMessages.Messages.First(Function(m) m.Description = description)
+        AssertAt(text, text.IndexOf(at, OffsetOf(text, faulty) + 1, StringComparison.Ordinal), message)
+    End Sub
+
+    <Fact>
+    Public Sub TableNotInTextIsAskedForAndItsFieldsBind()
+        Dim text = Codeunit.Replace("Record 50000", "Record 50100")
+        Dim requests As New List(Of InfoRequestEventArgs)
+        Dim answer As String = Nothing
+        Dim handler As ParseEvents.InfoRequestEventHandler =
+            Sub(sender, e)
+                requests.Add(e)
+                If e.InfoRequestType <> InfoRequestType.CALCode Then Return
+                If answer Is Nothing Then e.DelayedAnswer = True Else e.Info = answer
+            End Sub
+        AddHandler ParseEvents.InfoRequest, handler
+        Try
+            Dim waiting = Parse(text)
+            Assert.True(ReferenceManager.WaitForAnswer)
+            Assert.Null(waiting.ObjectTree)
+            Dim request = requests.Single(Function(r) r.InfoRequestType = InfoRequestType.CALCode)
+            Assert.Equal(50100, request.ObjectNo)
+
+            answer = ReaderTests.Table.Replace("50000", "50100")
+            Dim parser = Parse(text)
+            Assert.Empty(parser.CodeMessages.Messages)
+            Dim field = parser.GetIdentifierEntity(OffsetOf(text, "Name := ""No."""))
+            Assert.Equal(EntityType.Field, field.EntityType)
+            Assert.Equal(50100, field.ObjectNo)
+        Finally
+            RemoveHandler ParseEvents.InfoRequest, handler
+        End Try
+    End Sub
+
+End Class
