@@ -12,7 +12,7 @@ Public Class CompilerTests
     Private Const Codeunit As String =
 "OBJECT Codeunit 50010 Counter
 {
-  PROPERTIES
+
   {
   }
   CODE
