@@ -179,11 +179,11 @@ Namespace Compiler.SyntaxNodes
         End Function
 
         ''' <summary>
-        ''' The nearest node of the given type, this node or one of its parents, that starts at or
-        ''' before the offset.
+        ''' The nearest node of the given type that starts at or before the offset: the deepest node
+        ''' below this one that holds the offset, or one of its parents.
         ''' </summary>
         Friend Function GetNodeBeforeOffset(nodeType2 As NodeType, offset As Integer) As ISyntaxNode Implements ISyntaxNode.GetNodeBeforeOffset
-            Dim node As ISyntaxNode = Me
+            Dim node As ISyntaxNode = NodeAtOffset(offset)
             While node IsNot Nothing
                 If node.Type = nodeType2 AndAlso node.StartOffset <= offset Then
                     Return node
@@ -229,7 +229,7 @@ Namespace Compiler.SyntaxNodes
                     node = New SyntaxNodeIf(CompileUnit, Me)
                 Case NodeType.List
                     node = New SyntaxNodeList(CompileUnit, Me)
-                Case NodeType.Parenthesis, NodeType.Dimension, NodeType.In
+                Case NodeType.Parenthesis, NodeType.FunctionCall, NodeType.Dimension, NodeType.In
                     node = New SyntaxNodeParenthesis(CompileUnit, Me)
                 Case NodeType.Procedure
                     node = New SyntaxNodeProcedure(CompileUnit, Me)
@@ -257,8 +257,20 @@ Namespace Compiler.SyntaxNodes
             Return node
         End Function
 
+        ''' <summary>
+        ''' Opens parentheses. After a name in a variable they hold the arguments of a call: a
+        ''' FunctionCall, whose first token becomes the name (moved from this node).
+        ''' </summary>
         Protected Function CreateParenthesisNode(token As Compiler.Tokens.IToken) As SyntaxNodeBase
-            Return CreateNewNode(NodeType.Parenthesis, token)
+            Dim name As Compiler.Tokens.IToken = Nothing
+            If Type = NodeType.Variable Then name = Tokens.LastOrDefault(Function(item) item.Type <> Compiler.Tokens.TokenType.Empty)
+            If name Is Nothing OrElse Not TypeOf name Is Compiler.Tokens.TokenNode OrElse Not TypeOf DirectCast(name, Compiler.Tokens.TokenNode).Node Is SyntaxNodeGlued Then
+                Return CreateNewNode(NodeType.Parenthesis, token)
+            End If
+            Tokens.Remove(name)
+            Dim node = CreateNewNode(NodeType.FunctionCall, token)
+            node.Tokens.Insert(0, name)
+            Return node
         End Function
 
         ''' <summary>

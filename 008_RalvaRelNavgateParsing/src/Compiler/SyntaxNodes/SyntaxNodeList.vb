@@ -1,9 +1,8 @@
 Namespace Compiler.SyntaxNodes
 
     ''' <summary>
-    ''' Expressions parted by commas, or ranges joined by two periods, as in the arguments of a call,
-    ''' the values of a case entry or a set. It ends at the first token that starts no expression
-    ''' where a separator is due.
+    ''' Expressions parted by commas, or ranges joined by two periods, as in the values of a case
+    ''' entry. It ends at the first token that starts no expression where a separator is due.
     ''' </summary>
     Public NotInheritable Class SyntaxNodeList
         Inherits SyntaxNodeBase

@@ -3,8 +3,10 @@ Imports RalvaRel.Navgate.Parsing.CALObject
 Namespace Compiler.SyntaxNodes
 
     ''' <summary>
-    ''' A list in parentheses (a Parenthesis: arguments or a sub-expression) or in square brackets
-    ''' (a Dimension: indexes; an In: the set after IN). It ends with its closing bracket.
+    ''' Expressions parted by commas (or joined by two periods) in parentheses: a Parenthesis (a
+    ''' sub-expression) or a FunctionCall (the arguments, after the name of the function, which is
+    ''' its first token); or in square brackets: a Dimension (indexes) or an In (the set after IN).
+    ''' It ends with its closing bracket.
     ''' </summary>
     Public NotInheritable Class SyntaxNodeParenthesis
         Inherits SyntaxNodeBase
@@ -14,7 +16,7 @@ Namespace Compiler.SyntaxNodes
 
         'Privates ---------------------------------------------------
         Private mOpened As Boolean
-        Private mList As SyntaxNodeList
+        Private mExpectItem As Boolean = True
 
         'Construtors ------------------------------------------------
         Public Sub New(compileUnit2 As CompileUnit, parentNode2 As ISyntaxNode)
@@ -24,7 +26,7 @@ Namespace Compiler.SyntaxNodes
 
         Private ReadOnly Property Closer As TokenId
             Get
-                Return If(Type = NodeType.Parenthesis, TokenId.CloseParenthesis, TokenId.CloseSquareBrace)
+                Return If(Type = NodeType.Parenthesis OrElse Type = NodeType.FunctionCall, TokenId.CloseParenthesis, TokenId.CloseSquareBrace)
             End Get
         End Property
 
@@ -34,9 +36,11 @@ Namespace Compiler.SyntaxNodes
             If Not mOpened Then
                 mOpened = True
             ElseIf token.Id = Closer Then
-                Return
-            ElseIf mList Is Nothing Then
-                mList = DirectCast(CreateNewNode(NodeType.List, token), SyntaxNodeList)
+            ElseIf token.Id = TokenId.Comma OrElse token.Id = TokenId.DoubleDot Then
+                mExpectItem = True
+            ElseIf mExpectItem Then
+                mExpectItem = False
+                CreateNewNode(NodeType.Expression, token)
             Else
                 ' The closing bracket is missing.
                 CompileUnit.AddMessage(token, String.Format(ErrorLang.UnexpectedToken, token.Text))
@@ -52,8 +56,8 @@ Namespace Compiler.SyntaxNodes
         ''' A sub-expression in parentheses has the value of the expression in it.
         ''' </summary>
         Friend Overrides Sub Close(ByVal token As Tokens.IToken)
-            If mList IsNot Nothing AndAlso mList.ChildNodes.Count = 1 AndAlso Type = NodeType.Parenthesis Then
-                NodeToken.Identity.ReturnValue = mList.ChildNodes(0).NodeToken.Identity.ReturnValue
+            If Type = NodeType.Parenthesis AndAlso ChildNodes.Count = 1 Then
+                NodeToken.Identity.ReturnValue = ChildNodes(0).NodeToken.Identity.ReturnValue
             End If
         End Sub
 
