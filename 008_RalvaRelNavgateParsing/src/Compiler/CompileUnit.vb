@@ -144,6 +144,9 @@ Namespace Compiler
       Locals = New Identification.Instances
       Locals.AddProcedureInstances(ActiveParseObject.Obj, Procedure)
       afh()
+      ' Code is read only after a line that Procedure recognises (see ParseCode); without it there
+      ' is no code range and nothing to compile.
+      If Procedure.CodeRange.StartLocation Is Nothing Then Return
       Dim usesFormScope As Boolean = Procedure.ParentProperty IsNot Nothing AndAlso Procedure.ParentProperty.PropertyId = Properties.PropertyType.bdd
       If usesFormScope Then
         If Locals.KeyedInstances.ContainsKey(StaticInitializer.awo("MZ\")) Then
@@ -264,6 +267,7 @@ Namespace Compiler
 #Region "   Intellisense And Other Code Assistance"
     Public Sub AnalyzeLine(line As String, offset As Integer)
       Dim token As Tokens.IToken = Nothing
+      If SyntaxNodeMain Is Nothing Then Return
       ' The line is tokenized on its own, so its offsets start at zero and are shifted below.
       Dim lineCursor As New SourceCursor(line & StaticInitializer.awo("25"))
       Dim lineSyntaxNode = NodeBeforeOffset(SyntaxNodeMain, SyntaxNodes.NodeType.Procedure, offset)
