@@ -123,7 +123,8 @@ Partial Friend NotInheritable Class ObjectEntry
 
     ''' <summary>
     ''' Stores a snapshot of a parsed object: entity, public members (fields and global procedures),
-    ''' keys, caption and table no. A table also goes into NodeCache.
+    ''' keys, caption and table no. (a table's own, otherwise its source table). A table also goes
+    ''' into NodeCache.
     ''' </summary>
     Public Sub apm(obj As Obj)
         Dim node As New PageNode With {.Name = obj.Name, .Context = obj.ObjectNo}
@@ -153,7 +154,8 @@ Partial Friend NotInheritable Class ObjectEntry
             If TypeOf objectProperty Is PropertyCaption Then Me._caption = DirectCast(objectProperty, PropertyCaption)
         Next
         Me._entity = NewEntity(obj.ObjectType, obj.ObjectNo, obj.Name, Me._publicMembers)
-        Me._number = If(obj.ObjectType = ObjectType.Table, obj.ObjectNo, obj.TableNo)
+        Dim source As TableReferenceProperty = obj.Properties.OfType(Of TableReferenceProperty)().FirstOrDefault()
+        Me._number = If(obj.ObjectType = ObjectType.Table, obj.ObjectNo, If(source Is Nothing, obj.TableNo, source.TableNo))
         Me._flag1 = True
         Me._flag2 = False
         If obj.ObjectType = ObjectType.Table Then NodeCache.Add(node)

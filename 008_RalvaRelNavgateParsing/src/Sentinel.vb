@@ -23,7 +23,7 @@ Friend NotInheritable Class Sentinel
         parser.Ready = Not Settings.Parsing
         Dim active As ParseObject = parser.ActiveParseObject
         Dim globals As Instances = active.Globals
-        active.Bg = If(obj.ObjectType = ObjectType.Table, obj.ObjectNo, obj.TableNo)
+        active.Bg = ReferenceManager.ResolveFieldNo(obj.ObjectType, obj.ObjectNo)
         For Each var As Variable In obj.Variables
             Add(globals, var.Name, ObjectEntities.ToEntity(obj, var))
         Next

@@ -14,6 +14,7 @@ Namespace Compiler.SyntaxNodes
 
         'Privates ---------------------------------------------------
         Private mState As StatementState
+        Private mPassOver As Boolean
 
         Private Enum StatementState
             Fresh
@@ -49,9 +50,10 @@ Namespace Compiler.SyntaxNodes
                     CreateNewNode(NodeType.Expression, token)
                     Return
             End Select
-            ' Anything else after a whole statement means a missing semicolon.
-            CompileUnit.AddMessage(token, ErrorLang.ExpectedSemiColon)
-            If Type = NodeType.Assignment Then CloseAndPrepare(token)
+            ' Anything else after a whole statement means a missing semicolon; the rest of the
+            ' statement is passed over.
+            If Not mPassOver Then CompileUnit.AddMessage(token, ErrorLang.ExpectedSemiColon)
+            mPassOver = True
         End Sub
 
         ''' <summary>
@@ -90,6 +92,7 @@ Namespace Compiler.SyntaxNodes
                     CreateNewNode(NodeType.Variable, token)
                 Case Else
                     CompileUnit.AddMessage(token, String.Format(ErrorLang.UnexpectedToken, token.Text))
+                    mPassOver = True
             End Select
         End Sub
 
