@@ -171,6 +171,8 @@ Namespace CALObject.Elements
 		End Function
 		Private Shared Function DataTypeString(type As IProperty, length As IProperty) As String
 			Dim withLength As Boolean
+			' A field added without a data type has none to write.
+			If IsNothing(type) Then Return Nothing
 
 			' The length is appended only when a length property exists, its text differs from a
 			' fixed value, and the upper-cased type matches one of two fixed names.
