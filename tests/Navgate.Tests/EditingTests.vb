@@ -36,6 +36,7 @@ Public Class EditingTests
       Limit@1001 : Integer;
     BEGIN
       Limit := Value;
+      Procedure(Limit);
     END;
 
     BEGIN
@@ -108,8 +109,9 @@ Public Class EditingTests
         Assert.Equal("11:15", GetPosition.Position(obj, fieldPath).ToString())
         Assert.Equal("20:6", GetPosition.Position(obj, variablePath).ToString())
         ' Go to definition from a use of the variable in the code.
-        Dim entity = parser.GetIdentifierEntity(Demo.IndexOf("Limit :="))
-        Assert.Equal("20:6", entity.ObjectPosition().Position.ToString())
+        Dim variable = parser.GetIdentifierEntity(Demo.IndexOf("Limit :="))
+        Dim procedure = parser.GetIdentifierEntity(Demo.IndexOf("Procedure(Limit)"))
+        Assert.Equal({"20:6", "18:4"}, {variable.ObjectPosition().Position.ToString(), procedure.ObjectPosition().Position.ToString()})
     End Sub
 
 End Class

@@ -96,6 +96,7 @@ Public Class XmlToObjTests
         Assert.True(clustered.Value)
 
         Dim total As Variable = Assert.Single(table.Variables)
+        Assert.Same(table, total.Parent)
         Assert.Equal({"1000", "Total", "GlobalVariable", "Integer"}, {CStr(total.Id), total.Name, total.VariableType.ToString(), total.Value.ValueType.ToString()})
         Dim caption As Caption = Assert.Single(total.Captions.Items)
         Assert.Equal({"ENU", "Sum"}, {caption.LanguageCode, caption.Value})

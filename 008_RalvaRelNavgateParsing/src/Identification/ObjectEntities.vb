@@ -41,6 +41,7 @@ Namespace Identification
             Dim entity As New BasicEntity
             With entity
                 .Name = procedure.Name
+                .Procedure = procedure
                 .EntityType = If(procedure.Local, EntityType.LocalProcedure, EntityType.GlobalProcedure)
                 .ReturnValue = If(procedure.ExitValue Is Nothing, New Value(ValueType.None), procedure.ExitValue.Value)
                 .Parameters = New References.Parameters

@@ -232,6 +232,7 @@ Partial Public NotInheritable Class XmlToObj
             ' ends.
             Do While reader.Depth > depth
                 container.Variables.Add(ReadVariable(variableType, reader.Depth))
+                container.Variables(container.Variables.Count - 1).Parent = container
             Loop
             reader.Read()
             reader.Read()
