@@ -6,8 +6,8 @@ Imports RalvaRel.Navgate.Editor.Dialogs.Classes
 Imports RalvaRel.Navgate.Parsing.CALObject
 
 ''' <summary>
-''' Edits a list of filters as From and To rows, filled by the Filters setter and read back by its
-''' getter.
+''' Edits a list of filters as Field, Type and Value rows, filled by the Filters setter and read
+''' back by its getter.
 ''' </summary>
 Public NotInheritable Class FilterWindow
     Implements INotifyPropertyChanged
@@ -76,8 +76,8 @@ Public NotInheritable Class FilterWindow
 #End Region
 
     Private Sub FilterDialog_KeyUp(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles Me.KeyUp
-        ' From and To cells write back on each keystroke, so text typed in the current cell is
-        ' kept when Ctrl+Enter confirms.
+        ' Field, Type and Value cells write back on each keystroke, so text typed in the current
+        ' cell is kept when Ctrl+Enter confirms.
         If (e.Key = Key.Return AndAlso (Keyboard.IsKeyDown(Key.LeftCtrl) Or Keyboard.IsKeyDown(Key.RightCtrl))) Then
             DialogResult = True
             Close()

@@ -1,4 +1,4 @@
-// Compile-level stand-in for Actipro's SyntaxEditor IntelliPrompt and outlining types (ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt, .Outlining and their .Implementation), which no registry serves; it shows, outlines and computes nothing: members return defaults.
+// Compile-level stand-in for Actipro's SyntaxEditor IntelliPrompt (code snippets included) and outlining types (ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt, .Outlining and their .Implementation), which no registry serves; it shows, outlines and computes nothing: members return defaults.
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using ActiproSoftware.Text;
@@ -44,6 +44,15 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt
     public interface INavigableSymbolProvider
     {
         INavigableSymbolSet GetSymbols(INavigableRequestContext context, TextSnapshotOffset snapshotOffset, INavigableSymbol parentSymbol);
+    }
+
+    public interface ICodeSnippetFolder
+    {
+    }
+
+    public interface ICodeSnippetProvider
+    {
+        ICodeSnippetFolder RootFolder { get; set; }
     }
 }
 
@@ -128,6 +137,17 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementa
     public class NavigableSymbolSet : INavigableSymbolSet
     {
         public NavigableSymbolSet(IEnumerable<INavigableSymbol> symbols) { }
+    }
+
+    public class CodeSnippetFolder : ICodeSnippetFolder
+    {
+        public CodeSnippetFolder(string name, string path) { }
+    }
+
+    public class CodeSnippetProvider : ICodeSnippetProvider
+    {
+        public CodeSnippetProvider() { }
+        public ICodeSnippetFolder RootFolder { get; set; }
     }
 }
 

@@ -28,6 +28,7 @@ Public NotInheritable Class CAL
         Me.RegisterService(Of IIndentProvider)(New IndentProvider())
         Me.RegisterService(Of IStructureMatcher)(New CALStructureMatcher())
         Me.RegisterService(Of ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementation.QuickInfoProviderBase)(New CALQuickInfoProvider())
+        Me.RegisterService(Of ICodeSnippetProvider)(New ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementation.CodeSnippetProvider())
 
         Dim parameterInfoProvider As New ParameterInfoProvider()
         Me.RegisterService(Of IParameterInfoProvider)(parameterInfoProvider)

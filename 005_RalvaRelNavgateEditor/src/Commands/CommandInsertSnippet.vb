@@ -9,8 +9,8 @@ Imports RalvaRel.Navgate.Parsing.ObjectTree
 
 Namespace Commands
     ''' <summary>
-    ''' Opens the SyntaxEditor snippet-insertion prompt. It takes no parameter and is always
-    ''' enabled.
+    ''' Opens the SyntaxEditor snippet-insertion prompt over the snippets of Settings.SnippetFolder.
+    ''' It takes no parameter and is always enabled.
     ''' </summary>
     Friend NotInheritable Class CommandInsertSnippet : Implements ICommand
 
@@ -48,6 +48,8 @@ Namespace Commands
         End Sub
 
         Private Sub UnsafeExecute()
+            ' The language's snippet provider offers the snippet folder's snippets as they are now.
+            Classes.GlobalVariables.CALLanguage.GetService(Of IntelliPrompt.ICodeSnippetProvider)().RootFolder = New IntelliPrompt.Implementation.CodeSnippetFolder("Snippets", Parsing.Settings.SnippetFolder)
             ' Requested on the active view, so the session opens in the pane currently active.
             _calEditor.CALSyntaxEditor.ActiveView.IntelliPrompt.RequestInsertSnippetSession()
         End Sub
