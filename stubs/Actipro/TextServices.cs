@@ -73,6 +73,19 @@ namespace ActiproSoftware.Text.Lexing
 
     public interface ILexerTarget
     {
+        ILexerContext OnPreParse(ref int startOffset);
+        bool OnTokenParsed(IToken token, ILexicalScopeStateNode lexicalScopeStateNode);
+        void OnPostParse(int endOffset);
+    }
+
+    public interface ILexerContext
+    {
+    }
+
+    public interface IToken
+    {
+        int Id { get; }
+        string Key { get; }
     }
 
     public interface ITokenIdProvider
@@ -107,6 +120,13 @@ namespace ActiproSoftware.Text.Lexing.Implementation
         public abstract bool ContainsId(int id);
         public abstract string GetDescription(int id);
         public abstract string GetKey(int id);
+    }
+
+    public abstract class TokenBase : IToken
+    {
+        protected TokenBase(int startOffset, int length, TextPosition startPosition, TextPosition endPosition) { }
+        public abstract int Id { get; }
+        public abstract string Key { get; }
     }
 
     public abstract class LexicalStateBase : ILexicalState

@@ -21,7 +21,7 @@ Public NotInheritable Class CAL
     Public Sub New()
         MyBase.New(GetType(CAL).Name)
 
-        Me.RegisterService(Of ILexer)(New NullLexer())
+        Me.RegisterService(Of ILexer)(New CALLexer())
         Me.RegisterService(Of LexicalStateIdProviderBase)(New CalLexicalStateIds())
         Me.RegisterService(Of IParser)(New CALParser())
         Me.RegisterService(Of IOutliner)(New Outliner())

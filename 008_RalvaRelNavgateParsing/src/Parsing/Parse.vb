@@ -339,6 +339,18 @@ Namespace Parsing
         End Function
 
         ''' <summary>
+        ''' The tokens of a C/AL text, in order, covering all of it: what the editor's lexer classifies.
+        ''' </summary>
+        Public Shared Iterator Function Tokenize(code As String) As IEnumerable(Of Compiler.Tokens.IToken)
+            Compiler.Keywords.Initialize()
+            Dim cursor As New SourceCursor(code)
+            Dim token As Compiler.Tokens.IToken = Nothing
+            While cursor.aej(token)
+                Yield token
+            End While
+        End Function
+
+        ''' <summary>
         ''' ActiveParseObject must be set before an error is added, since its object is attached to
         ''' the message.
         ''' </summary>

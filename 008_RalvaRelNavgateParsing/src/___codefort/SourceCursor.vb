@@ -81,7 +81,7 @@ Friend NotInheritable Partial Class SourceCursor
         Do While Not Me.aer(stopCharacter) And Not Me.aes()
             If Me.aek(stopCharacter) Then Me.OffSet += 2 Else Me.OffSet += 1
         Loop
-        Me.OffSet += 1
+        If Not Me.aes() Then Me.OffSet += 1
         Dim readtoString As String = Me.BaMid(startPos:=start, length:=(Me.OffSet - start))
 
         Return (readtoString)
