@@ -167,12 +167,13 @@ Namespace CALObject
             End If
 
             reader.OffSet += 1
-            Do While reader.ActiveCharacter() <> 41
+            ' The parameters close as the program writes them (ChrW(22)) or with ')'.
+            Do While reader.ActiveCharacter() <> 41 AndAlso reader.ActiveCharacter() <> 22
                 ParseParameter(reader, VariableType.Parameter)
             Loop
             reader.OffSet += 1
             If reader.ActiveCharacter() = 32 Then ParseReturnType(reader)
-            If reader.ActiveCharacter() = 59 Then reader.SkipLineEnding()
+            If reader.ActiveCharacter() = 59 OrElse reader.ActiveCharacter() = 4 Then reader.SkipLineEnding()
             'Set the position back to start of line
             reader.GotoFirstCharacter()
 
@@ -183,8 +184,15 @@ Namespace CALObject
 
             Dim finished As Boolean
             Dim codeText As New StringBuilder
-            Dim startCharacter As Integer = reader.Character
-            Dim line As String = reader.ReadLine()
+            ' The words of the body stand at the column of the header. The program writes the
+            ' first word of the body as no word at all: a first line further in is the body itself.
+            Dim startCharacter As Integer = Me.Indent() - 2
+            Dim line As String = ""
+            If reader.Character > startCharacter Then
+                reader.Character = 0
+            Else
+                line = reader.ReadLine()
+            End If
 
             Select Case line
                 Case "i~m"
@@ -211,7 +219,7 @@ Namespace CALObject
                     reader.SkipLineEnding()
                 Else
                     reader.SkipSpace()
-                    If reader.ActiveCharacter() = 69 AndAlso reader.Character <= startCharacter Then
+                    If reader.Character <= startCharacter Then
                         finished = True
                         Me.CodeRange.EndLocation = reader.Location - 1
                         reader.SkipLineEnding()
@@ -235,7 +243,8 @@ Namespace CALObject
             Do While reader.Character <> secondPos - 2
                 ParseParameter(reader, VariableType)
                 reader.SkipLineEnding()
-                reader.GotoNextCharacter()
+                ' Spaces only: the line of the body's first word may hold no word.
+                reader.SkipSpace()
             Loop
 
         End Sub

@@ -178,8 +178,9 @@ Namespace Conversion
         ''' </summary>
         Private Sub ReadProperty(container As IPropertyContainer)
             Dim start As Location = mReader.Location
-            Dim name As String = mReader.ReadTill(61, -1)
-            If mReader.ActiveCharacter() <> 61 Then Fail(UnknownWord, start, name)
+            ' A trigger's name is followed by the separator PropertyProcedure writes (ChrW(2)).
+            Dim name As String = mReader.ReadTill(61, 2, -1)
+            If mReader.ActiveCharacter() <> 61 AndAlso mReader.ActiveCharacter() <> 2 Then Fail(UnknownWord, start, name)
             mReader.OffSet += 1
             Dim propertyId As Integer = PropertyType.GetPropertyId(container, name)
             Dim prop As IProperty = PropertyType.CreateNew(container, propertyId)

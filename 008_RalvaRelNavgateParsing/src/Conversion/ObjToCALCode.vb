@@ -74,8 +74,7 @@ Namespace Conversion
         End Sub
 
         ''' <summary>
-        ''' Opens the code of the object and writes its global variables as a procedure writes its
-        ''' local ones.
+        ''' Opens the code of the object and writes its global variables.
         ''' </summary>
         Friend Shared Sub AddVariables(cb As CodeBuilder, variables As ObjectModel.Collection(Of CALObject.Variables.Variable))
             cb.Code.AppendLine("  CODE")
@@ -86,7 +85,7 @@ Namespace Conversion
             cb.Code.AppendLine(Space(4) & "i~m")
             For Each item As CALObject.Variables.Variable In variables
                 item.AppendDefinition(cb.Code, 6)
-                cb.Code.AppendLine(ChrW(4))
+                cb.Code.AppendLine(";")
             Next
         End Sub
 
@@ -127,6 +126,11 @@ Namespace Conversion
 
             For Each location As PropertyLocation In definition.Properties
                 promoted.Add(location.PropertyId)
+                ' The field type column is made of the type and length properties.
+                If location.PropertyId = Properties.PropertyType.FieldType Then
+                    promoted.Add(Properties.PropertyType.bdg)
+                    promoted.Add(Properties.PropertyType.bdf)
+                End If
                 Do While columns.Count <= location.Position
                     columns.Add("")
                 Loop
@@ -183,7 +187,7 @@ Namespace Conversion
             If addSpaces Then
                 cb.Code.Append(Space(startPos))
             End If
-            cb.Code.AppendLine(def.Name)
+            cb.Code.AppendLine(def.Key)
             cb.Code.AppendLine(Space(startPos) & "{")
             For Each element As IElement In section.Elements
                 cb.Code.Append(Space(startPos + 2))

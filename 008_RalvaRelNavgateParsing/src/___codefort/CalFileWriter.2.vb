@@ -22,7 +22,7 @@ Partial Friend NotInheritable Class CalFileWriter
         Conversion.ObjToCALCode.AddObjectProperties(Me.CodeBuilder, obj)
         For Each section As CALObject.Sections.SectionBase In obj.Sections
             section.StartPos = 2
-            Me.mBuilder.AppendLine("  " & section.SectionDefinition.Name)
+            Me.mBuilder.AppendLine("  " & section.SectionDefinition.Key)
             Me.mBuilder.AppendLine("  {")
             Me.AddSection(section)
             Me.mBuilder.AppendLine("  }")

@@ -42,7 +42,8 @@ Namespace CALObject.Properties
                     reader.SkipLineBreak()
                 Else
                     reader.Character = startBodyPos
-                    If reader.ActiveCharacter() = 69 Then
+                    ' The word that ends the body stands at its column, as the program writes it.
+                    If reader.ActiveCharacter() <> 32 Then
                         Procedure.CodeRange.EndLocation = reader.Location - 1
                         localBodySetup = True
                         reader.SkipLineEnding()
@@ -81,7 +82,8 @@ Namespace CALObject.Properties
             Do Until reader.Character = (startBodyPos - 2)
                 AddVariable(reader, variableContainer, [type])
                 reader.SkipLineEnding()
-                reader.GotoNextCharacter()
+                ' Spaces only: the line of the body's first word may hold no word.
+                reader.SkipSpace()
             Loop
         End Sub
 

@@ -33,8 +33,8 @@ Public NotInheritable Class Variable
     ''' <summary>
     ''' Reads one declaration of container from the C/AL text at the reader: Name@Id : Type, after
     ''' any words before the name (such as the by-reference mark), or ": Type" for an unnamed return
-    ''' value. The type runs up to ';', ')' or the line end outside quotes and brackets; the reader
-    ''' stops there, past the ';' of a parameter.
+    ''' value. The type runs up to ';', ')' (or ChrW(4), ChrW(22), as Procedure writes them) or the
+    ''' line end outside quotes and brackets; the reader stops there, past the ';' of a parameter.
     ''' </summary>
     Friend Sub Parse(container As IVariableContainer, reader As ObjReader)
         Parent = container
@@ -70,10 +70,10 @@ Public NotInheritable Class Variable
                     quote = character
                 ElseIf character = 40 OrElse character = 91 Then
                     depth += 1
-                ElseIf character = 41 OrElse character = 93 Then
+                ElseIf character = 41 OrElse character = 93 OrElse character = 22 Then
                     If depth = 0 Then Exit Do
                     depth -= 1
-                ElseIf character = 59 AndAlso depth = 0 Then
+                ElseIf (character = 59 OrElse character = 4) AndAlso depth = 0 Then
                     Exit Do
                 End If
                 reader.OffSet += 1
@@ -81,7 +81,7 @@ Public NotInheritable Class Variable
         End If
         ReadType(Trim(Encoding.Default.GetString(reader.CALCode, typeStart, reader.OffSet - typeStart)))
         Range.EndLocation = reader.Location
-        If VariableType = VariableType.Parameter AndAlso reader.ActiveCharacter() = 59 Then reader.OffSet += 1
+        If VariableType = VariableType.Parameter AndAlso (reader.ActiveCharacter() = 59 OrElse reader.ActiveCharacter() = 4) Then reader.OffSet += 1
     End Sub
 
     ''' <summary>

@@ -1,0 +1,192 @@
+Imports RalvaRel.Navgate.Parsing.CALObject
+Imports RalvaRel.Navgate.Parsing.CALObject.Elements
+Imports RalvaRel.Navgate.Parsing.CALObject.Properties
+Imports RalvaRel.Navgate.Parsing.CALObject.Sections
+
+''' <summary>
+''' Writing objects back as C/AL text (Conversion.ObjToCALCode through GetCal, CalFileWriter) and
+''' reading that text again. The text is in the program's own vocabulary: a field type with a length
+''' is "\P[Z20" as ElementField writes it; a procedure without a VAR block has its first body line
+''' empty, as Procedure writes it.
+''' </summary>
+Public Class WriterTests
+
+    Private Const Table As String =
+"OBJECT Table 50020 Ledger Entry
+{
+  OBJECT-PROPERTIES
+  {
+    Date=03.04.25;
+    Time=08:15:00;
+    Modified=Yes;
+    VersionList=LED1.00;
+  }
+
+  {
+    Description=Posted entries;
+    CaptionML=ENU=Ledger Entry;
+    OnInsert=
+               Counter := Counter + 1;
+             END;
+
+  }
+  yVZS[L
+  {
+    { 1   ;   ;Entry No.           ;Integer       ;Description=Key field;
+                                                   CaptionML=ENU=Entry No. }
+    { 2   ;   ;Customer No.        ;\P[Z20         }
+  }
+  tZFL
+  {
+    {    ;Entry No.                               ;Clustered=Yes }
+  }
+  CODE
+  {
+    i~m
+      Counter@1000 : Integer;
+      Cust@1001 : Record 50020;
+      Status@1002 : 'Open,Posted';
+      Greeting@1003 : TextConst 'ENU=Hello;DEU=Hallo';
+      Totals@1004 : ARRAY [2,3] OF Decimal;
+      Remark@1005 : Text[30];
+
+    dHandlerFunctions(MsgHandler)]
+    Check@1(Value@1000 : Integer;Rec@1001 : Record 50020) Result@1002 : Boolean;
+    i~m
+      Limit@1003 : Integer;
+    BEGIN
+      Limit := 10;
+
+      EXIT(Value > Limit);
+    END;
+
+    Reset@2();
+
+      Counter := 0;
+    END;
+
+    BEGIN
+    {
+      Ledger entries.
+    }
+    END.
+  }
+}
+"
+
+    ''' <summary>   The parts of the object that its text holds, one line each.   </summary>
+    Private Shared Function Describe(obj As Obj) As List(Of String)
+        Dim lines As New List(Of String) From {
+            String.Join("|", obj.ObjectType, obj.ObjectNo, obj.Name, obj.ObjectDate, obj.ObjectTime, obj.Modified, obj.VersionList, obj.Documentation)}
+        DescribeProperties(DirectCast(obj, IPropertyContainer), lines)
+        For Each section As ISection In DirectCast(obj, ISectionContainer).Sections
+            lines.Add("section " & section.SectionId)
+            For Each element As IElement In section.Elements
+                lines.Add(String.Join("|", element.ElementId, element.Id, element.Name))
+                DescribeProperties(element, lines)
+            Next
+        Next
+        DescribeVariables(obj.Variables, lines)
+        For Each procedure As Procedure In obj.Procedures
+            lines.Add(String.Join("|", procedure.Name, procedure.Id, procedure.Code))
+            DescribeProperties(procedure, lines)
+            DescribeVariables(procedure.Variables, lines)
+            If procedure.ExitValue IsNot Nothing Then DescribeVariables({procedure.ExitValue}, lines)
+        Next
+        Return lines
+    End Function
+
+    Private Shared Sub DescribeProperties(container As IPropertyContainer, lines As List(Of String))
+        If container.Properties Is Nothing Then Return
+        For Each prop As IProperty In container.Properties
+            Dim caption = TryCast(prop, PropertyCaption)
+            Dim trigger = TryCast(prop, PropertyProcedure)
+            lines.Add(prop.PropertyId & "=" &
+                If(caption IsNot Nothing, String.Join(";", caption.Captions.Items.Select(Function(c) c.LanguageCode & c.Value)),
+                If(trigger IsNot Nothing, trigger.Procedure.Code, prop.Text)))
+        Next
+    End Sub
+
+    Private Shared Sub DescribeVariables(variables As IEnumerable(Of Variables.Variable), lines As List(Of String))
+        For Each item As Variables.Variable In variables
+            lines.Add(String.Join("|", item.VariableType, item.Name, item.Id, item.Value.ValueType, item.Value.Length, item.Value.ObjectNo,
+                If(item.Value.Dimensions Is Nothing, "", String.Join(",", item.Value.Dimensions)),
+                If(item.Options Is Nothing, "", String.Join(",", item.Options)),
+                If(item.Captions Is Nothing, "", String.Join(";", item.Captions.Items.Select(Function(c) c.LanguageCode & c.Value)))))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ObjectWrittenWithGetCalReadsBackIntoTheSameObject()
+        Dim read As Obj = Assert.Single(ParseHelper.Parse(Table).Objs)
+        Dim text As String = DirectCast(read, IPropertyContainer).GetCal()
+
+        Dim parser = ParseHelper.Parse(text)
+
+        Assert.Empty(parser.CodeMessages.Messages)
+        Dim again As Obj = Assert.Single(parser.Objs)
+        Dim expected = Describe(read)
+        Assert.Equal(expected, Describe(again))
+        ' All the parts were read, so the comparison covers them.
+        Assert.Equal({"Counter", "Cust", "Status", "Greeting", "Totals", "Remark"}, again.Variables.Select(Function(v) v.Name))
+        Assert.Equal({"Check", "Reset"}, again.Procedures.Select(Function(p) p.Name))
+        Assert.Contains("EXIT(Value > Limit);", again.Procedures(0).Code)
+        Assert.Contains("Counter := 0;", again.Procedures(1).Code)
+        Assert.Equal(3, DirectCast(again, IPropertyContainer).Properties.Count)
+        Assert.Equal({2, 1}, DirectCast(again, ISectionContainer).Sections.Select(Function(s) s.Elements.Count))
+    End Sub
+
+    <Fact>
+    Public Sub PropertyGridEditsShowInTheWrittenText()
+        Dim obj As Obj = ParseHelper.Parse(Table).Objs(0)
+        Dim field As IPropertyContainer = DirectCast(obj, ISectionContainer).GetSectionBySectionType(SectionType.Fields).Elements(0)
+        Dim key As IPropertyContainer = DirectCast(obj, ISectionContainer).GetSectionBySectionType(SectionType.Keys).Elements(0)
+        Dim description As Integer = PropertyType.GetByKey("Description").Id
+        Dim clustered As Integer = PropertyType.GetByKey("Clustered").Id
+
+        ' As the property grid sets a value: checked, then set, then the container written.
+        Assert.True(field.ValidPropertyGridValue(description, "Main key"))
+        field.SetPropertyGridValue(description, "Main key")
+        key.SetPropertyGridValue(clustered, False)
+        DirectCast(obj, IPropertyContainer).SetPropertyGridValue(description, "All entries")
+        DirectCast(obj.Procedures(1), IPropertyContainer).SetPropertyGridValue(PropertyType.HandlerFunctions, "Confirm")
+
+        Assert.Contains("Description=Main key", field.GetCal())
+        Assert.Contains("Clustered=No }", key.GetCal())
+        Dim text As String = DirectCast(obj, IPropertyContainer).GetCal()
+        Assert.Contains("Description=All entries;", text)
+        ' A property the procedure lacked is added and written as its attribute line.
+        Assert.Contains("dHandlerFunctions(Confirm)]", text)
+        Dim again As Obj = ParseHelper.Parse(text).Objs(0)
+        Assert.Equal("Confirm", DirectCast(again.Procedures(1), IPropertyContainer).GetPropertyByPropertyType(PropertyType.HandlerFunctions).Text)
+    End Sub
+
+    <Fact>
+    Public Sub CreateFileWritesObjectsThatReadBackIntoBoth()
+        Dim objs = ParseHelper.Parse(Table & ReaderTests.Table).Objs
+        Dim fileName As String = IO.Path.GetTempFileName()
+        Try
+            Call New ___codefort.CalFileWriter().CreateFile(objs, fileName)
+
+            Dim again = ParseHelper.Parse(IO.File.ReadAllText(fileName)).Objs
+            Assert.Equal(2, again.Count)
+            Assert.Equal(Describe(objs(0)), Describe(again(0)))
+            Assert.Equal({"Customer Ext", "Check"}, {again(1).Name, again(1).Procedures(0).Name})
+        Finally
+            IO.File.Delete(fileName)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ReorderObjectPutsPropertiesInTheSpecificationsOrder()
+        Dim obj As Obj = ParseHelper.Parse(Table).Objs(0)
+
+        ReorderProperties.ReorderObject(obj)
+
+        Dim names = Function(c As IPropertyContainer) c.Properties.Select(Function(p) PropertyType.GetById(p.PropertyId).Name)
+        Assert.Equal({"OnInsert", "CaptionML", "Description"}, names(obj))
+        Dim field As IElement = DirectCast(obj, ISectionContainer).GetSectionBySectionType(SectionType.Fields).Elements(0)
+        Assert.Equal({"CaptionML", "Description"}, names(field).Where(Function(n) n <> "bdg"))
+    End Sub
+
+End Class
