@@ -65,6 +65,8 @@ Public Class ReaderTests
     Public Sub TableReadsIntoOneObjWithItsParts()
         Dim parser = ParseHelper.Parse(Table)
 
+        ' The code checks find nothing to report on the ranges read.
+        Assert.Empty(parser.CodeMessages.Messages)
         Dim obj As Obj = Assert.Single(parser.Objs)
         Assert.Equal(ObjectType.Table, obj.ObjectType)
         Assert.Equal(50000, obj.ObjectNo)
