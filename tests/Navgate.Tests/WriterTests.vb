@@ -150,6 +150,7 @@ Public Class WriterTests
         key.SetPropertyGridValue(clustered, False)
         DirectCast(obj, IPropertyContainer).SetPropertyGridValue(description, "All entries")
         DirectCast(obj.Procedures(1), IPropertyContainer).SetPropertyGridValue(PropertyType.HandlerFunctions, "Confirm")
+        DirectCast(obj.Procedures(1), IPropertyContainer).SetPropertyGridValue(PropertyType.Local, True)
 
         Assert.Contains("Description=Main key", field.GetCal())
         Assert.Contains("Clustered=No }", key.GetCal())
@@ -159,6 +160,7 @@ Public Class WriterTests
         Assert.Contains("dHandlerFunctions(Confirm)]", text)
         Dim again As Obj = ParseHelper.Parse(text).Objs(0)
         Assert.Equal("Confirm", DirectCast(again.Procedures(1), IPropertyContainer).GetPropertyByPropertyType(PropertyType.HandlerFunctions).Text)
+        Assert.Equal({"Reset", "True"}, {again.Procedures(1).Name, CStr(again.Procedures(1).Local)})
     End Sub
 
     <Fact>

@@ -28,9 +28,11 @@ Namespace Conversion
         Private Const ObjectWord As String = "OBJECT"
         Private Const ObjectPropertiesWord As String = "OBJECT-PROPERTIES"
         Private Const CodeWord As String = "CODE"
-        ' The words Procedure reads for a VAR block, an event header and an attribute line.
+        ' The words Procedure reads for a VAR block, an event header, a local procedure and an
+        ' attribute line; the words before a procedure's name end at ChrW(31), as it writes them.
         Private Const VarWord As String = "i~m"
         Private Const EventWord As String = "zizqk"
+        Private Const LocalWord As String = "sp|~s"
         Private Const AttributeMark As String = "d"
 
         Private Const ExpectedOpenBrace As String = "Expected '{'."
@@ -349,7 +351,7 @@ Namespace Conversion
                         If mReader.Character <= column Then Exit Do
                         PropertyProcedure.AddVariable(mReader, obj, VariableType.GlobalVariable)
                     Loop
-                ElseIf word = EventWord OrElse Left(word, 1) = AttributeMark OrElse mReader.ActiveCharacter() = 64 Then
+                ElseIf word = EventWord OrElse word = LocalWord OrElse Left(word, 1) = AttributeMark OrElse mReader.ActiveCharacter() = 64 Then
                     Dim procedure As New Procedure(obj)
                     procedure.Range.StartLocation = lineStart
                     procedure.ParseHeader(mReader, word)
@@ -386,16 +388,16 @@ Namespace Conversion
 
         ''' <summary>
         ''' The first word of a procedure header line, passing over the words before the name that
-        ''' the header reader of Procedure does not take (it takes the event word and attribute
-        ''' lines). start is where the word begins; the reader stops after it.
+        ''' the header reader of Procedure does not take (it takes the event and local words and
+        ''' attribute lines). start is where the word begins; the reader stops after it.
         ''' </summary>
         Friend Shared Function ReadHeaderWord(reader As ObjReader, ByRef start As Location) As String
             start = reader.Location
-            Dim word As String = reader.GetEscaped(34, 64, 32, 40, -1)
-            Do While reader.ActiveCharacter() = 32 AndAlso word <> EventWord AndAlso Left(word, 1) <> AttributeMark
+            Dim word As String = reader.GetEscaped(34, 64, 32, 40, -1, 31)
+            Do While reader.ActiveCharacter() = 32 AndAlso word <> EventWord AndAlso word <> LocalWord AndAlso Left(word, 1) <> AttributeMark
                 reader.SkipSpace()
                 start = reader.Location
-                word = reader.GetEscaped(34, 64, 32, 40, -1)
+                word = reader.GetEscaped(34, 64, 32, 40, -1, 31)
             Loop
             Return word
         End Function

@@ -185,6 +185,15 @@ Namespace Conversion
             End If
         End Function
 
+        Friend Function GetEscaped(escapeCharacter As Integer, stopCharacter As Integer, stopCharacter2 As Integer, stopCharacter3 As Integer, stopCharacter4 As Integer, stopCharacter5 As Integer) As String
+            If IsCharacter(escapeCharacter) Then
+                OffSet += 1
+                Return ReadEscaped(escapeCharacter)
+            Else
+                Return ReadTill(stopCharacter, stopCharacter2, stopCharacter3, stopCharacter4, stopCharacter5)
+            End If
+        End Function
+
         Friend Function ReadLine() As String
             Dim start As Integer = OffSet
             Do Until AtLineEnd()
