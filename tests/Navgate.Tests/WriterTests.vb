@@ -79,13 +79,7 @@ Public Class WriterTests
         Dim lines As New List(Of String) From {
             String.Join("|", obj.ObjectType, obj.ObjectNo, obj.Name, obj.ObjectDate, obj.ObjectTime, obj.Modified, obj.VersionList, obj.Documentation)}
         DescribeProperties(DirectCast(obj, IPropertyContainer), lines)
-        For Each section As ISection In DirectCast(obj, ISectionContainer).Sections
-            lines.Add("section " & section.SectionId)
-            For Each element As IElement In section.Elements
-                lines.Add(String.Join("|", element.ElementId, element.Id, element.Name))
-                DescribeProperties(element, lines)
-            Next
-        Next
+        DescribeSections(obj, lines)
         DescribeVariables(obj.Variables, lines)
         For Each procedure As Procedure In obj.Procedures
             lines.Add(String.Join("|", procedure.Name, procedure.Id, procedure.Code))
@@ -96,6 +90,16 @@ Public Class WriterTests
         Return lines
     End Function
 
+    Private Shared Sub DescribeSections(container As ISectionContainer, lines As List(Of String))
+        For Each section As ISection In container.Sections
+            lines.Add("section " & section.SectionId)
+            For Each element As IElement In section.Elements
+                lines.Add(String.Join("|", element.ElementId, element.Id, element.Name))
+                DescribeProperties(element, lines)
+            Next
+        Next
+    End Sub
+
     Private Shared Sub DescribeProperties(container As IPropertyContainer, lines As List(Of String))
         If container.Properties Is Nothing Then Return
         For Each prop As IProperty In container.Properties
@@ -104,6 +108,7 @@ Public Class WriterTests
             lines.Add(prop.PropertyId & "=" &
                 If(caption IsNot Nothing, String.Join(";", caption.Captions.Items.Select(Function(c) c.LanguageCode & c.Value)),
                 If(trigger IsNot Nothing, trigger.Procedure.Code, prop.Text)))
+            If TypeOf prop Is PropertyContainer Then DescribeSections(DirectCast(prop, PropertyContainer), lines)
         Next
     End Sub
 
@@ -165,7 +170,24 @@ Public Class WriterTests
 
     <Fact>
     Public Sub CreateFileWritesObjectsThatReadBackIntoBoth()
-        Dim objs = ParseHelper.Parse(Table & ReaderTests.Table).Objs
+        ' The page's actions stand in a property.
+        Dim objs = ParseHelper.Parse(Table & "OBJECT Page 50021 Ledger Card
+{
+  OBJECT-PROPERTIES
+  {
+  }
+
+  {
+    Sections=~\KVPQL
+    {
+      { 1       ;CaptionML=ENU=Post }
+      { 2       ;CaptionML=ENU=Print;
+                 Description=To the printer }
+    }
+    CaptionML=ENU=Ledger;
+  }
+}
+").Objs
         Dim fileName As String = IO.Path.GetTempFileName()
         Try
             Call New ___codefort.CalFileWriter().CreateFile(objs, fileName)
@@ -173,7 +195,8 @@ Public Class WriterTests
             Dim again = ParseHelper.Parse(IO.File.ReadAllText(fileName)).Objs
             Assert.Equal(2, again.Count)
             Assert.Equal(Describe(objs(0)), Describe(again(0)))
-            Assert.Equal({"Customer Ext", "Check"}, {again(1).Name, again(1).Procedures(0).Name})
+            Assert.Equal(Describe(objs(1)), Describe(again(1)))
+            Assert.Contains(Describe(again(1)), Function(line) line.EndsWith("=To the printer"))
         Finally
             IO.File.Delete(fileName)
         End Try

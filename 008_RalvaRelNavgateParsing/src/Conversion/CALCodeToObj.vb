@@ -150,7 +150,8 @@ Namespace Conversion
                     Case PropertyType.Modified
                         obj.Modified = (value = "Yes")
                     Case Else
-                        obj.SetPropertyGridValue(propertyId, value)
+                        ' An empty value ("VersionList=;") is read as Nothing.
+                        obj.SetPropertyGridValue(propertyId, If(value, ""))
                 End Select
                 If mReader.ActiveCharacter() = 59 Then mReader.OffSet += 1
             Loop
@@ -220,9 +221,9 @@ Namespace Conversion
             Dim section As New SectionBase(container)
             section.SectionId = definition.SectionId
             section.SectionDefinition = definition
-            section.StartPos = start.Position.Character
             section.Range.StartLocation = start
-            Open()
+            ' The column of the section's brace, which ObjToCALCode writes its elements from.
+            section.StartPos = Open().Position.Character
             Do
                 SkipBlank()
                 If mReader.ActiveCharacter() = 125 Then Exit Do
