@@ -67,7 +67,8 @@ Public Class WriterTests
 
     BEGIN
     {
-      Ledger entries.
+      Ledger entries:
+        posted only.
     }
     END.
   }

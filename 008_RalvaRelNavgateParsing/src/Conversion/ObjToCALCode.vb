@@ -91,7 +91,7 @@ Namespace Conversion
 
         ''' <summary>
         ''' Writes the procedures and the documentation, and closes the code and the object. The
-        ''' documentation stands between braces in a body of its own.
+        ''' documentation stands between braces in a body of its own, its lines as code lines.
         ''' </summary>
         Friend Shared Sub AddProcedures(cb As CodeBuilder, obj As Obj)
             For Each item As Procedure In obj.Procedures
@@ -103,7 +103,7 @@ Namespace Conversion
             cb.Code.AppendLine(Space(4))
             If Not String.IsNullOrEmpty(obj.Documentation) Then
                 cb.Code.AppendLine(Space(4) & "{")
-                cb.Code.AppendLine(obj.Documentation.TrimEnd(ChrW(13), ChrW(10)))
+                Parsing.ParseFunctions.WriteCode(cb, obj.Documentation, 4)
                 cb.Code.AppendLine(Space(4) & "}")
             End If
             cb.Code.AppendLine(Space(4) & "zq{" & ChrW(17))
