@@ -1,6 +1,4 @@
 Imports ActiproSoftware.Windows.Controls.SyntaxEditor
-Imports System.Windows
-Imports System.Windows.Input
 
 ''' <summary>
 ''' A left click in the indicator margin toggles the breakpoint of that line: it raises

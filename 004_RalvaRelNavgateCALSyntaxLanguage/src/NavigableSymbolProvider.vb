@@ -1,9 +1,6 @@
 #Region " Namespaces "
 
 Imports ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt
-Imports ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementation
-Imports ActiproSoftware.Text
-Imports RalvaRel.Navgate.Parsing.ObjectTree
 
 #End Region
 

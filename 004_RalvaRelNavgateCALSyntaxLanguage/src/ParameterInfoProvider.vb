@@ -2,7 +2,6 @@
 
 Imports ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementation
 Imports ActiproSoftware.Windows.Controls.SyntaxEditor
-Imports ActiproSoftware.Text
 
 #End Region
 
