@@ -70,6 +70,10 @@ Public Class EditingTests
         Dim text As String = DirectCast(obj, IPropertyContainer).GetCal()
         Assert.Contains(added.GetCal(), text)
         Assert.Contains("Procedure2@1001(", text)
+        Dim again = ParseHelper.Parse(text)
+        Assert.Empty(again.CodeMessages.Messages)
+        Assert.Equal({"Procedure", "Procedure2"}, again.Objs(0).Procedures.Select(Function(p) p.Name))
+        Assert.Equal({"Counter", added.Name}, again.Objs(0).Variables.Select(Function(v) v.Name))
     End Sub
 
     <Fact>

@@ -185,10 +185,11 @@ Namespace CALObject
             Dim finished As Boolean
             Dim codeText As New StringBuilder
             ' The words of the body stand at the column of the header. The program writes the
-            ' first word of the body as no word at all: a first line further in is the body itself.
+            ' first word of the body as no word at all: a first line further in, or one after that
+            ' empty line, is the body itself (an empty body is its last word alone).
             Dim startCharacter As Integer = Me.Indent() - 2
             Dim line As String = ""
-            If reader.Character > startCharacter Then
+            If reader.Character > startCharacter OrElse reader.Location.Position.Line > Me.ProcedureNameRange.EndLocation.Position.Line + 1 Then
                 reader.Character = 0
             Else
                 line = reader.ReadLine()
