@@ -160,6 +160,11 @@ Public Class WriterTests
 
         Assert.Contains("Description=Main key", field.GetCal())
         Assert.Contains("Clustered=No }", key.GetCal())
+        ' The grid writes back only the edited container: its id, type and length stay.
+        Dim coded As IPropertyContainer = DirectCast(obj, ISectionContainer).GetSectionBySectionType(SectionType.Fields).Elements(1)
+        coded.SetPropertyGridValue(description, "Account")
+        Assert.StartsWith("{ 2 ; ;Customer No. ;\P[Z20 ;", coded.GetCal())
+        Assert.Contains("Reset@2(", DirectCast(obj.Procedures(1), IPropertyContainer).GetCal())
         Dim text As String = DirectCast(obj, IPropertyContainer).GetCal()
         Assert.Contains("Description=All entries;", text)
         ' A property the procedure lacked is added and written as its attribute line.

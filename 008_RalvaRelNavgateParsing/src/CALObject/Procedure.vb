@@ -328,7 +328,7 @@ Namespace CALObject
 
             Dim codeBuilder As New CodeBuilder
             Me.BuildCode(Me, codeBuilder)
-            Return Replace(codeBuilder.ToString, "2", "")
+            Return codeBuilder.ToString
         End Function
         Friend Function PropertyVisible(propertyId As Integer) As Boolean Implements IPropertyContainer.PropertyVisible
 

@@ -99,7 +99,7 @@ Namespace CALObject.Elements
                 ObjToCALCode.AddElement2(cb, s, Me)
             End If
 
-            Return Replace(cb.Code.ToString, "2", "")
+            Return cb.Code.ToString
         End Function
 
         Public ReadOnly Property PropertyContainerDefinition(ByVal mainType As Boolean) As RalvaRel.Navgate.Parsing.CALObject.Properties.PropertyContainerDefinition Implements IPropertyContainer.PropertyContainerDefinition
