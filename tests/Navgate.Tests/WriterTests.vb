@@ -7,7 +7,7 @@ Imports RalvaRel.Navgate.Parsing.CALObject.Sections
 ''' Writing objects back as C/AL text (Conversion.ObjToCALCode through GetCal, CalFileWriter) and
 ''' reading that text again. The text is in the program's own vocabulary: a field type with a length
 ''' is "\P[Z20" as ElementField writes it; a procedure without a VAR block has its first body line
-''' empty, as Procedure writes it.
+''' empty, as Procedure writes it; a caption holding its ';' (ChrW(4)) is quoted with ChrW(29).
 ''' </summary>
 Public Class WriterTests
 
@@ -34,7 +34,7 @@ Public Class WriterTests
   {
     { 1   ;   ;Entry No.           ;Integer       ;Description=Key field;
                                                    CaptionML=ENU=Entry No. }
-    { 2   ;   ;Customer No.        ;\P[Z20         }
+    { 2   ;   ;Customer No.        ;\P[Z20        ;CaptionML=ENU=" & ChrW(29) & "Cust" & ChrW(4) & "No." & ChrW(29) & " }
   }
   tZFL
   {
@@ -140,6 +140,7 @@ Public Class WriterTests
         Assert.Contains("Counter := 0;", again.Procedures(1).Code)
         Assert.Equal(3, DirectCast(again, IPropertyContainer).Properties.Count)
         Assert.Equal({2, 1}, DirectCast(again, ISectionContainer).Sections.Select(Function(s) s.Elements.Count))
+        Assert.Contains(expected, Function(line) line.EndsWith("=ENUCust" & ChrW(4) & "No."))
     End Sub
 
     <Fact>

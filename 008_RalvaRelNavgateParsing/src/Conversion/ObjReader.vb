@@ -147,9 +147,11 @@ Namespace Conversion
         Friend Sub ReadAttribute(ByRef name As String, ByRef value As String, deliminator As Integer)
             name = ReadTill(AscW("="c))
             OffSet += 1
-            If ActiveCharacter() = AscW(""""c) Then
+            ' The quote of the text or the one Caption writes (ChrW(29)).
+            If ActiveCharacter() = AscW(""""c) OrElse ActiveCharacter() = 29 Then
+                Dim quote As Integer = ActiveCharacter()
                 OffSet += 1
-                value = ReadEscapedTerm(AscW(""""c), deliminator)
+                value = ReadEscapedTerm(quote, deliminator)
                 OffSet += 1
                 Exit Sub
             End If
