@@ -66,7 +66,8 @@ Public NotInheritable Class AddElementVariable
 
     Public Shared Function NewName(ByVal variableContainer As CALObject.Variables.IVariableContainer, ByVal header2 As String) As String
         Dim newCounter As Integer = 1
-        Do While NameExists(variableContainer, NewName(header2, newCounter))
+        ' The search ends where the next counter gives the same name (a format that shows no counter).
+        Do While NameExists(variableContainer, NewName(header2, newCounter)) AndAlso NewName(header2, newCounter + 1) <> NewName(header2, newCounter)
             newCounter += 1
         Loop
         Return NewName(header2, newCounter)
