@@ -1,5 +1,4 @@
 Imports System.Collections.ObjectModel
-Imports System.Reflection
 Imports System.Text.RegularExpressions
 Imports System.Xml
 Imports RalvaRel.Navgate.Parsing
@@ -10,9 +9,8 @@ Imports RalvaRel.Navgate.Parsing.CALObject.Variables
 
 ''' <summary>
 ''' Reading objects from an XML export. The export's names are the code's own (hidden) names, which
-''' XML does not allow as they stand; the test writes them with XML's name escaping (_xHHHH_) and
-''' reads them through a reader that unescapes them, handed to XmlToObj in place of the one
-''' FileToObjs opens on a file.
+''' XML does not allow as they stand: the file holds them in XML's name escaping (_xHHHH_), which
+''' FileToObjs reads back.
 ''' </summary>
 Public Class XmlToObjTests
 
@@ -51,34 +49,17 @@ Public Class XmlToObjTests
 </p]UZ\KL>
 "
 
-    Private NotInheritable Class UnescapingReader
-        Inherits XmlTextReader
-
-        Public Sub New(text As String)
-            MyBase.New(New IO.StringReader(text))
-        End Sub
-
-        Public Overrides ReadOnly Property Name As String
-            Get
-                Return XmlConvert.DecodeName(MyBase.Name)
-            End Get
-        End Property
-    End Class
-
     <Fact>
     Public Sub ExportOfATableReadsIntoAnObject()
         Settings.SpecificationFile = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Specification.xml")
-        Dim escaped As String = Regex.Replace(Export, "(?<=</?)[^\s/>?]+|(?<=\s)[^\s""=<>]+(?=="")", Function(m) XmlConvert.EncodeName(m.Value))
-        Dim reader As New UnescapingReader(escaped)
-        Dim xmlToObj As New Xml.XmlToObj
-        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
-        GetType(Xml.XmlToObj).GetField("reader", flags).SetValue(xmlToObj, reader)
-        ' As FileToObjs: three reads to the top-level element, then its objects.
-        reader.Read()
-        reader.Read()
-        reader.Read()
-        Dim objs As New Collection(Of Obj)
-        GetType(Xml.XmlToObj).GetMethod("ReadObjects", flags).Invoke(xmlToObj, New Object() {objs, reader.Depth})
+        Dim fileName As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(fileName, Regex.Replace(Export, "(?<=</?)[^\s/>?]+|(?<=\s)[^\s""=<>]+(?=="")", Function(m) XmlConvert.EncodeName(m.Value)))
+        Dim objs As Collection(Of Obj)
+        Try
+            objs = New Xml.XmlToObj().FileToObjs(fileName)
+        Finally
+            IO.File.Delete(fileName)
+        End Try
 
         Dim table As Obj = Assert.Single(objs)
         Assert.Equal(ObjectType.Table, table.ObjectType)

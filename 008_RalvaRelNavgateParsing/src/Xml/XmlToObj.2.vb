@@ -57,5 +57,23 @@ Partial Public NotInheritable Class XmlToObj
         Return ret
     End Function
 
+    ''' <summary>
+    ''' Reads the export with the names of its elements and attributes unescaped: a name that XML
+    ''' cannot hold stands in the file in XML's name escaping (_xHHHH_, XmlConvert.EncodeName).
+    ''' </summary>
+    Private NotInheritable Class NameDecodingReader
+        Inherits System.Xml.XmlTextReader
+
+        Public Sub New(fileName As String)
+            MyBase.New(fileName)
+        End Sub
+
+        Public Overrides ReadOnly Property Name As String
+            Get
+                Return System.Xml.XmlConvert.DecodeName(MyBase.Name)
+            End Get
+        End Property
+    End Class
+
 End Class
 End Namespace

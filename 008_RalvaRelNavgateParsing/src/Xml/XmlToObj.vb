@@ -17,7 +17,7 @@ Partial Public NotInheritable Class XmlToObj
         ' The reader uses default settings, so whitespace between elements comes back as nodes.
         ' The paired Read calls throughout assume one whitespace node after each element, as in an
         ' indented export.
-        reader = XmlReader.Create(fileName)
+        reader = New NameDecodingReader(fileName)
         ' These three reads must land on the top-level element. If its name differs from the one
         ' tested below, an empty collection is returned.
         reader.Read()
