@@ -27,6 +27,17 @@ Namespace AddElement
             End Set
         End Property
 
+        ''' <summary>
+        ''' The first id from Settings.UIDOffset (at least 1000) that none of ids is.
+        ''' </summary>
+        Protected Shared Function FirstFreeId(ids As IEnumerable(Of Integer)) As Integer
+            Dim retval As Integer = Math.Max(Settings.UIDOffset, 1000)
+            Do While ids.Contains(retval)
+                retval += 1
+            Loop
+            Return retval
+        End Function
+
     End Class
 
 End Namespace

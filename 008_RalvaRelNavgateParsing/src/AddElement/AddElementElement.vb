@@ -43,27 +43,10 @@ Public NotInheritable Class AddElementElement
     End Property
 
     ''' <summary>
-    ''' The first id from Settings.UIDOffset (at least 1000) that no element of the section uses.
+    ''' The first free id of the section's elements.
     ''' </summary>
     Public Function NewId() As Integer
-        Dim found As Boolean = False
-        Dim retval As Integer = Settings.UIDOffset
-        If retval < 1000 Then retval = 1000
-
-        Do Until found
-            Dim isFree As Boolean = True
-            For Each child As CALObject.Elements.IElement In Section.Elements
-                If child.Id = retval Then
-                    isFree = False
-                End If
-            Next
-            If isFree Then
-                found = True
-            Else
-                retval += 1
-            End If
-        Loop
-        Return retval
+        Return FirstFreeId(Section.Elements.Select(Function(child) child.Id))
     End Function
 
 End Class

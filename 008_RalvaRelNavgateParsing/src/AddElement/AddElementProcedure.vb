@@ -63,27 +63,10 @@ Public NotInheritable Class AddElementProcedure
     End Function
 
     ''' <summary>
-    ''' The first id from Settings.UIDOffset (at least 1000) that no procedure of the object uses.
+    ''' The first free id of the object's procedures.
     ''' </summary>
     Public Function NewId() As Integer
-        Dim found As Boolean = False
-        Dim retval As Integer = Settings.UIDOffset
-        If retval < 1000 Then retval = 1000
-
-        Do Until found
-            Dim isFree As Boolean = True
-            For Each child As CALObject.Procedure In Obj.Procedures
-                If child.Id = retval Then
-                    isFree = False
-                End If
-            Next
-            If isFree Then
-                found = True
-            Else
-                retval += 1
-            End If
-        Loop
-        Return retval
+        Return FirstFreeId(Obj.Procedures.Select(Function(child) child.Id))
     End Function
 
 End Class
