@@ -43,8 +43,8 @@ Partial Public NotInheritable Class GoToDefinition
             End If
         End If
         If result IsNot Nothing Then
-            ' The position is recomputed against e only when the result has zero length or
-            ' ContainsObj holds for its span. Otherwise Position stays as built.
+            ' The position is recomputed against e only when the result names no object or
+            ' ContainsObj holds for its object. Otherwise Position stays as built.
             If result.ObjectNo = 0 OrElse cParseData.ContainsObj(result.ObjectType, result.ObjectNo) Then
                 result.Position = CALFunctions.NewPosition(cParseData.Snapshot, e, result.Position)
             End If
