@@ -103,7 +103,6 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
 
     public interface IEditorViewScroller
     {
-        void ScrollToCaret();
         void ScrollLineToVisibleMiddle();
     }
 
@@ -116,10 +115,7 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
 
     public enum HitTestResultType
     {
-        Unknown,
-        ViewMargin,
-        ViewTextArea,
-        ViewTextAreaOverCharacter
+        ViewMargin
     }
 
     public interface IIndentProvider
@@ -130,27 +126,22 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
 
     public enum IndentMode
     {
-        None,
-        Block,
         Smart
     }
 
     public class EditorSnapshotChangedEventArgs : RoutedEventArgs
     {
-        public ITextSnapshot NewSnapshot { get { return null; } }
         public string TypedText { get { return null; } }
     }
 
     public class EditorSnapshotChangingEventArgs : RoutedEventArgs
     {
-        public ITextSnapshot OldSnapshot { get { return null; } }
         public bool Cancel { get; set; }
     }
 
     public enum PasteDragDropAction
     {
-        Paste,
-        DragDrop
+        Paste
     }
 
     public class PasteDragDropEventArgs : RoutedEventArgs
@@ -176,7 +167,6 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
         void NotifySelectionChanged(IEditorView view, EditorViewSelectionEventArgs e);
     }
 
-    // The code names the pre-v24 mouse sink; the stand-in follows the code.
     public interface IEditorViewMouseInputEventSink
     {
         void NotifyMouseDown(IEditorView view, MouseButtonEventArgs e);
@@ -238,7 +228,6 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Implementation
 
 namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Primitives
 {
-    // The code names the modes Find, Replace and Search; the stand-in follows the code.
     public enum EditorSearchMode
     {
         Find,

@@ -58,12 +58,10 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt
 
 namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementation
 {
-    // The code names an image kind "CommonImage" (Actipro's is CommonImageKind); the stand-in follows the code.
     public enum CommonImage
     {
         Keyword,
         ClassPublic,
-        ConstantPublic,
         EnumerationItemPublic,
         EventPublic,
         FieldPublic,
@@ -100,7 +98,6 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementa
     public class ParameterInfoSession
     {
         public ParameterInfoSession() { }
-        // The code names the items "Signatures" (Actipro's is Items); the stand-in follows the code.
         public Collection<ISignatureItem> Signatures { get; } = new Collection<ISignatureItem>();
         public void Open(IEditorView view, TextRange snapshotRange) { }
         public void Close(bool cancelled) { }
@@ -167,24 +164,15 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Outlining
 
     public enum AutomaticOutliningUpdateTrigger
     {
-        ParseDataChanged,
-        TextChanged
+        ParseDataChanged
     }
 
     public interface IOutliningSource
     {
-        OutliningNodeAction GetNodeAction(ref int offset, ref IOutliningNodeDefinition definition);
     }
 
     public interface IOutliningNodeDefinition : IKeyedObject
     {
-    }
-
-    public enum OutliningNodeAction
-    {
-        None,
-        Start,
-        End
     }
 }
 
@@ -194,15 +182,11 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Outlining.Implementation
     {
         public OutliningNodeDefinition(string key) { Key = key; }
         public string Key { get; }
-        public bool IsImplementation { get; set; }
-        public object DefaultCollapsedContent { get; set; }
     }
 
     public abstract class RangeOutliningSourceBase : IOutliningSource
     {
         protected RangeOutliningSourceBase(ITextSnapshot snapshot) { }
         public virtual void AddNode(TextRange textRange, IOutliningNodeDefinition definition) { }
-        public virtual void AddOpenNode(int startOffset, IOutliningNodeDefinition definition) { }
-        public virtual OutliningNodeAction GetNodeAction(ref int offset, ref IOutliningNodeDefinition definition) { return OutliningNodeAction.None; }
     }
 }

@@ -106,8 +106,7 @@ namespace ActiproSoftware.Text
     public enum TextOffsetTrackingMode
     {
         Normal,
-        Negative,
-        Positive
+        Negative
     }
 
     public struct TextPosition

@@ -19,8 +19,6 @@ namespace ActiproSoftware.Text.Parsing
 
     public enum ParseErrorLevel
     {
-        Information,
-        Warning,
         Error
     }
 
@@ -153,7 +151,6 @@ namespace ActiproSoftware.Text.Analysis
 
     public interface IStructureMatchResultSet
     {
-        IStructureMatchResultCollection Results { get; }
     }
 
     public interface IStructureMatchOptions
@@ -177,7 +174,6 @@ namespace ActiproSoftware.Text.Analysis.Implementation
     public class StructureMatchResultSet : IStructureMatchResultSet
     {
         public StructureMatchResultSet(IStructureMatchResultCollection results) { }
-        public IStructureMatchResultCollection Results { get { return null; } }
     }
 }
 
