@@ -7,10 +7,6 @@ namespace Microsoft.Dynamics.Framework.UI.Extensibility
     [AttributeUsage(AttributeTargets.Class | AttributeTargets.Interface, AllowMultiple = false, Inherited = false)]
     public sealed class ControlAddInExportAttribute : Attribute
     {
-        public ControlAddInExportAttribute()
-        {
-        }
-
         public ControlAddInExportAttribute(string name)
         {
             Name = name;

@@ -1,11 +1,10 @@
 // Stand-in for the NAV client's WinFormsControlAddInBase (Microsoft.Dynamics.Framework.UI.Extensibility.WinForms):
 // the base of a Windows Forms add-in; the client reads Control, which asks the add-in's CreateControl once.
-using System;
 using System.Windows.Forms;
 
 namespace Microsoft.Dynamics.Framework.UI.Extensibility.WinForms
 {
-    public abstract class WinFormsControlAddInBase : IWinFormsControlAddIn, IDisposable
+    public abstract class WinFormsControlAddInBase
     {
         private Control control;
 
@@ -25,34 +24,6 @@ namespace Microsoft.Dynamics.Framework.UI.Extensibility.WinForms
                     control = CreateControl();
                 }
                 return control;
-            }
-        }
-
-        public virtual bool AllowCaptionControl
-        {
-            get { return true; }
-        }
-
-        /// <summary>The site the client handed in through Initialize.</summary>
-        protected IControlAddInSite Site { get; private set; }
-
-        public void Initialize(IControlAddInSite site)
-        {
-            Site = site;
-        }
-
-        public void Dispose()
-        {
-            Dispose(true);
-            GC.SuppressFinalize(this);
-        }
-
-        protected virtual void Dispose(bool disposing)
-        {
-            if (disposing && control != null)
-            {
-                control.Dispose();
-                control = null;
             }
         }
     }
