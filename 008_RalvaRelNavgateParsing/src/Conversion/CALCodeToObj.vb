@@ -115,6 +115,7 @@ Namespace Conversion
                     Case ObjectPropertiesWord
                         ReadObjectProperties(obj)
                     Case SectionType.GetById(SectionType.Properties)
+                        Open()
                         ReadProperties(obj)
                     Case CodeWord
                         ReadCode(obj, start)
@@ -162,9 +163,8 @@ Namespace Conversion
 
 #Region "Properties"
 
-        ''' <summary>   A braced block of properties.   </summary>
+        ''' <summary>   Properties up to the closing brace of their block, and past it.   </summary>
         Private Sub ReadProperties(container As IPropertyContainer)
-            Open()
             Do
                 SkipBlank()
                 If mReader.ActiveCharacter() = 125 Then Exit Do
@@ -264,13 +264,7 @@ Namespace Conversion
                 If mReader.ActiveCharacter() = 59 Then mReader.OffSet += 1
             Next
 
-            Do
-                SkipBlank()
-                If mReader.ActiveCharacter() = 125 Then Exit Do
-                ReadProperty(element)
-                If mReader.ActiveCharacter() = 59 Then mReader.OffSet += 1
-            Loop
-            mReader.OffSet += 1
+            ReadProperties(element)
             element.Range.EndLocation = mReader.Location
             Return element
         End Function
