@@ -8,32 +8,15 @@ Imports RalvaRel.Navgate.Parsing.References.Entities
 Friend NotInheritable Class FieldEntity
     Inherits EntityBase
 
-    Private mField As ElementField
-    Private mOptions As Collection(Of String)
-
     ''' <summary>
     ''' The field element the entity was made from.
     ''' </summary>
     Friend Property Field As ElementField
-        Get
-            Return mField
-        End Get
-        Set(value As ElementField)
-            mField = value
-        End Set
-    End Property
 
     ''' <summary>
     ''' The option strings of an option field.
     ''' </summary>
     Friend Property Options As Collection(Of String)
-        Get
-            Return mOptions
-        End Get
-        Set(value As Collection(Of String))
-            mOptions = value
-        End Set
-    End Property
 
     ''' <summary>
     ''' The field in its table.

@@ -7,8 +7,6 @@ Namespace AddElement
     Public MustInherit Class AddElementBase
         Implements IAddElement
 
-        Private mOffset As Integer
-
         Public MustOverride Function Execute() As Object Implements IAddElement.Execute
 
         Public MustOverride ReadOnly Property Path As String Implements IAddElement.Path
@@ -19,13 +17,6 @@ Namespace AddElement
         ''' The editor offset the menu was opened at; the new element goes after the one there.
         ''' </summary>
         Public Property Offset As Integer
-            Get
-                Return mOffset
-            End Get
-            Set(value As Integer)
-                mOffset = value
-            End Set
-        End Property
 
         ''' <summary>
         ''' The first id from Settings.UIDOffset (at least 1000) that none of ids is.

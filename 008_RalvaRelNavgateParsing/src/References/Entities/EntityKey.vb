@@ -9,16 +9,7 @@ Namespace References.Entities
     Public NotInheritable Class EntityKey
         Inherits EntityBase
 
-        Private mFields As New Collection(Of Field)
-
-        Public Property Fields As Collection(Of Field)
-            Get
-                Return mFields
-            End Get
-            Set(value As Collection(Of Field))
-                mFields = value
-            End Set
-        End Property
+        Public Property Fields As New Collection(Of Field)
 
     End Class
 

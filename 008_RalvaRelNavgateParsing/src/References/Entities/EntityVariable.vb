@@ -8,16 +8,7 @@ Namespace References.Entities
     Public NotInheritable Class EntityVariable
         Inherits EntityBase
 
-        Private mVariable As Variable
-
         Public Property Variable As Variable
-            Get
-                Return mVariable
-            End Get
-            Set(value As Variable)
-                mVariable = value
-            End Set
-        End Property
 
         ''' <summary>
         ''' The declaration of the variable in its object.
