@@ -131,9 +131,9 @@ Namespace CALObject
                 ProcedureAttributes.ParseProcedureParameters(reader, Me, text, startLocation)
             End If
 
-            Do While text = "sp|~s" Or text = "" Or text = "zizqk"
+            Do While text = "" Or text = "" Or text = "zizqk"
                 Select Case text
-                    Case "sp|~s"
+                    Case ""
                         Me.Local = True
                     Case "zizqk"
                         Me.IsEvent = True

@@ -56,6 +56,7 @@ Friend NotInheritable Class ProcedureAttributes
             reader.GotoFirstCharacter()
             text = Conversion.CALCodeToObj.ReadHeaderWord(reader, start)
         Loop
+        Conversion.CALCodeToObj.ReadLocalWord(reader, procedure, text, start)
     End Sub
 
 End Class

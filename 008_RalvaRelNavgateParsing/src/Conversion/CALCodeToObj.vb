@@ -349,6 +349,7 @@ Namespace Conversion
                 ElseIf word = EventWord OrElse word = LocalWord OrElse Left(word, 1) = AttributeMark OrElse mReader.ActiveCharacter() = 64 Then
                     Dim procedure As New Procedure(obj)
                     procedure.Range.StartLocation = lineStart
+                    ReadLocalWord(mReader, procedure, word, nameStart)
                     procedure.ParseHeader(mReader, word)
                     If procedure.ProcedureNameRange.StartLocation Is Nothing Then procedure.ProcedureNameRange.StartLocation = nameStart
                     procedure.Range.EndLocation = mReader.Location
@@ -396,6 +397,17 @@ Namespace Conversion
             Loop
             Return word
         End Function
+
+        ''' <summary>
+        ''' Passes over the local word that Procedure writes before the name of a local procedure,
+        ''' marking it local; word and start then hold the word after it.
+        ''' </summary>
+        Friend Shared Sub ReadLocalWord(reader As ObjReader, procedure As Procedure, ByRef word As String, ByRef start As Location)
+            If word <> LocalWord Then Return
+            procedure.Local = True
+            reader.OffSet += 1
+            word = ReadHeaderWord(reader, start)
+        End Sub
 
 #End Region
 
