@@ -19,6 +19,15 @@ Friend NotInheritable Class FieldEntity
     Friend Property Options As Collection(Of String)
 
     ''' <summary>
+    ''' The field's number (0 for a field cached without its element).
+    ''' </summary>
+    Friend Overrides ReadOnly Property Id As Integer
+        Get
+            Return If(Field Is Nothing, 0, Field.Id)
+        End Get
+    End Property
+
+    ''' <summary>
     ''' The field in its table.
     ''' </summary>
     Friend Overrides Function ObjectPosition() As Navigate.ObjectPosition

@@ -115,15 +115,15 @@ Public Class CompilerTests
     End Sub
 
     <Fact>
-    Public Sub TableNotInTextIsAskedForAndItsFieldsBind()
+    Public Sub ObjectsNotInTextAreAskedForAndBindOnceAnswered()
         Dim text = Codeunit.Replace("Record 50000", "Record 50100")
         Dim requests As New List(Of InfoRequestEventArgs)
-        Dim answer As String = Nothing
+        Dim answers As New Dictionary(Of InfoRequestType, Object)
         Dim handler As ParseEvents.InfoRequestEventHandler =
             Sub(sender, e)
                 requests.Add(e)
-                If e.InfoRequestType <> InfoRequestType.CALCode Then Return
-                If answer Is Nothing Then e.DelayedAnswer = True Else e.Info = answer
+                If e.InfoRequestType <> InfoRequestType.CALCode AndAlso e.InfoRequestType <> InfoRequestType.ObjectNoOfInputName Then Return
+                If answers.ContainsKey(e.InfoRequestType) Then e.Info = answers(e.InfoRequestType) Else e.DelayedAnswer = True
             End Sub
         AddHandler ParseEvents.InfoRequest, handler
         Try
@@ -133,12 +133,19 @@ Public Class CompilerTests
             Dim request = requests.Single(Function(r) r.InfoRequestType = InfoRequestType.CALCode)
             Assert.Equal(50100, request.ObjectNo)
 
-            answer = ReaderTests.Table.Replace("50000", "50100")
+            answers(InfoRequestType.CALCode) = ReaderTests.Table.Replace("50000", "50100")
             Dim parser = Parse(text)
             Assert.Empty(parser.CodeMessages.Messages)
             Dim field = parser.GetIdentifierEntity(OffsetOf(text, "Name := ""No."""))
             Assert.Equal(EntityType.Field, field.EntityType)
             Assert.Equal(50100, field.ObjectNo)
+            Assert.Equal(2, field.Id)
+
+            ' A table name typed into the editor is asked for the same way.
+            Assert.Equal(0, ReferenceManager.ObjectNoOfInputName(RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table, "Cust"))
+            Assert.True(ReferenceManager.WaitForAnswer)
+            answers(InfoRequestType.ObjectNoOfInputName) = 50100
+            Assert.Equal(50100, ReferenceManager.ObjectNoOfInputName(RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table, "Cust"))
         Finally
             RemoveHandler ParseEvents.InfoRequest, handler
         End Try

@@ -135,8 +135,8 @@ Namespace References
             Dim objectNo As Integer
 
             answer = New InfoRequestEventArgs(InfoRequestType.ObjectNoOfInputName, objectType, objectName)
-            If answer.DelayedAnswer Then WaitForAnswer = True
             objectNo = ParseEvents.ObjectNoOfInputName(answer)
+            If answer.DelayedAnswer Then WaitForAnswer = True
             If objectNo = 0 Then SetObjectNoAndQuoteString(objectName, objectNo)
             Return objectNo
 
