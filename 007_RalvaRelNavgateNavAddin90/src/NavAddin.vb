@@ -39,10 +39,14 @@ Public NotInheritable Class NavAddin
 
     ''' <summary>
     ''' The client asks for the control once: the dock site in a Windows Forms host. The handlers
-    ''' are attached first, so the site's first events reach the page.
+    ''' are attached first, so the site's first events reach the page. Documents parse on the
+    ''' ambient dispatcher's worker thread, so the parser's info requests are queued (event 4).
     ''' </summary>
     Protected Overrides Function CreateControl() As System.Windows.Forms.Control
         Parsing.Settings.MainThreadId = System.Threading.Thread.CurrentThread.ManagedThreadId
+        If ActiproSoftware.Text.Parsing.AmbientParseRequestDispatcherProvider.Dispatcher Is Nothing Then
+            ActiproSoftware.Text.Parsing.AmbientParseRequestDispatcherProvider.Dispatcher = New ActiproSoftware.Text.Parsing.Implementation.ThreadedParseRequestDispatcher()
+        End If
         ClearCacheTimer.Interval = TimeSpan.FromMinutes(1)
         AddHandler ClearCacheTimer.Tick, AddressOf ClearCacheFromTimer
         AddHandler DockEvents.InfoRequest, AddressOf InfoRequestHandler
@@ -52,6 +56,7 @@ Public NotInheritable Class NavAddin
         AddHandler DockEvents.ToggleBreakpoint, AddressOf ToggleBreakpoint
         AddHandler DockEvents.BubbleKeyStroke, AddressOf BubbleKeyStroke
         AddHandler DockEvents.EscapePressed, AddressOf EscapePressed
+        AddHandler DockEvents.UpdateControls, AddressOf UpdateControls
         AddHandler DockEvents.DocumentLoaded, AddressOf FocusChanges
         AddHandler DockEvents.DockSiteLoaded, AddressOf ClearCache
 
@@ -531,6 +536,15 @@ Public NotInheritable Class NavAddin
         RaiseControlAddInEvent(10, "")
     End Sub
 
+    ''' <summary>
+    ''' The editor's state changed: active document modified, any modified, bookmarks present,
+    ''' editable, each 1 or 0 ("1-1-0-1")
+    ''' </summary>
+    Private Sub UpdateControls(ByVal sender As Object, ByVal e As UpdateControlsEventArgs)
+        If e.DockSiteId <> _dockSite.Id Then Exit Sub
+        RaiseControlAddInEvent(5, String.Format("{0}-{1}-{2}-{3}", IIf(e.ActiveModified, 1, 0), IIf(e.AnyModified, 1, 0), IIf(e.BookmarksPresent, 1, 0), IIf(e.DocumentEditable, 1, 0)))
+    End Sub
+
 
     ''' <summary>
     ''' Public so that clearing of the cache can be triggered by the main thread
@@ -619,10 +633,14 @@ Public NotInheritable Class NavAddin
 
     <ApplicationVisible()>
     Public Sub WaitCursor()
+        _dockSite.Cursor = System.Windows.Input.Cursors.Wait
+        _dockSite.ActiveCALEditor.Cursor = System.Windows.Input.Cursors.Wait
     End Sub
 
     <ApplicationVisible()>
     Public Sub DefaultCursor()
+        _dockSite.Cursor = Nothing
+        _dockSite.ActiveCALEditor.Cursor = Nothing
     End Sub
 
     ''' <summary>

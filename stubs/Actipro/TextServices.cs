@@ -36,6 +36,15 @@ namespace ActiproSoftware.Text.Parsing
     {
         IParseData Parse(IParseRequest request);
     }
+
+    public interface IParseRequestDispatcher
+    {
+    }
+
+    public static class AmbientParseRequestDispatcherProvider
+    {
+        public static IParseRequestDispatcher Dispatcher { get; set; }
+    }
 }
 
 namespace ActiproSoftware.Text.Parsing.Implementation
@@ -51,6 +60,10 @@ namespace ActiproSoftware.Text.Parsing.Implementation
         public ParseErrorLevel Level { get; }
         public string Description { get; }
         public TextRange TextRange { get; }
+    }
+
+    public class ThreadedParseRequestDispatcher : IParseRequestDispatcher
+    {
     }
 
     public abstract class ParserBase : IParser
