@@ -49,8 +49,9 @@ Module Program
         _form.Height = 800
         _form.Controls.Add(_addin.Control)
         AddHandler _form.Shown, Sub()
+                                    ' The client hands over CRLF text; the sample files have LF line ends.
                                     For Each file As String In files
-                                        _addin.AddObject(IO.File.ReadAllText(file, Text.Encoding.Default))
+                                        _addin.AddObject(IO.File.ReadAllText(file, Text.Encoding.Default).Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf))
                                     Next
                                     Console.WriteLine("{0} documents, active: {1}", _addin.NoOfDocuments(), _addin.DocumentTitle(_addin.ActiveDocumentNo))
                                 End Sub
