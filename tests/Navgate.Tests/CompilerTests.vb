@@ -1,11 +1,14 @@
+Imports RalvaRel.Navgate.Parsing.Compiler.SyntaxNodes
+Imports RalvaRel.Navgate.Parsing.Compiler.Tokens
 Imports RalvaRel.Navgate.Parsing.Events
+Imports RalvaRel.Navgate.Parsing.ObjectTree
 Imports RalvaRel.Navgate.Parsing.References
 Imports RalvaRel.Navgate.Parsing.References.Entities
 
 ''' <summary>
 ''' Checking the code of the objects (object tree, syntax nodes, identifier binding, references)
 ''' through Parser.Parse. Procedures have a VAR block: after it Procedure reads the code whatever the
-''' BEGIN line holds.
+''' BEGIN line holds. The text has LF line breaks, as the editor hands it over and counts its offsets.
 ''' </summary>
 Public Class CompilerTests
 
@@ -96,9 +99,31 @@ Public Class CompilerTests
         Assert.Same(parser.Objs(1).Variables(0), entity.Variable)
         Assert.Same(parser.Objs(1), parser.ObjAtOffset(offset))
         Assert.Same(parser.Objs(1).Procedures(0), Assert.Single(parser.ActivePropertyContainers(offset, offset)))
+        Dim node = Assert.IsType(Of ObjectNodeProcedure)(parser.ObjectTree.FindDescendantNode(offset))
+        Assert.Equal("Total", node.Procedure.CompileUnit.TokenAtOffset(offset).Text)
         Dim field = parser.GetIdentifierEntity(OffsetOf(text, "Name := ""No."""))
         Assert.Equal(EntityType.Field, field.EntityType)
         Assert.Equal("Name", field.Name)
+    End Sub
+
+    ''' <summary>
+    ''' Parameter info replays the caret's line: on the first code line of a body it finds the call
+    ''' and the commas before the caret; a line outside the body leaves no line node behind.
+    ''' </summary>
+    <Fact>
+    Public Sub AnalyzeLineOnFirstCodeLineFindsTheCall()
+        Dim line = "      Cust.Check(Total,Amount);"
+        Dim text = ReaderTests.Table & Codeunit.Replace("      Total := Total + Amount;", line)
+        Dim offset = OffsetOf(text, "Amount);")
+        Dim node = DirectCast(Parse(text).ObjectTree.FindDescendantNode(offset), ObjectNodeProcedure)
+        Dim unit = node.Procedure.CompileUnit
+
+        unit.AnalyzeLine(line, OffsetOf(text, line))
+        Dim functionCall = unit.SyntaxNodeLine.GetNodeBeforeOffset(NodeType.FunctionCall, offset)
+        Assert.Equal("Check", functionCall.Tokens(0).Identity.Entity.Name)
+        Assert.Equal(1, functionCall.Tokens.Where(Function(t) t.Id = TokenId.Comma AndAlso t.StartOffset < offset).Count())
+        unit.AnalyzeLine("    Add@1(Amount@1000 : Integer);", OffsetOf(text, "    Add@1"))
+        Assert.Null(unit.SyntaxNodeLine)
     End Sub
 
     <Theory>

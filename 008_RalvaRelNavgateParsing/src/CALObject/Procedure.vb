@@ -213,7 +213,7 @@ Namespace CALObject
                     Return False
             End Select
 
-            Me.CodeRange.StartLocation = reader.Location + 1
+            Me.CodeRange.StartLocation = reader.Location
             Do
                 If reader.AtLineEnd() Then
                     codeText.AppendLine("")

@@ -267,6 +267,7 @@ Namespace Compiler
 #Region "   Intellisense And Other Code Assistance"
     Public Sub AnalyzeLine(line As String, offset As Integer)
       Dim token As Tokens.IToken = Nothing
+      SyntaxNodeLine = Nothing
       If SyntaxNodeMain Is Nothing Then Return
       ' The line is tokenized on its own, so its offsets start at zero and are shifted below.
       Dim lineCursor As New SourceCursor(line & StaticInitializer.awo("25"))

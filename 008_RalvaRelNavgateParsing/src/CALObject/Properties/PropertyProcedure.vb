@@ -35,7 +35,7 @@ Namespace CALObject.Properties
                 Return
             End If
 
-            Procedure.CodeRange.StartLocation = reader.Location + 1
+            Procedure.CodeRange.StartLocation = reader.Location
             Do
                 If reader.AtLineEnd() Then
                     buf.AppendLine("")
