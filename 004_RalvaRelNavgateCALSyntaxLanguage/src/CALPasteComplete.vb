@@ -28,6 +28,7 @@ Public NotInheritable Class CALPasteComplete
         End If
 
         Dim pasteOffset As Integer = CALFunctions.NewOffset(_e.View.CurrentSnapshot, _snapshot, _e.View.Selection.StartOffset)
+        If GetProcedure.ProcedureAt(_snapshot, pasteOffset) Is Nothing Then Return
         Dim indent As Integer = IndentProvider.GetIndentAmount(New TextSnapshotOffset(_snapshot, pasteOffset), 0)
 
         ' The smallest indent of the following non-empty lines is the block's own indent.

@@ -34,16 +34,16 @@ Public NotInheritable Class DocumentUpdater
     End Sub
 
     ''' <summary>
-    ''' Replaces the whole document with newCode. The text is compared in CRLF form, so a text
-    ''' that differs only in line endings still gets rewritten.
+    ''' Replaces the whole document with newCode. The texts are compared with LF line breaks, as
+    ''' the editor counts offsets.
     ''' </summary>
     Public Sub New(textDocument As ITextDocument, newCode As String)
         _currentSnapshot = textDocument.CurrentSnapshot
         _containerSnapshot = textDocument.CurrentSnapshot
-        _currentContainerText = _currentSnapshot.GetText(LineTerminator.CarriageReturnNewline)
+        _currentContainerText = _currentSnapshot.GetText(LineTerminator.Newline)
         _actualStartOffset = 0
         _actualEndOffset = _currentSnapshot.Length
-        _newContainerText = Replace(newCode, vbLf, vbCrLf)
+        _newContainerText = Replace(newCode, vbCrLf, vbLf)
         If _currentContainerText <> _newContainerText Then
             AddTextChange()
             ApplyTextChanges(True)
@@ -149,10 +149,11 @@ Public NotInheritable Class DocumentUpdater
                 _actualEndOffset = CALFunctions.NewOffset(_containerSnapshot, _currentSnapshot, .Range.EndLocation.Offset + 1) - 1
             End If
         End With
-        _currentContainerText = Mid(_currentSnapshot.GetText(LineTerminator.CarriageReturnNewline), _actualStartOffset + 1, _actualEndOffset - _actualStartOffset)
+        _currentContainerText = Mid(_currentSnapshot.GetText(LineTerminator.Newline), _actualStartOffset + 1, _actualEndOffset - _actualStartOffset)
     End Sub
 
     Private Sub AddTextChange()
+        _newContainerText = Replace(_newContainerText, vbCrLf, vbLf)
         If _currentContainerText = _newContainerText Then
             Return
         End If

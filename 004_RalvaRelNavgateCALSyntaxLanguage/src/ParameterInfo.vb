@@ -35,7 +35,7 @@ Partial Public NotInheritable Class ParameterInfo
     Dim currentParser As Parser = EditorFunctions.GetParser(e)
     If currentParser IsNot Nothing Then
       If currentParser.ObjectTree IsNot Nothing Then
-        Dim n As IObjectNode = currentParser.ObjectTree.FindDescendantNode(o)
+        Dim n As IObjectNode = currentParser.ObjectTree.FindDescendantNode(EditorFunctions.GetParseData(e).OldOffset(e, o))
         If n IsNot Nothing Then
           Return getParameterinfoAsync(n, e, o, s)
         End If
@@ -63,7 +63,7 @@ Partial Public NotInheritable Class ParameterInfo
     ' offsets line up with snapshot offsets.
     e.AnalyzeLine(reader.SnapshotLine.Text, reader.SnapshotLine.StartOffset)
     Dim mainNode As ISyntaxNode = e.SyntaxNodeLine
-    Dim node As ISyntaxNode = mainNode.GetNodeBeforeOffset(NodeType.FunctionCall, offset)
+    Dim node As ISyntaxNode = mainNode?.GetNodeBeforeOffset(NodeType.FunctionCall, offset)
     If node Is Nothing Then
       Return Nothing
     End If

@@ -42,6 +42,7 @@ Partial Public NotInheritable Class ShowFindReferences
         If _parser Is Nothing Then
             Return Nothing
         End If
+        o = EditorFunctions.GetParseData(e).OldOffset(e, o)
 
         If _parser.ObjectTree Is Nothing Then
             Return _StoreWhereUsed(e, o)

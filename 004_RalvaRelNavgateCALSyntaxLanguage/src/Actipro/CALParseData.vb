@@ -33,7 +33,8 @@ Public NotInheritable Class CALParseData
     End Sub
 
     ''' <summary>
-    ''' Parses the snapshot's text (CRLF, ANSI, as the editor hands text to the parser elsewhere).
+    ''' Parses the snapshot's text (ANSI) with LF line breaks, as the editor counts offsets, so the
+    ''' parser's offsets are offsets in the snapshot.
     ''' The messages carry the document's hash code and dock site, which the error list filters on.
     ''' </summary>
     Sub New(ByVal document As CALEditorDocument, ByVal snapshot2 As ITextSnapshot)
@@ -41,7 +42,7 @@ Public NotInheritable Class CALParseData
         Me.Parser = New Parser()
         Me.Parser.DocumentId = document.GetHashCode()
         Me.Parser.DockSiteId = document.DockSiteId
-        Me.Parser.CALCode = System.Text.Encoding.Default.GetBytes(snapshot2.GetText(LineTerminator.CarriageReturnNewline))
+        Me.Parser.CALCode = System.Text.Encoding.Default.GetBytes(snapshot2.GetText(LineTerminator.Newline))
         Me.Parser.Parse()
 
         document.Objs = Me.Parser.Objs
