@@ -27,6 +27,7 @@ namespace ActiproSoftware.Windows.Controls.PropertyGrid
         public static readonly RoutedCommand ShowPropertyDialogCommand = new RoutedCommand();
         public static readonly DependencyProperty IsCategorizedProperty = DependencyProperty.Register("IsCategorized", typeof(bool), typeof(PropertyGrid));
         public static readonly DependencyProperty SelectedObjectProperty = DependencyProperty.Register("SelectedObject", typeof(object), typeof(PropertyGrid));
+        public static readonly DependencyProperty DataFactoryProperty = DependencyProperty.Register("DataFactory", typeof(IDataFactory), typeof(PropertyGrid));
 
         public bool IsCategorized
         {
@@ -38,6 +39,12 @@ namespace ActiproSoftware.Windows.Controls.PropertyGrid
         {
             get { return GetValue(SelectedObjectProperty); }
             set { SetValue(SelectedObjectProperty, value); }
+        }
+
+        public IDataFactory DataFactory
+        {
+            get { return (IDataFactory)GetValue(DataFactoryProperty); }
+            set { SetValue(DataFactoryProperty, value); }
         }
 
         public bool CreateRowDefinitionsOnRefresh { get; set; }
