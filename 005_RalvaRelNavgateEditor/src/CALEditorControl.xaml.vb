@@ -211,6 +211,7 @@ Public NotInheritable Class CALEditor
         ' Focusing the editor ends any grid-driven update, so caret moves schedule grid refreshes
         ' again.
         Me.UpdateFromProperties = False
+        Me.CALEditorDocument.SetUpdatePropertiesTimer()
 
         Me.CALDockSite.UpdateModifiedChanged(Me, Nothing)
     End Sub
@@ -245,6 +246,7 @@ Public NotInheritable Class CALEditor
 
         If Not IsNothing(Me.CALEditorDocument) AndAlso parseData IsNot Nothing Then
             GlobalVariables.AddErrors(parseData.Errors, Me.CALEditorDocument)
+            Me.CALEditorDocument.SetUpdatePropertiesTimer()
             ' WaitForAnswer is cleared before ForceParse. A parse result raised from ForceParse
             ' then takes the Else branch instead of processing requests again.
             If ReferenceManager.WaitForAnswer Then
