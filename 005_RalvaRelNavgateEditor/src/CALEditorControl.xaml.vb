@@ -67,6 +67,7 @@ Public NotInheritable Class CALEditor
     Private ReadOnly _commandPrint As CommandPrint = New CommandPrint(Me)
     Private _addParseRequest As Boolean = True
     Private ReadOnly _updatePropertiesTimer As DispatcherTimer = New DispatcherTimer()
+    Private Shared ReadOnly ZoomLevelDescriptor As DependencyPropertyDescriptor = DependencyPropertyDescriptor.FromProperty(ActiproSoftware.Windows.Controls.SyntaxEditor.SyntaxEditor.ZoomLevelProperty, GetType(ActiproSoftware.Windows.Controls.SyntaxEditor.SyntaxEditor))
     Public Property CALEditorDocument As CALEditorDocument
     Dim _UpdateFromProperties As Boolean
     Dim _CodeLoaded As Boolean
@@ -107,7 +108,15 @@ Public NotInheritable Class CALEditor
         Me.CALSyntaxEditor.ZoomAnimationDuration = New Duration()
         Me.CALSyntaxEditor.ZoomLevel = GlobalVariables.ZoomLevel
         Me.CALSyntaxEditor.ZoomAnimationDuration = New Duration(TimeSpan.FromMilliseconds(150))
+        ZoomLevelDescriptor.AddValueChanged(Me.CALSyntaxEditor, AddressOf ZoomLevelChanged)
 
+    End Sub
+
+    ''' <summary>
+    ''' The user's own zoom (Ctrl+wheel) becomes the level that is saved and given to new editors.
+    ''' </summary>
+    Private Sub ZoomLevelChanged(sender As Object, e As EventArgs)
+        GlobalVariables.ZoomLevel = Me.CALSyntaxEditor.ZoomLevel
     End Sub
 #End Region
 
@@ -798,6 +807,7 @@ Public NotInheritable Class CALEditor
         System.Windows.Data.BindingOperations.ClearBinding(NavigableSymbolSelector, ActiproSoftware.Windows.Controls.SyntaxEditor.Primitives.NavigableSymbolSelector.SyntaxEditorProperty)
 
         Me.InputBindings.Clear()
+        ZoomLevelDescriptor.RemoveValueChanged(Me.CALSyntaxEditor, AddressOf ZoomLevelChanged)
         Me.CALEditorDocument.CleanUp()
 
         GC.Collect()

@@ -20,7 +20,12 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
         public IHitTestResult HitTest(Point location) { return null; }
         public IEditorDocument Document { get; set; }
         public Duration ZoomAnimationDuration { get; set; }
-        public double ZoomLevel { get; set; }
+        public static readonly DependencyProperty ZoomLevelProperty = DependencyProperty.Register("ZoomLevel", typeof(double), typeof(SyntaxEditor));
+        public double ZoomLevel
+        {
+            get { return (double)GetValue(ZoomLevelProperty); }
+            set { SetValue(ZoomLevelProperty, value); }
+        }
         public string Text { get; set; }
         public IIntelliPromptManager IntelliPrompt { get { return null; } }
         public ICaret Caret { get { return null; } }
