@@ -141,7 +141,12 @@ Public NotInheritable Class CALDockSite
         AddHandler editor.OpenSearchControl, AddressOf EditorOpenSearchControl
         AddHandler editor.EscapeKeyDown, AddressOf EditorEscapeKeyDown
         If position IsNot Nothing Then
-            AddHandler editor.Loaded, Sub() editor.GotoPosition(position.Line, position.Character, True)
+            Dim goToPosition As RoutedEventHandler = Nothing
+            goToPosition = Sub()
+                               RemoveHandler editor.Loaded, goToPosition
+                               editor.GotoPosition(position.Line, position.Character, True)
+                           End Sub
+            AddHandler editor.Loaded, goToPosition
         End If
 
         _calEditorControls.Add(editor)
