@@ -394,7 +394,7 @@ Public NotInheritable Class CALDockSite
             AddToolWindow("Check Guidelines", _checkGuidelinesView)
         End If
         Dim editor As CALEditor = EditorOfObject(objectType, objectNo)
-        Dim entry As New ObjectManagerCheckGuidelinesEntry(Me, editor?.CALEditorDocument, objectName, displayLine, displayCharacter, comment, type, commentNo, known, critical)
+        Dim entry As New ObjectManagerCheckGuidelinesEntry(Me, editor?.CALEditorDocument, objectName, displayLine, displayCharacter, comment, type, commentNo, known, critical) With {.ObjectType = objectType, .ObjectNo = objectNo}
         _checkGuidelinesView.AddEntry(entry)
         If editor IsNot Nothing Then editor.CALEditorDocument.AddBookmark(entry.DisplayLine - 1, entry.Comment)
     End Sub
