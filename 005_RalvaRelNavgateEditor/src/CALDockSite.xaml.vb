@@ -333,12 +333,27 @@ Public NotInheritable Class CALDockSite
         If editor IsNot Nothing Then editor.GotoPosition(e.WhereUsedItem.DisplayLine - 1, e.WhereUsedItem.DisplayCharacter - 1, True)
     End Sub
 
+    ''' <summary>
+    ''' An entry whose document is not open is opened as go to definition opens an object, and
+    ''' the entry takes the object's document.
+    ''' </summary>
     Private Sub ObjectManagerEntryDoubleClick(sender As Object, e As ObjectManagerWindowEventArgs)
-        Dim editor As CALEditor = ActivateDocument(e.ObjectManagerToolWindowEntry.DocumentId)
-        If editor IsNot Nothing Then
-            Dim position As ActiproSoftware.Text.TextPosition = e.ObjectManagerToolWindowEntry.NewTextPosition(editor.CALEditorDocument.CurrentSnapshot)
-            editor.GotoPosition(position.Line, position.Character, True)
+        Dim entry As IObjectManagerToolWindowEntry = e.ObjectManagerToolWindowEntry
+        Dim editor As CALEditor = ActivateDocument(entry.DocumentId)
+        If editor Is Nothing Then
+            editor = EditorOfObject(entry.ObjectType, entry.ObjectNo)
+            If editor Is Nothing Then
+                Dim calCode As String = ParseEvents.GetCALCode(New InfoRequestEventArgs(InfoRequestType.CALCode, entry.ObjectType, entry.ObjectNo))
+                If String.IsNullOrEmpty(calCode) Then Return
+                OpenDocument(calCode, New Parsing.Navigate.Position(entry.DisplayLine - 1, entry.DisplayCharacter - 1))
+                entry.SetNewEditorDocument(ActiveCALEditor.CALEditorDocument)
+                Return
+            End If
+            entry.SetNewEditorDocument(editor.CALEditorDocument)
+            editor.DocumentWindow.Activate()
         End If
+        Dim position As ActiproSoftware.Text.TextPosition = entry.NewTextPosition(editor.CALEditorDocument.CurrentSnapshot)
+        editor.GotoPosition(position.Line, position.Character, True)
     End Sub
 
     ''' <summary>
