@@ -141,7 +141,12 @@ Public NotInheritable Class CALDockSite
         AddHandler editor.OpenSearchControl, AddressOf EditorOpenSearchControl
         AddHandler editor.EscapeKeyDown, AddressOf EditorEscapeKeyDown
         If position IsNot Nothing Then
-            AddHandler editor.Loaded, Sub() editor.GotoPosition(position.Line, position.Character, True)
+            Dim goToPosition As RoutedEventHandler = Nothing
+            goToPosition = Sub()
+                               RemoveHandler editor.Loaded, goToPosition
+                               editor.GotoPosition(position.Line, position.Character, True)
+                           End Sub
+            AddHandler editor.Loaded, goToPosition
         End If
 
         _calEditorControls.Add(editor)
@@ -328,12 +333,27 @@ Public NotInheritable Class CALDockSite
         If editor IsNot Nothing Then editor.GotoPosition(e.WhereUsedItem.DisplayLine - 1, e.WhereUsedItem.DisplayCharacter - 1, True)
     End Sub
 
+    ''' <summary>
+    ''' An entry whose document is not open is opened as go to definition opens an object, and
+    ''' the entry takes the object's document.
+    ''' </summary>
     Private Sub ObjectManagerEntryDoubleClick(sender As Object, e As ObjectManagerWindowEventArgs)
-        Dim editor As CALEditor = ActivateDocument(e.ObjectManagerToolWindowEntry.DocumentId)
-        If editor IsNot Nothing Then
-            Dim position As ActiproSoftware.Text.TextPosition = e.ObjectManagerToolWindowEntry.NewTextPosition(editor.CALEditorDocument.CurrentSnapshot)
-            editor.GotoPosition(position.Line, position.Character, True)
+        Dim entry As IObjectManagerToolWindowEntry = e.ObjectManagerToolWindowEntry
+        Dim editor As CALEditor = ActivateDocument(entry.DocumentId)
+        If editor Is Nothing Then
+            editor = EditorOfObject(entry.ObjectType, entry.ObjectNo)
+            If editor Is Nothing Then
+                Dim calCode As String = ParseEvents.GetCALCode(New InfoRequestEventArgs(InfoRequestType.CALCode, entry.ObjectType, entry.ObjectNo))
+                If String.IsNullOrEmpty(calCode) Then Return
+                OpenDocument(calCode, New Parsing.Navigate.Position(entry.DisplayLine - 1, entry.DisplayCharacter - 1))
+                entry.SetNewEditorDocument(ActiveCALEditor.CALEditorDocument)
+                Return
+            End If
+            entry.SetNewEditorDocument(editor.CALEditorDocument)
+            editor.DocumentWindow.Activate()
         End If
+        Dim position As ActiproSoftware.Text.TextPosition = entry.NewTextPosition(editor.CALEditorDocument.CurrentSnapshot)
+        editor.GotoPosition(position.Line, position.Character, True)
     End Sub
 
     ''' <summary>
@@ -389,7 +409,7 @@ Public NotInheritable Class CALDockSite
             AddToolWindow("Check Guidelines", _checkGuidelinesView)
         End If
         Dim editor As CALEditor = EditorOfObject(objectType, objectNo)
-        Dim entry As New ObjectManagerCheckGuidelinesEntry(Me, editor?.CALEditorDocument, objectName, displayLine, displayCharacter, comment, type, commentNo, known, critical)
+        Dim entry As New ObjectManagerCheckGuidelinesEntry(Me, editor?.CALEditorDocument, objectName, displayLine, displayCharacter, comment, type, commentNo, known, critical) With {.ObjectType = objectType, .ObjectNo = objectNo}
         _checkGuidelinesView.AddEntry(entry)
         If editor IsNot Nothing Then editor.CALEditorDocument.AddBookmark(entry.DisplayLine - 1, entry.Comment)
     End Sub
