@@ -68,6 +68,7 @@ Public Class WriterTests
     BEGIN
     {
       Ledger entries:
+
         posted only.
     }
     END.
@@ -141,6 +142,17 @@ Public Class WriterTests
         Assert.Equal(3, DirectCast(again, IPropertyContainer).Properties.Count)
         Assert.Equal({2, 1}, DirectCast(again, ISectionContainer).Sections.Select(Function(s) s.Elements.Count))
         Assert.Contains(expected, Function(line) line.EndsWith("=ENUCust" & ChrW(4) & "No."))
+    End Sub
+
+    <Fact>
+    Public Sub BlankLinesOutlastTheCollapseOfCrLfLineBreaks()
+        Dim read As Obj = ParseHelper.Parse(Table).Objs(0)
+        ' As GetCal writes on Windows: CRLF line breaks, two of them collapsed into one.
+        Dim text As String = Replace(Replace(DirectCast(read, IPropertyContainer).GetCal(), vbLf, vbCrLf), vbCrLf & vbCrLf, vbCrLf)
+
+        Dim again As Obj = ParseHelper.Parse(text).Objs(0)
+
+        Assert.Equal(Describe(read), Describe(again))
     End Sub
 
     <Fact>

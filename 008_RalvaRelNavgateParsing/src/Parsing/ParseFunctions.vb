@@ -72,18 +72,17 @@ Public Module ParseFunctions
         Return System.Net.WebUtility.HtmlEncode(text)
     End Function
 
-    ''' <summary>   Writes the lines of a procedure body, indented by startPos.   </summary>
+    ''' <summary>
+    ''' Writes the lines of a procedure body, indented by startPos. A blank line keeps the indentation
+    ''' too, so that Obj.GetCal's collapse of two line breaks into one leaves it.
+    ''' </summary>
     Friend Sub WriteCode(codeBuilder As CodeBuilder, code As String, startPos As Integer)
         If String.IsNullOrEmpty(code) Then Return
         Dim lines As String() = Split(Replace(code, vbCrLf, vbLf), vbLf)
         ' The last line break ends the body: the empty text after it is no line.
         Dim lastLine As Integer = If(Right(code, 1) = vbLf, lines.Length - 2, lines.Length - 1)
         For index As Integer = 0 To lastLine
-            If lines(index) = "" Then
-                codeBuilder.Code.AppendLine("")
-            Else
-                codeBuilder.Code.AppendLine(Space(startPos + 2) & lines(index))
-            End If
+            codeBuilder.Code.AppendLine(Space(startPos + 2) & lines(index))
         Next
     End Sub
 
