@@ -94,6 +94,7 @@ Partial Friend NotInheritable Class ObjectEntry
             Dim node As PageNode = NodeCache.Node(Me._objectNo)
             Me._objectName = node.Name
             Me._publicMembers = node.Members()
+            Me._keys = node.Keys
             Me._entity = NewEntity(Me._objectType, Me._objectNo, node.Name, Me._publicMembers)
             Me._number = Me._objectNo
             Me._flag1 = True
@@ -131,6 +132,7 @@ Partial Friend NotInheritable Class ObjectEntry
         Me._objectName = obj.Name
         Me._publicMembers = New Members
         Me._keys = New KeyCollection
+        node.Keys = Me._keys
         For Each section As ISection In obj.Sections
             For Each element As IElement In section.Elements
                 If section.SectionId = SectionType.Fields AndAlso TypeOf element Is ElementField Then

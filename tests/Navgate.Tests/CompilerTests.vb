@@ -144,4 +144,15 @@ Public Class CompilerTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub KeysOfAReadTableAnswerAfterTheCacheIsCleared()
+        Parse(ReaderTests.Table)
+        ReferenceBox.ClearCache()
+
+        ' The codeunit's record loads the table from the tables kept through the clear.
+        ParseHelper.Parse(Codeunit)
+
+        Assert.Equal("No.", Assert.Single(ReferenceManager.GetKeys(50000).Keys).Name)
+    End Sub
+
 End Class

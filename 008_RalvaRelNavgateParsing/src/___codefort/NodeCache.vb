@@ -1,7 +1,7 @@
 Imports RalvaRel.Navgate.Parsing
 Namespace Global.___codefort
 ''' <summary>
-''' The tables read so far (name and fields), kept when ReferenceBox clears its cache: Nodes by
+''' The tables read so far (name, fields and keys), kept when ReferenceBox clears its cache: Nodes by
 ''' table no., Indexes the table no. by name.
 ''' </summary>
 Partial Friend NotInheritable Class NodeCache

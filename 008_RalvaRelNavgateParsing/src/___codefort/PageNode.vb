@@ -9,6 +9,11 @@ Partial Friend NotInheritable Class PageNode
     Public Property Context As Int32
 
     ''' <summary>
+    ''' The keys of the table, kept with it when ReferenceBox clears its cache.
+    ''' </summary>
+    Public Property Keys As RalvaRel.Navgate.Parsing.References.KeyCollection
+
+    ''' <summary>
     ''' The node as a table entity.
     ''' </summary>
     Public Function ToEntity() As IEntity
