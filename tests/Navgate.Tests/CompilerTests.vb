@@ -1,3 +1,4 @@
+Imports RalvaRel.Navgate.Parsing.CALObject.Sections
 Imports RalvaRel.Navgate.Parsing.Events
 Imports RalvaRel.Navgate.Parsing.References
 Imports RalvaRel.Navgate.Parsing.References.Entities
@@ -99,6 +100,17 @@ Public Class CompilerTests
         Dim field = parser.GetIdentifierEntity(OffsetOf(text, "Name := ""No."""))
         Assert.Equal(EntityType.Field, field.EntityType)
         Assert.Equal("Name", field.Name)
+    End Sub
+
+    <Fact>
+    Public Sub SelectionGivesTheInnermostContainersItTouches()
+        Dim text = ReaderTests.Table & Codeunit
+        Dim parser = Parse(text)
+        Dim fields = DirectCast(parser.Objs(0), ISectionContainer).GetSectionBySectionType(SectionType.Fields).Elements
+        Dim name = OffsetOf(text, "Name                ;")
+
+        Assert.Same(fields(1), Assert.Single(parser.ActivePropertyContainers(name, OffsetOf(text, "Full name"))))
+        Assert.Equal(fields, parser.ActivePropertyContainers(OffsetOf(text, "No.                 ;"), name))
     End Sub
 
     <Theory>

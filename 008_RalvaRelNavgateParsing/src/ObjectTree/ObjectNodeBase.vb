@@ -14,14 +14,16 @@ Namespace ObjectTree
         End Sub
 
         ''' <summary>
-        ''' Adds every descendant whose range overlaps startOffset to endOffset to nodes, parents
-        ''' before their children.
+        ''' Adds to nodes the innermost descendants with a property container whose range overlaps
+        ''' startOffset to endOffset: a node only when none of its overlapping descendants was added,
+        ''' as the caret takes the container of the innermost node.
         ''' </summary>
         Friend Sub akz(startOffset As Integer, endOffset As Integer, nodes As Collection(Of ObjectNodeBase))
             For Each child As ObjectNodeBase In Children
                 If child.StartOffset <= endOffset AndAlso child.EndOffset >= startOffset Then
-                    nodes.Add(child)
+                    Dim count As Integer = nodes.Count
                     child.akz(startOffset, endOffset, nodes)
+                    If nodes.Count = count AndAlso child.PropertyContainer IsNot Nothing Then nodes.Add(child)
                 End If
             Next
         End Sub
