@@ -74,13 +74,15 @@ Public Class EditingTests
         Assert.Empty(again.CodeMessages.Messages)
         Assert.Equal({"Procedure", "Procedure2"}, again.Objs(0).Procedures.Select(Function(p) p.Name))
         Assert.Equal({"Counter", added.Name}, again.Objs(0).Variables.Select(Function(v) v.Name))
-        ' A third variable of one kind finds its name too, added as the editor does: to the object
-        ' read from the text written after the last add.
+        ' The second and third variable of one kind get names of their own too, added as the editor
+        ' does: to the object read from the text written after the last add.
         Dim current As Obj = again.Objs(0)
         For Each count In {3, 4}
             Call New AddElementVariable(current, VariableType.GlobalVariable).Execute()
-            current = ParseHelper.Parse(DirectCast(current, IPropertyContainer).GetCal()).Objs(0)
-            Assert.Equal(count, current.Variables.Count)
+            Dim parser = ParseHelper.Parse(DirectCast(current, IPropertyContainer).GetCal())
+            Assert.Empty(parser.CodeMessages.Messages)
+            current = parser.Objs(0)
+            Assert.Equal(count, current.Variables.Select(Function(v) v.Name.ToUpper()).Distinct().Count())
         Next
     End Sub
 

@@ -66,8 +66,7 @@ Public NotInheritable Class AddElementVariable
 
     Public Shared Function NewName(ByVal variableContainer As CALObject.Variables.IVariableContainer, ByVal header2 As String) As String
         Dim newCounter As Integer = 1
-        ' The search ends where the next counter gives the same name (a format that shows no counter).
-        Do While NameExists(variableContainer, NewName(header2, newCounter)) AndAlso NewName(header2, newCounter + 1) <> NewName(header2, newCounter)
+        Do While NameExists(variableContainer, NewName(header2, newCounter))
             newCounter += 1
         Loop
         Return NewName(header2, newCounter)
@@ -76,7 +75,10 @@ Public NotInheritable Class AddElementVariable
     Private Shared Function NewName(ByVal header As String, ByVal counter As Integer) As String
         If counter = 1 Then Return header
 
-        Return String.Format("D" & ChrW(15) & "BD" & ChrW(14) & "B", header, counter)
+        Dim name As String = String.Format("D" & ChrW(15) & "BD" & ChrW(14) & "B", header, counter)
+        ' A name that the format gives without the counter is the header and the counter, as
+        ' AddElementProcedure names, so that each counter gives another name.
+        Return If(name.EndsWith(CStr(counter)), name, header & CStr(counter))
     End Function
 
     Private Shared Function NameExists(ByVal variableContainer As CALObject.Variables.IVariableContainer, ByVal name As String) As Boolean
