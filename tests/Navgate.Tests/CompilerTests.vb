@@ -42,6 +42,10 @@ Public Class CompilerTests
             Cust.Name := Cust.""No."";
         END;
       UNTIL NOT (Total > 10);
+      IF Cust.GET(Amount) THEN
+        MESSAGE(Cust.Name);
+      Total := ROUND(Total, 1);
+      Cust.MODIFY;
       Cust.Check(Total);
     END;
 
@@ -85,6 +89,26 @@ Public Class CompilerTests
         Dim message = Assert.Single(parser.CodeMessages.Messages)
         AssertAt(text, OffsetOf(text, "Totl"), message)
         Assert.Equal("Unknown identifier 'Totl'.", message.Description)
+    End Sub
+
+    <Fact>
+    Public Sub SystemAndRecordFunctionsBindAndAMisspeltMemberIsReported()
+        Dim text = ReaderTests.Table & Codeunit.Replace("MESSAGE(Cust.Name)", "MESSAGE(Cust.Nme)")
+        Dim parser = Parse(text)
+
+        Dim message = Assert.Single(parser.CodeMessages.Messages)
+        AssertAt(text, OffsetOf(text, "Nme"), message)
+        Assert.Equal("Unknown identifier 'Nme'.", message.Description)
+        For Each name In {"MESSAGE", "ROUND", "GET", "MODIFY"}
+            Assert.Equal(EntityType.SystemFunction, parser.GetIdentifierEntity(OffsetOf(text, name)).EntityType)
+        Next
+        ' A record function carries the record it is called on, whose value names the table.
+        Dim record = parser.GetIdentifierToken(OffsetOf(text, "GET")).Identity.Instance.Entity.ReturnValue
+        Assert.Equal(RalvaRel.Navgate.Parsing.CALObject.ValueType.Record, record.ValueType)
+        Assert.Equal(50000, record.ObjectNo)
+        ' Where the table is not known, neither are its fields: the member is not reported.
+        Dim unknown = Parse(Codeunit.Replace("Record 50000", "Record 50999").Replace("Cust.Name", "Cust.Nme"))
+        Assert.DoesNotContain(unknown.CodeMessages.Messages, Function(m) m.Description.Contains("Nme"))
     End Sub
 
     <Fact>

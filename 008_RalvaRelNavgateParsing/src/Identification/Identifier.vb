@@ -86,16 +86,25 @@ Namespace Identification
 
         ''' <summary>
         ''' Binds a name of the code. A member name (after a period) is looked up in what the
-        ''' designator before it stands for; a first name in the with and data item scopes, innermost
-        ''' first, then in the locals and the globals. A first name found nowhere is reported.
+        ''' designator before it stands for, and carries the designator as its instance; a first name
+        ''' in the with and data item scopes, innermost first, then in the locals and the globals. A
+        ''' first name found nowhere is reported, and so is a member name where all the members of the
+        ''' designator are known.
         ''' </summary>
         Friend Shared Sub Assign(cu As CompileUnit, token As IToken)
             Dim glued As SyntaxNodeGlued = TryCast(cu.CurrentNode, SyntaxNodeGlued)
             Dim entity As IEntity
             If glued IsNot Nothing AndAlso glued.GlueToken IsNot Nothing Then
                 If glued.GlueToken.Id = TokenId.DoubleColon Then Return
-                entity = FindMember(glued.ParentNode.NodeToken.Identity, token.Text)
-                If entity IsNot Nothing Then BindEntity(entity, token)
+                Dim designator As Identity = glued.ParentNode.NodeToken.Identity
+                Dim known As Boolean
+                entity = FindMember(designator, token.Text, known)
+                If entity IsNot Nothing Then
+                    BindEntity(entity, token)
+                    If designator.Entity IsNot Nothing Then token.Identity.Instance = New Instance With {.Name = designator.Entity.Name, .Entity = designator.Entity}
+                ElseIf known Then
+                    cu.AddMessage(token, String.Format(ErrorLang.UnknownIdentifier, token.Text))
+                End If
                 Return
             End If
             Dim layers = cu.ActiveParseObject.Scope.Indentations
@@ -126,18 +135,22 @@ Namespace Identification
         ''' <summary>
         ''' The member of what the identity stands for: a member of its entity, a public member of
         ''' the object its value refers to, or a member of its value type from the specification.
+        ''' known tells whether the specification lists members of the value type and the object's
+        ''' members, where it refers to one, are known.
         ''' </summary>
-        Private Shared Function FindMember(identity As Identity, name As String) As IEntity
+        Private Shared Function FindMember(identity As Identity, name As String, Optional ByRef known As Boolean = False) As IEntity
             If identity Is Nothing Then Return Nothing
             Dim found As IEntity = Nothing
             If identity.Entity IsNot Nothing Then found = identity.Entity.GetAnyMember(name)
             Dim value As Value = identity.ReturnValue
             If found IsNot Nothing OrElse value Is Nothing Then Return found
+            Dim typeMembers As Members = SystemFunctionManager.GetMembersByValueType(value.ValueType)
+            known = typeMembers IsNot Nothing
             If value.ObjectNo <> 0 AndAlso value.ValueType > ValueType.None AndAlso value.ValueType < ValueType.Action Then
                 Dim objectMembers As Members = ReferenceManager.GetPublicMembers(CInt(value.ValueType), value.ObjectNo)
                 If objectMembers IsNot Nothing Then found = objectMembers.FindEntity(name)
+                known = known AndAlso objectMembers IsNot Nothing
             End If
-            Dim typeMembers As Members = SystemFunctionManager.GetMembersByValueType(value.ValueType)
             If found Is Nothing AndAlso typeMembers IsNot Nothing Then found = typeMembers.FindEntity(name)
             Return found
         End Function
