@@ -81,24 +81,23 @@ Public Class CompilerTests
         Assert.Equal(2, parser.ObjectTree.Children.Count)
     End Sub
 
-    <Fact>
-    Public Sub UndeclaredIdentifierGivesMessageAtIt()
-        Dim text = ReaderTests.Table & Codeunit.Replace("Total := Total + Amount;", "Total := Totl + Amount;")
+    <Theory>
+    <InlineData("Total := Total + Amount;", "Total := Totl + Amount;", "Totl")>
+    <InlineData("MESSAGE(Cust.Name)", "MESSAGE(Cust.Nme)", "Nme")>
+    Public Sub UnknownNameGivesMessageAtIt(statement As String, faulty As String, name As String)
+        Dim text = ReaderTests.Table & Codeunit.Replace(statement, faulty)
         Dim parser = Parse(text)
 
         Dim message = Assert.Single(parser.CodeMessages.Messages)
-        AssertAt(text, OffsetOf(text, "Totl"), message)
-        Assert.Equal("Unknown identifier 'Totl'.", message.Description)
+        AssertAt(text, OffsetOf(text, name), message)
+        Assert.Equal($"Unknown identifier '{name}'.", message.Description)
     End Sub
 
     <Fact>
-    Public Sub SystemAndRecordFunctionsBindAndAMisspeltMemberIsReported()
-        Dim text = ReaderTests.Table & Codeunit.Replace("MESSAGE(Cust.Name)", "MESSAGE(Cust.Nme)")
+    Public Sub SystemAndRecordFunctionsBindToTheirRecord()
+        Dim text = ReaderTests.Table & Codeunit
         Dim parser = Parse(text)
 
-        Dim message = Assert.Single(parser.CodeMessages.Messages)
-        AssertAt(text, OffsetOf(text, "Nme"), message)
-        Assert.Equal("Unknown identifier 'Nme'.", message.Description)
         For Each name In {"MESSAGE", "ROUND", "GET", "MODIFY"}
             Assert.Equal(EntityType.SystemFunction, parser.GetIdentifierEntity(OffsetOf(text, name)).EntityType)
         Next
