@@ -1,3 +1,4 @@
+Imports RalvaRel.Navgate.Parsing.CALObject.Sections
 Imports RalvaRel.Navgate.Parsing.Compiler.SyntaxNodes
 Imports RalvaRel.Navgate.Parsing.Compiler.Tokens
 Imports RalvaRel.Navgate.Parsing.Events
@@ -44,6 +45,10 @@ Public Class CompilerTests
             Cust.Name := Cust.""No."";
         END;
       UNTIL NOT (Total > 10);
+      IF Cust.GET(Amount) THEN
+        MESSAGE(Cust.Name);
+      Total := ROUND(Total, 1);
+      Cust.MODIFY;
       Cust.Check(Total);
     END;
 
@@ -79,14 +84,33 @@ Public Class CompilerTests
         Assert.Equal(2, parser.ObjectTree.Children.Count)
     End Sub
 
-    <Fact>
-    Public Sub UndeclaredIdentifierGivesMessageAtIt()
-        Dim text = ReaderTests.Table & Codeunit.Replace("Total := Total + Amount;", "Total := Totl + Amount;")
+    <Theory>
+    <InlineData("Total := Total + Amount;", "Total := Totl + Amount;", "Totl")>
+    <InlineData("MESSAGE(Cust.Name)", "MESSAGE(Cust.Nme)", "Nme")>
+    Public Sub UnknownNameGivesMessageAtIt(statement As String, faulty As String, name As String)
+        Dim text = ReaderTests.Table & Codeunit.Replace(statement, faulty)
         Dim parser = Parse(text)
 
         Dim message = Assert.Single(parser.CodeMessages.Messages)
-        AssertAt(text, OffsetOf(text, "Totl"), message)
-        Assert.Equal("Unknown identifier 'Totl'.", message.Description)
+        AssertAt(text, OffsetOf(text, name), message)
+        Assert.Equal($"Unknown identifier '{name}'.", message.Description)
+    End Sub
+
+    <Fact>
+    Public Sub SystemAndRecordFunctionsBindToTheirRecord()
+        Dim text = ReaderTests.Table & Codeunit
+        Dim parser = Parse(text)
+
+        For Each name In {"MESSAGE", "ROUND", "GET", "MODIFY"}
+            Assert.Equal(EntityType.SystemFunction, parser.GetIdentifierEntity(OffsetOf(text, name)).EntityType)
+        Next
+        ' A record function carries the record it is called on, whose value names the table.
+        Dim record = parser.GetIdentifierToken(OffsetOf(text, "GET")).Identity.Instance.Entity.ReturnValue
+        Assert.Equal(RalvaRel.Navgate.Parsing.CALObject.ValueType.Record, record.ValueType)
+        Assert.Equal(50000, record.ObjectNo)
+        ' Where the table is not known, neither are its fields: the member is not reported.
+        Dim unknown = Parse(Codeunit.Replace("Record 50000", "Record 50999").Replace("Cust.Name", "Cust.Nme"))
+        Assert.DoesNotContain(unknown.CodeMessages.Messages, Function(m) m.Description.Contains("Nme"))
     End Sub
 
     <Fact>
@@ -124,6 +148,17 @@ Public Class CompilerTests
         Assert.Equal(1, functionCall.Tokens.Where(Function(t) t.Id = TokenId.Comma AndAlso t.StartOffset < offset).Count())
         unit.AnalyzeLine("    Add@1(Amount@1000 : Integer);", OffsetOf(text, "    Add@1"))
         Assert.Null(unit.SyntaxNodeLine)
+    End Sub
+
+    <Fact>
+    Public Sub SelectionGivesTheInnermostContainersItTouches()
+        Dim text = ReaderTests.Table & Codeunit
+        Dim parser = Parse(text)
+        Dim fields = DirectCast(parser.Objs(0), ISectionContainer).GetSectionBySectionType(SectionType.Fields).Elements
+        Dim name = OffsetOf(text, "Name                ;")
+
+        Assert.Same(fields(1), Assert.Single(parser.ActivePropertyContainers(name, OffsetOf(text, "Full name"))))
+        Assert.Equal(fields, parser.ActivePropertyContainers(OffsetOf(text, "No.                 ;"), name))
     End Sub
 
     <Theory>
@@ -174,6 +209,17 @@ Public Class CompilerTests
         Finally
             RemoveHandler ParseEvents.InfoRequest, handler
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub KeysOfAReadTableAnswerAfterTheCacheIsCleared()
+        Parse(ReaderTests.Table)
+        ReferenceBox.ClearCache()
+
+        ' The codeunit's record loads the table from the tables kept through the clear.
+        ParseHelper.Parse(Codeunit)
+
+        Assert.Equal("No.", Assert.Single(ReferenceManager.GetKeys(50000).Keys).Name)
     End Sub
 
 End Class
