@@ -139,7 +139,7 @@ Partial Friend NotInheritable Class ObjectEntry
                     Dim field As ElementField = DirectCast(element, ElementField)
                     Dim entity As New FieldEntity With {.Name = field.Name, .Field = field, .EntityType = EntityType.Field, .ReturnValue = field.DataType(), .ObjectType = obj.ObjectType, .ObjectNo = obj.ObjectNo}
                     Me._publicMembers.AddEntity(field.Name, entity)
-                    node.Fields.Add(New FieldEntry With {.Name = field.Name, .Value = entity.ReturnValue})
+                    node.Fields.Add(New FieldEntry With {.Name = field.Name, .Value = entity.ReturnValue, .Field = field})
                 ElseIf section.SectionId = SectionType.Keys Then
                     Dim key As New EntityKey With {.Name = element.Name, .EntityType = EntityType.Key, .ObjectType = obj.ObjectType, .ObjectNo = obj.ObjectNo}
                     For Each fieldName In Split(element.Name, ",")

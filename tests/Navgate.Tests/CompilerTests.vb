@@ -212,14 +212,15 @@ Public Class CompilerTests
     End Sub
 
     <Fact>
-    Public Sub KeysOfAReadTableAnswerAfterTheCacheIsCleared()
+    Public Sub KeysAndFieldNumbersOfAReadTableAnswerAfterTheCacheIsCleared()
         Parse(ReaderTests.Table)
         ReferenceBox.ClearCache()
 
         ' The codeunit's record loads the table from the tables kept through the clear.
-        ParseHelper.Parse(Codeunit)
+        Dim parser = ParseHelper.Parse(Codeunit)
 
         Assert.Equal("No.", Assert.Single(ReferenceManager.GetKeys(50000).Keys).Name)
+        Assert.Equal(2, parser.GetIdentifierEntity(OffsetOf(Codeunit, "Name := ""No.""")).Id)
     End Sub
 
 End Class
