@@ -30,8 +30,10 @@ End Class
 Friend NotInheritable Class ObjectOutliningDefinition
     Inherits OutliningNodeDefinition
 
+    ''' <summary>Every node is collapsed when collapsing to definitions.</summary>
     Public Sub New(ByVal key As String)
         MyBase.New(key)
+        Me.IsImplementation = True
     End Sub
 
 End Class

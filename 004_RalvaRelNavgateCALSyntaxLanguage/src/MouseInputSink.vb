@@ -13,7 +13,7 @@ Friend NotInheritable Class MouseInputSink
             Return
         End If
         Dim hitTestResult As IHitTestResult = view.SyntaxEditor.HitTest(e.GetPosition(view.SyntaxEditor))
-        If hitTestResult Is Nothing OrElse hitTestResult.Type <> HitTestResultType.ViewMargin Then
+        If hitTestResult Is Nothing OrElse hitTestResult.Type <> HitTestResultType.ViewMargin OrElse hitTestResult.ViewMargin.Key <> Margins.EditorViewMarginKeys.Indicator Then
             Return
         End If
 

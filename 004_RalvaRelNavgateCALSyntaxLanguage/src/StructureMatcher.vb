@@ -198,14 +198,16 @@ Public NotInheritable Class StructureMatcher
       If Not start2 Is Nothing AndAlso Not token Is Nothing AndAlso TextEquals(token, start2) Then
          ' Token offsets belong to the parsed snapshot, so the span is made on it; the editor
          ' tracks it into the current one.
-         innerResults.Add(New StructureSpan(New TextSnapshotRange(EditorFunctions.GetParseData(snapshot).Snapshot, token.StartOffset, token.EndOffset), spanType))
+         innerResults.Add(New StructureSpan(New TextSnapshotRange(EditorFunctions.GetParseData(snapshot).Snapshot, token.StartOffset, token.EndOffset), spanType) With {.IsSource = token.StartOffset = start2.StartOffset})
       ElseIf Not start Is Nothing AndAlso Not token Is Nothing AndAlso TextEquals(token, start) Then
-         innerResults.Add(New StructureSpan(New TextSnapshotRange(EditorFunctions.GetParseData(snapshot).Snapshot, token.StartOffset, token.EndOffset), spanType))
+         innerResults.Add(New StructureSpan(New TextSnapshotRange(EditorFunctions.GetParseData(snapshot).Snapshot, token.StartOffset, token.EndOffset), spanType) With {.IsSource = token.StartOffset = start.StartOffset})
       End If
       ' A single span gives nothing to pair with, so results receive spans only once
-      ' innerResults holds two or more, and then the whole collection is added.
+      ' innerResults holds two or more, and then each span that they do not hold yet.
       If innerResults.Count > 1 Then
-         outerResults.AddRange(innerResults)
+         For i As Integer = outerResults.Count To innerResults.Count - 1
+            outerResults.Add(innerResults(i))
+         Next
       End If
 
 

@@ -1,17 +1,16 @@
 Imports ActiproSoftware.Text
-Imports ActiproSoftware.Text.Analysis
+Imports ActiproSoftware.Text.Analysis.Implementation
 
 ''' <summary>
 ''' One highlighted token span of a structure match, with the style it is drawn in.
 ''' </summary>
 Friend NotInheritable Class StructureSpan
-    Implements IStructureMatchResult
+    Inherits StructureMatchResult
 
-    Public ReadOnly Property Range As TextSnapshotRange
     Public ReadOnly Property StyleType As String
 
     Public Sub New(ByVal range2 As TextSnapshotRange, ByVal styleType2 As String)
-        Me.Range = range2
+        MyBase.New(range2)
         Me.StyleType = styleType2
     End Sub
 

@@ -426,7 +426,7 @@ Public NotInheritable Class CALDockSite
 
     Public Sub AddBreakpoint(objectType As Integer, objectNo As Integer, displayLine As Integer)
         Dim editor As CALEditor = EditorOfObject(objectType, objectNo)
-        If editor IsNot Nothing Then editor.CALEditorDocument.IndicatorManager.Breakpoints.Add(editor.CALEditorDocument.CurrentSnapshot.Lines(displayLine - 1))
+        If editor IsNot Nothing Then editor.CALEditorDocument.IndicatorManager.Breakpoints.Add(editor.CALEditorDocument.CurrentSnapshot.Lines(displayLine - 1).SnapshotRange)
     End Sub
 
     Public Sub RemoveBreakpoints(objectType As Integer, objectNo As Integer)

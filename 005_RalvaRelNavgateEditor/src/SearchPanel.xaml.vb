@@ -48,6 +48,7 @@ Partial Public NotInheritable Class SearchPanel
         End Get
         Set(value As EditorSearchMode)
             Me.SetValue(SearchModeProperty, value)
+            Me.SearchView.IsReplaceVisible = (value = EditorSearchMode.Replace)
             RaiseEvent PropertyChanged(Me, New System.ComponentModel.PropertyChangedEventArgs("SearchMode"))
         End Set
     End Property

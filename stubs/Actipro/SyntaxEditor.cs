@@ -1,4 +1,4 @@
-// Compile-level stand-in for Actipro's WPF SyntaxEditor control and its view/indicator types (ActiproSoftware.Windows.Controls.SyntaxEditor, .Indicators, .EditActions, .Implementation, .Primitives), which no registry serves; it draws and computes nothing: members return defaults.
+// Compile-level stand-in for Actipro's WPF SyntaxEditor control and its view/indicator/margin/highlighting types (ActiproSoftware.Windows.Controls.SyntaxEditor, .Indicators, .Margins, .Highlighting, .EditActions, .Implementation, .Primitives), which no registry serves; it draws and computes nothing: members return defaults.
 using System;
 using System.Windows;
 using System.Windows.Controls;
@@ -18,6 +18,7 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
         public SyntaxEditor() { }
         public IEditorView ActiveView { get { return null; } }
         public IHitTestResult HitTest(Point location) { return null; }
+        public bool IsIndicatorMarginVisible { get; set; }
         public IEditorDocument Document { get; set; }
         public Duration ZoomAnimationDuration { get; set; }
         public double ZoomLevel { get; set; }
@@ -109,13 +110,16 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor
     public interface IHitTestResult
     {
         HitTestResultType Type { get; }
+        IEditorView View { get; }
+        Margins.IEditorViewMargin ViewMargin { get; }
         int Offset { get; }
         TextPosition Position { get; }
     }
 
     public enum HitTestResultType
     {
-        ViewMargin
+        ViewMargin,
+        ViewTextAreaOverCharacter
     }
 
     public interface IIndentProvider
@@ -197,8 +201,45 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Indicators
 
     public interface IBreakpointIndicatorManager
     {
-        void Add(ITextSnapshotLine line);
+        TagVersionRange<BreakpointIndicatorTag> Add(TextSnapshotRange snapshotRange);
         void Clear();
+    }
+}
+
+namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Margins
+{
+    public interface IEditorViewMargin : ActiproSoftware.Text.Utility.IKeyedObject
+    {
+    }
+
+    public static class EditorViewMarginKeys
+    {
+        public const string Indicator = "Indicator";
+    }
+}
+
+namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Highlighting
+{
+    public interface IHighlightingStyle
+    {
+    }
+
+    public interface IHighlightingStyleRegistry
+    {
+        void Register(IClassificationType classificationType, IHighlightingStyle style);
+    }
+
+    public sealed class AmbientHighlightingStyleRegistry
+    {
+        public static IHighlightingStyleRegistry Instance { get { return null; } }
+    }
+}
+
+namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Highlighting.Implementation
+{
+    public class HighlightingStyle : IHighlightingStyle
+    {
+        public HighlightingStyle(System.Windows.Media.Color? foreground) { }
     }
 }
 
@@ -248,18 +289,13 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Primitives
     public class EditorSearchView : Control
     {
         public static readonly DependencyProperty SyntaxEditorProperty = DependencyProperty.Register("SyntaxEditor", typeof(SyntaxEditor), typeof(EditorSearchView));
-        public static readonly DependencyProperty ModeProperty = DependencyProperty.Register("Mode", typeof(EditorSearchMode), typeof(EditorSearchView));
         public static readonly DependencyProperty SearchOptionsProperty = DependencyProperty.Register("SearchOptions", typeof(Implementation.EditorSearchOptions), typeof(EditorSearchView));
         public SyntaxEditor SyntaxEditor
         {
             get { return (SyntaxEditor)GetValue(SyntaxEditorProperty); }
             set { SetValue(SyntaxEditorProperty, value); }
         }
-        public EditorSearchMode Mode
-        {
-            get { return (EditorSearchMode)GetValue(ModeProperty); }
-            set { SetValue(ModeProperty, value); }
-        }
+        public bool IsReplaceVisible { get; set; }
         public Implementation.EditorSearchOptions SearchOptions
         {
             get { return (Implementation.EditorSearchOptions)GetValue(SearchOptionsProperty); }

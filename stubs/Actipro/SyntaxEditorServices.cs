@@ -46,6 +46,14 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt
         INavigableSymbolSet GetSymbols(INavigableRequestContext context, TextSnapshotOffset snapshotOffset, INavigableSymbol parentSymbol);
     }
 
+    public interface ICodeSnippetMetadata
+    {
+    }
+
+    public interface ICodeSnippet : ICodeSnippetMetadata
+    {
+    }
+
     public interface ICodeSnippetFolder
     {
     }
@@ -112,6 +120,7 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementa
     public class QuickInfoSession
     {
         public QuickInfoSession() { }
+        public object Context { get; set; }
         public object Content { get; set; }
         public void Open(IEditorView view, TextRange snapshotRange) { }
     }
@@ -119,8 +128,10 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementa
     public abstract class QuickInfoProviderBase
     {
         protected QuickInfoProviderBase() { }
+        protected abstract IEnumerable<System.Type> ContextTypes { get; }
+        public virtual object GetContext(IHitTestResult hitTestResult) { return null; }
         public abstract object GetContext(IEditorView view, int offset);
-        protected abstract bool RequestSession(IEditorView view, object context, bool canTrackMouse);
+        protected abstract bool RequestSession(IEditorView view, object context);
     }
 
     public class NavigableSymbol : INavigableSymbol
@@ -138,7 +149,14 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementa
 
     public class CodeSnippetFolder : ICodeSnippetFolder
     {
-        public CodeSnippetFolder(string name, string path) { }
+        public CodeSnippetFolder(string name) { }
+        public IList<ICodeSnippetMetadata> Items { get { return null; } }
+    }
+
+    public class CodeSnippetSerializer
+    {
+        public CodeSnippetSerializer() { }
+        public IEnumerable<ICodeSnippet> LoadFromFile(string path) { return null; }
     }
 
     public class CodeSnippetProvider : ICodeSnippetProvider
@@ -152,8 +170,8 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Outlining
 {
     public interface IOutliningManager
     {
-        void CollapseAll();
-        void ExpandAll();
+        void CollapseToDefinitions();
+        void ExpandAllOutlining();
     }
 
     public interface IOutliner
@@ -182,6 +200,7 @@ namespace ActiproSoftware.Windows.Controls.SyntaxEditor.Outlining.Implementation
     {
         public OutliningNodeDefinition(string key) { Key = key; }
         public string Key { get; }
+        public bool IsImplementation { get; set; }
     }
 
     public abstract class RangeOutliningSourceBase : IOutliningSource

@@ -24,6 +24,24 @@ namespace ActiproSoftware.Text
         ITextSnapshot CurrentSnapshot { get; }
     }
 
+    public interface ICodeDocument : ITextDocument
+    {
+    }
+
+    public interface IClassificationType : Utility.IKeyedObject
+    {
+    }
+
+    public static class ClassificationTypes
+    {
+        public static IClassificationType Comment { get { return null; } }
+        public static IClassificationType Identifier { get { return null; } }
+        public static IClassificationType Keyword { get { return null; } }
+        public static IClassificationType Number { get { return null; } }
+        public static IClassificationType Operator { get { return null; } }
+        public static IClassificationType String { get { return null; } }
+    }
+
     public interface ITextSnapshot
     {
         ITextDocument Document { get; }
@@ -59,6 +77,7 @@ namespace ActiproSoftware.Text
         int StartOffset { get; }
         int EndOffset { get; }
         int FirstNonWhitespaceCharacterOffset { get; }
+        TextSnapshotRange SnapshotRange { get; }
         string Text { get; }
     }
 

@@ -143,6 +143,8 @@ namespace ActiproSoftware.Text.Analysis
 {
     public interface IStructureMatchResult
     {
+        bool IsSource { get; }
+        TextSnapshotRange SnapshotRange { get; }
     }
 
     public interface IStructureMatchResultCollection : IList<IStructureMatchResult>
@@ -168,7 +170,13 @@ namespace ActiproSoftware.Text.Analysis.Implementation
     public class StructureMatchResultCollection : Collection<IStructureMatchResult>, IStructureMatchResultCollection
     {
         public StructureMatchResultCollection() { }
-        public void AddRange(IEnumerable<IStructureMatchResult> items) { foreach (var item in items) Add(item); }
+    }
+
+    public class StructureMatchResult : IStructureMatchResult
+    {
+        public StructureMatchResult(TextSnapshotRange snapshotRange) { SnapshotRange = snapshotRange; }
+        public bool IsSource { get; set; }
+        public TextSnapshotRange SnapshotRange { get; set; }
     }
 
     public class StructureMatchResultSet : IStructureMatchResultSet
@@ -187,6 +195,10 @@ namespace ActiproSoftware.Text.Tagging
     {
     }
 
+    public interface ICodeDocumentTaggerProvider
+    {
+    }
+
     public class TagVersionRange<T> where T : ITag
     {
         public T Tag { get { return default(T); } }
@@ -196,6 +208,32 @@ namespace ActiproSoftware.Text.Tagging
 
 namespace ActiproSoftware.Text.Tagging.Implementation
 {
+    public class TokenTagger
+    {
+        public TokenTagger(ICodeDocument document) { }
+        public virtual IClassificationType ClassifyToken(ActiproSoftware.Text.Lexing.IToken token) { return null; }
+    }
+
+    public class TokenTaggerProvider<TTagger> : ICodeDocumentTaggerProvider where TTagger : class
+    {
+        public TokenTaggerProvider() { }
+    }
+
+    public class TextViewTaggerProvider<TTagger> where TTagger : class
+    {
+        public TextViewTaggerProvider(object singletonKey) { }
+    }
+
+    public class DelimiterHighlightTagger
+    {
+        public DelimiterHighlightTagger(ActiproSoftware.Windows.Controls.SyntaxEditor.IEditorView view) { }
+    }
+
+    public class BreakpointIndicatorTag : ITag
+    {
+        public BreakpointIndicatorTag() { }
+    }
+
     public class BookmarkIndicatorTag : ITag
     {
         public BookmarkIndicatorTag() { }

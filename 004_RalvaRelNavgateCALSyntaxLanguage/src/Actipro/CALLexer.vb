@@ -60,17 +60,80 @@ Friend NotInheritable Class CALLexer
         parseTarget.OnPreParse(startOffset)
         Dim snapshot As ITextSnapshot = snapshotRange.Snapshot
         Dim endOffset As Integer = startOffset
-        ' The text is read from its start, as a comment may open before the start offset.
-        For Each token In RalvaRel.Navgate.Parsing.Parsing.Parser.Tokenize(snapshot.GetText(LineTerminator.Newline))
-            If token.EndOffset <= startOffset Then Continue For
-            Dim node As ILexicalScopeStateNode = Me.stateNodes(StateId(token))
-            endOffset = token.EndOffset
-            If Not parseTarget.OnTokenParsed(New CALToken(node.LexicalState, token.StartOffset, token.EndOffset - token.StartOffset, snapshot.OffsetToPosition(token.StartOffset), snapshot.OffsetToPosition(token.EndOffset)), node) Then
+        ' The text is read from its start, as a comment or code may open before the start offset.
+        For Each token In Classify(snapshot.GetText(LineTerminator.Newline))
+            If token(1) <= startOffset Then Continue For
+            Dim node As ILexicalScopeStateNode = Me.stateNodes(token(2))
+            endOffset = token(1)
+            If Not parseTarget.OnTokenParsed(New CALToken(node.LexicalState, token(0), token(1) - token(0), snapshot.OffsetToPosition(token(0)), snapshot.OffsetToPosition(token(1))), node) Then
                 Exit For
             End If
         Next
         parseTarget.OnPostParse(endOffset)
         Return New TextRange(startOffset, endOffset)
+    End Function
+
+    ''' <summary>
+    ''' The tokens of the text as start offset, end offset and lexical state. Code (the block after
+    ''' the word CODE, and a trigger from a BEGIN that ends its line to its END) is read as one run of
+    ''' the parser library's tokens, in which braces enclose comments. Elsewhere the text is the
+    ''' object's own: its braces are symbols, and a token ends with its line.
+    ''' </summary>
+    Private Shared Iterator Function Classify(ByVal text As String) As IEnumerable(Of Integer())
+        Dim offset As Integer = 0
+        Dim inCode As Boolean = False
+        ' The code is the CODE block, which its closing brace ends, not a trigger.
+        Dim inBlock As Boolean = False
+        ' The BEGINs and CASEs of a trigger that no END has closed yet.
+        Dim depth As Integer = 0
+        ' The word CODE was read, so the next brace opens the CODE block.
+        Dim afterCodeWord As Boolean = False
+        Do
+            Dim restart As Integer = -1
+            For Each token In RalvaRel.Navgate.Parsing.Parsing.Parser.Tokenize(text.Substring(offset))
+                Dim start As Integer = offset + token.StartOffset
+                Dim tokenEnd As Integer = offset + token.EndOffset
+                Dim state As Integer = StateId(token)
+                If inCode AndAlso inBlock Then
+                    If token.Id = CALTokens.TokenId.AssertError AndAlso token.Text = "}" Then
+                        inCode = False
+                        state = CalLexicalStateIds.Symbol
+                    End If
+                ElseIf inCode Then
+                    If token.Id = CALTokens.TokenId.Begin OrElse token.Id = CALTokens.TokenId.Case Then depth += 1
+                    If token.Id = CALTokens.TokenId.End Then depth -= 1
+                    inCode = depth > 0
+                ElseIf token.Id = CALTokens.TokenId.MultiLineCommentText Then
+                    ' A brace of the object; the text after it is read again.
+                    Yield {start, start + 1, CalLexicalStateIds.Symbol}
+                    inCode = afterCodeWord
+                    inBlock = afterCodeWord
+                    afterCodeWord = False
+                    restart = start + 1
+                    Exit For
+                Else
+                    Dim lineEnd As Integer = text.IndexOf(vbLf, start)
+                    If lineEnd < 0 Then lineEnd = text.Length
+                    If start < lineEnd AndAlso lineEnd < tokenEnd Then
+                        Yield {start, lineEnd, state}
+                        restart = lineEnd
+                        Exit For
+                    End If
+                    If token.Id = CALTokens.TokenId.AssertError Then state = CalLexicalStateIds.Symbol
+                    If token.Id = CALTokens.TokenId.Begin AndAlso text.Substring(tokenEnd, lineEnd - tokenEnd).Trim() = "" Then
+                        inCode = True
+                        inBlock = False
+                        depth = 1
+                    End If
+                    If token.Id <> CALTokens.TokenId.Whitespace AndAlso token.Id <> CALTokens.TokenId.NewLine Then
+                        afterCodeWord = token.Id = CALTokens.TokenId.Identifier AndAlso token.Text = "CODE"
+                    End If
+                End If
+                Yield {start, tokenEnd, state}
+            Next
+            If restart < 0 Then Return
+            offset = restart
+        Loop
     End Function
 
     ''' <summary>

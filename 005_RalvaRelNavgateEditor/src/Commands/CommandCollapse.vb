@@ -38,7 +38,7 @@ Namespace Commands
         End Sub
 
         Private Sub UnsafeExecute()
-            _calEditor.CALSyntaxEditor.Document.OutliningManager.CollapseAll()
+            _calEditor.CALSyntaxEditor.Document.OutliningManager.CollapseToDefinitions()
         End Sub
 
     End Class

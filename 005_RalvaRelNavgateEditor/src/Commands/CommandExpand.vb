@@ -38,7 +38,7 @@ Namespace Commands
         End Sub
 
         Private Sub UnsafeExecute()
-            _calEditor.CALSyntaxEditor.Document.OutliningManager.ExpandAll()
+            _calEditor.CALSyntaxEditor.Document.OutliningManager.ExpandAllOutlining()
         End Sub
 
     End Class

@@ -49,7 +49,16 @@ Namespace Commands
 
         Private Sub UnsafeExecute()
             ' The language's snippet provider offers the snippet folder's snippets as they are now.
-            Classes.GlobalVariables.CALLanguage.GetService(Of IntelliPrompt.ICodeSnippetProvider)().RootFolder = New IntelliPrompt.Implementation.CodeSnippetFolder("Snippets", Parsing.Settings.SnippetFolder)
+            Dim folder As New IntelliPrompt.Implementation.CodeSnippetFolder("Snippets")
+            Dim serializer As New IntelliPrompt.Implementation.CodeSnippetSerializer()
+            For Each file As String In IO.Directory.GetFiles(Parsing.Settings.SnippetFolder, "*.snippet")
+                Dim snippets = serializer.LoadFromFile(file)
+                If snippets Is Nothing Then Continue For
+                For Each snippet In snippets
+                    folder.Items.Add(snippet)
+                Next
+            Next
+            Classes.GlobalVariables.CALLanguage.GetService(Of IntelliPrompt.ICodeSnippetProvider)().RootFolder = folder
             ' Requested on the active view, so the session opens in the pane currently active.
             _calEditor.CALSyntaxEditor.ActiveView.IntelliPrompt.RequestInsertSnippetSession()
         End Sub
