@@ -161,6 +161,20 @@ Public Class CompilerTests
         Assert.Equal(fields, parser.ActivePropertyContainers(OffsetOf(text, "No.                 ;"), name))
     End Sub
 
+    <Fact>
+    Public Sub TableRelationsToMissingTablesAndFieldsGiveMessagesAtThem()
+        Dim related = """Customer Ext""" & ChrW(17)
+        Dim text = ReaderTests.Table & ReaderTests.Table.Replace("50000 Customer Ext", "50001 Customer Place").
+            Replace("CaptionML=ENU=No. }", "TableRelation=Nowhere }").
+            Replace("CaptionML=ENU=Name;", "TableRelation=" & related & "Nofield;").
+            Replace("Description=Full name }", "Description=Full name }" & vbLf & "    { 3   ;   ;Customer No.        ;Code20        ;TableRelation=" & related & "No. }")
+        Dim parser = Parse(text)
+
+        Assert.Equal({"Nowhere", "Nofield"}, parser.CodeMessages.Messages.Select(Function(m) m.Description))
+        AssertAt(text, OffsetOf(text, "Nowhere"), parser.CodeMessages.Messages(0))
+        AssertAt(text, OffsetOf(text, "Nofield"), parser.CodeMessages.Messages(1))
+    End Sub
+
     <Theory>
     <InlineData("FOR Step := 1 TO Amount DO", "FOR Step := 1 Amount DO", "Amount", Nothing)>
     <InlineData("FOR Step := 1 TO Amount DO", "FOR Step := 1 TO Amount", "IF", Nothing)>

@@ -67,6 +67,7 @@ Public Class WriterTests
 
     BEGIN
     {
+
       Ledger entries:
 
         posted only.
@@ -139,6 +140,7 @@ Public Class WriterTests
         Assert.Equal({"Check", "Reset"}, again.Procedures.Select(Function(p) p.Name))
         Assert.Contains("EXIT(Value > Limit);", again.Procedures(0).Code)
         Assert.Contains("Counter := 0;", again.Procedures(1).Code)
+        Assert.Equal({"", "Ledger entries:", "", "  posted only."}, Split(Replace(again.Documentation, vbCrLf, vbLf), vbLf))
         Assert.Equal(3, DirectCast(again, IPropertyContainer).Properties.Count)
         Assert.Equal({2, 1}, DirectCast(again, ISectionContainer).Sections.Select(Function(s) s.Elements.Count))
         Assert.Contains(expected, Function(line) line.EndsWith("=ENUCust" & ChrW(4) & "No."))

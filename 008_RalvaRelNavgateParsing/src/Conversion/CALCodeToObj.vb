@@ -368,10 +368,12 @@ Namespace Conversion
             Dim text As New StringBuilder
             obj.DocumentationRange.StartLocation = mReader.Location
             mReader.SkipLineEnding()
+            Dim first As Boolean = True
             Do
                 Dim line As String = mReader.ReadLine()
                 If Trim(line) = "}" Then Exit Do
-                If text.Length > 0 Then text.AppendLine()
+                If Not first Then text.AppendLine()
+                first = False
                 If Len(line) - Len(LTrim(line)) >= indent Then
                     text.Append(Mid(line, indent + 1))
                 Else

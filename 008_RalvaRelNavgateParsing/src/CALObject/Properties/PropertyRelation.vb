@@ -1,5 +1,6 @@
 Imports System.Text
 Imports RalvaRel.Navgate.Parsing.Navigate
+Imports RalvaRel.Navgate.Parsing.Parsing
 
 Namespace CALObject.Properties
     Public NotInheritable Class PropertyRelation
@@ -56,6 +57,12 @@ Namespace CALObject.Properties
                 '
             Loop
 
+        End Sub
+
+        Friend Overrides Sub Parse(ByVal parser As Parser)
+            For Each rel As Relation In Relations
+                rel.Parse(parser)
+            Next
         End Sub
 
         Friend Overrides Sub RebuildText()
