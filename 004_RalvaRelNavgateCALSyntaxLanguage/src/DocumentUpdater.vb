@@ -228,10 +228,9 @@ Public NotInheritable Class DocumentUpdater
             Return
         End If
 
-        ' Byte indexes are used as character offsets, which is why ASCII is used: it gives one
-        ' byte per character.
-        Dim oldBytes As Byte() = System.Text.Encoding.ASCII.GetBytes(_currentContainerText)
-        Dim newBytes As Byte() = System.Text.Encoding.ASCII.GetBytes(_newContainerText)
+        ' The characters are compared one by one, so the indexes are character offsets.
+        Dim oldBytes As Char() = _currentContainerText.ToCharArray()
+        Dim newBytes As Char() = _newContainerText.ToCharArray()
         Dim oldLength As Integer = oldBytes.Length
         Dim newLength As Integer = newBytes.Length
         Dim diff As Integer = newLength - oldLength
@@ -245,6 +244,8 @@ Public NotInheritable Class DocumentUpdater
                 found = True
             End If
         End While
+        ' Where one text starts with the whole other, the difference starts at its end.
+        DiffStart = index
 
         found = False
         index = oldLength
@@ -254,7 +255,7 @@ Public NotInheritable Class DocumentUpdater
         ' _newLength 1.
         While Not found And index > 0
             index -= 1
-            If index + diff > 0 Then
+            If index + diff >= 0 Then
                 If oldBytes(index) <> newBytes(index + diff) Then
                     endIndex = index
                     found = True
@@ -262,15 +263,12 @@ Public NotInheritable Class DocumentUpdater
             End If
         End While
 
-        If endIndex - DiffStart >= 0 Then
-            _oldLength = endIndex - DiffStart + 1
-            ' When the text shrinks, at least the shrink amount of characters must be removed.
-            If _oldLength < diff * -1 And diff < 0 Then
-                _oldLength = diff * -1
-            End If
+        ' An end before DiffStart (an insertion, or ends that overlap) removes nothing.
+        _oldLength = Math.Max(endIndex - DiffStart + 1, 0)
+        ' When the text shrinks, at least the shrink amount of characters must be removed.
+        If _oldLength < diff * -1 And diff < 0 Then
+            _oldLength = diff * -1
         End If
-        If _oldLength + diff > 0 Then
-            _newLength = _oldLength + diff
-        End If
+        _newLength = _oldLength + diff
     End Sub
 End Class
