@@ -34,6 +34,8 @@ Partial Public NotInheritable Class GoToDefinition
     Private Shared Function FindDefinition(ByVal e As ITextSnapshot, ByVal o As Int32) As ObjectPosition
         Dim result As ObjectPosition = Nothing
         Dim cParseData As CALParseData = EditorFunctions.GetParseData(e)
+        ' Before the first parse there is no definition to give.
+        If cParseData Is Nothing Then Return Nothing
         ' The node lookup below uses this offset from the parse data, not o itself.
         Dim oldOffset As Int32 = cParseData.OldOffset(e, o)
         If cParseData.Parser.ObjectTree IsNot Nothing Then

@@ -74,7 +74,7 @@ Public NotInheritable Class CALEditorDocument
     End Sub
 
     Public Overrides Function ToString() As String
-        Return Me.Objs.ToString
+        Return If(Me.Objs Is Nothing, MyBase.ToString, Me.Objs.ToString)
     End Function
 
 #End Region
@@ -82,6 +82,9 @@ Public NotInheritable Class CALEditorDocument
 #Region " ContainsObj "
 
     Function ContainsObj(objectType2 As Integer, objectNo2 As Integer) As Boolean
+        If Me.Objs Is Nothing Then
+            Return False
+        End If
         For Each Obj In Me.Objs
             If Obj.ObjectType = objectType2 And Obj.ObjectNo = objectNo2 Then
                 Return True
