@@ -514,8 +514,12 @@ Public NotInheritable Class NavAddin
             ResetClearCacheTimer()
             If Not _processingRequests Then
                 _processingRequests = True
-                RaiseControlAddInEvent(4, "")
-                _processingRequests = False
+                ' Cleared however the event ends, so later requests are still processed.
+                Try
+                    RaiseControlAddInEvent(4, "")
+                Finally
+                    _processingRequests = False
+                End Try
             End If
         Catch ex As Exception
         End Try
