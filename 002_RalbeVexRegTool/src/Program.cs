@@ -35,9 +35,11 @@ namespace RalbeVex.RegTool
                     {
                         var psi = new ProcessStartInfo(regAsmPath, dllPath);
                         psi.WindowStyle = ProcessWindowStyle.Hidden;
-                        var process = Process.Start(psi);
-                        // Components are registered one at a time in argument order.
-                        process.WaitForExit();
+                        using (var process = Process.Start(psi))
+                        {
+                            // Components are registered one at a time in argument order.
+                            process.WaitForExit();
+                        }
                     }
                     else
                     {
