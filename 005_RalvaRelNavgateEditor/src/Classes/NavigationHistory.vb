@@ -3,7 +3,7 @@ Imports System.Collections.ObjectModel
 Namespace Classes
     ''' <summary>
     ''' One shared back/forward history for all documents. _activeEntry indexes the current item in
-    ''' Entries, and -1 means the history is empty.
+    ''' Entries; -1 means none is current (an empty history, or a removed first entry).
     ''' </summary>
     Public NotInheritable Class NavigationHistory
 
@@ -17,7 +17,7 @@ Namespace Classes
 
             ' A jump to the same document, line and character as the current entry is not
             ' recorded.
-            If _activeEntry > 0 Then
+            If _activeEntry >= 0 Then
                 If Entries(_activeEntry).SameAs(documentId2, textPosition) Then
                     Exit Sub
                 End If
@@ -70,7 +70,7 @@ Namespace Classes
 
         ''' <summary>
         ''' Removes the entries of the given document and moves _activeEntry back one step per
-        ''' removed entry.
+        ''' removed entry at or before it.
         ''' </summary>
         Public Shared Sub RemoveEntries(document As RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALEditorDocument)
             Dim index As Integer
@@ -79,7 +79,7 @@ Namespace Classes
                 Do While (index < Entries.Count)
                     If IsNothing(Entries(index).DocumentId) OrElse Entries(index).DocumentId = document.GetHashCode Then
                         Entries.RemoveAt(index)
-                        _activeEntry -= 1
+                        If index <= _activeEntry Then _activeEntry -= 1
                     Else
                         index += 1
                     End If
