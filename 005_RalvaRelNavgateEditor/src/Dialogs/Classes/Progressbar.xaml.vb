@@ -15,6 +15,7 @@ Public Class Progressbar
 
             If ProgressbarThread IsNot Nothing Then
                 ProgressbarThread = Nothing
+                ProgressWindow = Nothing
             End If
 
             ProgressbarThread = New System.Threading.Thread(Sub()
@@ -62,6 +63,8 @@ Public Class Progressbar
     Public Shared Sub Close()
         Try
             If ProgressbarThread IsNot Nothing Then
+                ' Close can come right after Open, before the progress thread has made its window.
+                System.Threading.SpinWait.SpinUntil(Function() ProgressWindow IsNot Nothing OrElse Not ProgressbarThread.IsAlive)
 
                 ' Ends Dispatcher.Run so the progress thread can exit, after pending work above
                 ' Background priority.
