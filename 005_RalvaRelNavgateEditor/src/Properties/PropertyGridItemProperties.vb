@@ -88,7 +88,7 @@ Namespace Properties
                     If IsNothing(propertyValue) <> True Then
                         If firstProperty Then
                             If propertyContainer.CanResetProperty(PropertyId) <> True Then
-                                Me.CanReset = True
+                                Me.CanReset = False
                             End If
 
                             _value = propertyValue

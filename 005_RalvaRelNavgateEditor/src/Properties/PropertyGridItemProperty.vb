@@ -229,6 +229,7 @@ Public NotInheritable Class PropertyGridItemProperty
         ' Removes the property text from the source, so the row falls back to the container
         ' default.
         differ.RemoveProperty(PropertyContainer, PropertyId)
+        Prop = PropertyContainer.GetPropertyByPropertyType(PropertyId)
 
         _value = PropertyContainer.DefaultValue(PropertyId)
         MyBase.Value = _value

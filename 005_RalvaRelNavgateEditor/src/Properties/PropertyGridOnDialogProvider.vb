@@ -166,7 +166,7 @@ Namespace Properties
             Dim loc As Navigate.Location = Nothing
             If Not IsNothing(propertyProcedure.Procedure) Then
                 If Not IsNothing(propertyProcedure.Procedure.CodeRange.StartLocation) Then
-                    loc = propertyProcedure.Range.StartLocation
+                    loc = propertyProcedure.Procedure.CodeRange.StartLocation
                 End If
             End If
             If IsNothing(loc) Then
