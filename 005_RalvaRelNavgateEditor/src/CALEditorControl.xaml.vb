@@ -66,6 +66,7 @@ Public NotInheritable Class CALEditor
     Private ReadOnly _commandGoToLine As CommandGoToLine = New CommandGoToLine(Me)
     Private ReadOnly _commandPrint As CommandPrint = New CommandPrint(Me)
     Private _addParseRequest As Boolean = True
+    Private _handlersAdded As Boolean
     Private ReadOnly _updatePropertiesTimer As DispatcherTimer = New DispatcherTimer()
     Private Shared ReadOnly ZoomLevelDescriptor As DependencyPropertyDescriptor = DependencyPropertyDescriptor.FromProperty(ActiproSoftware.Windows.Controls.SyntaxEditor.SyntaxEditor.ZoomLevelProperty, GetType(ActiproSoftware.Windows.Controls.SyntaxEditor.SyntaxEditor))
     Public Property CALEditorDocument As CALEditorDocument
@@ -228,19 +229,24 @@ Public NotInheritable Class CALEditor
 
 #Region "Ctor events"
     Private Sub CALEditor_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
-        AddHandler Me.CALEditorDocument.SetUpdatePropertiesTimerEvent, AddressOf Me.SetUpdatePropertiesTimer
-        AddHandler Me.CALEditorDocument.SetUpdateFromPropertiesEvent, AddressOf Me.SetUpdateFromProperties
-        AddHandler Me.CALEditorDocument.IsModifiedChanged, AddressOf IsModifiedChanged
-        Me.ContextMenu = Me.CALContextMenu()
+        ' Loaded comes again each time the control is floated, docked or re-hosted; handlers and
+        ' bindings are added only the first time.
+        If Not _handlersAdded Then
+            AddHandler Me.CALEditorDocument.SetUpdatePropertiesTimerEvent, AddressOf Me.SetUpdatePropertiesTimer
+            AddHandler Me.CALEditorDocument.SetUpdateFromPropertiesEvent, AddressOf Me.SetUpdateFromProperties
+            AddHandler Me.CALEditorDocument.IsModifiedChanged, AddressOf IsModifiedChanged
+            Me.ContextMenu = Me.CALContextMenu()
 
-        SetInputBindings()
+            SetInputBindings()
+        End If
 
         ' The starting caret position becomes the first history entry for this document.
         SavePosition()
 
         _updatePropertiesTimer.Interval = TimeSpan.FromMilliseconds(200)
 
-        AddHandler _updatePropertiesTimer.Tick, AddressOf UpdatePropertiesEvent
+        If Not _handlersAdded Then AddHandler _updatePropertiesTimer.Tick, AddressOf UpdatePropertiesEvent
+        _handlersAdded = True
     End Sub
 
     Private Sub SetUpdateFromProperties(sender As Object, e As EventArgs)
