@@ -19,6 +19,9 @@ Public Class XmlToObjTests
 <p]UZ\KL>
   <p]UZ\K kFOZ=""Table"" qP=""50000"" q^RZ=""Demo"" Description=""Small"">
     <CaptionML>ENU=Demo</CaptionML>
+    <Extra>
+      <Part />
+    </Extra>
     <yVZS[L>
       <Field v{=""1"" q^RZ=""Code"" Description=""Key field"" />
     </yVZS[L>
@@ -56,7 +59,10 @@ Public Class XmlToObjTests
         IO.File.WriteAllText(fileName, Regex.Replace(Export, "(?<=</?)[^\s/>?]+|(?<=\s)[^\s""=<>]+(?=="")", Function(m) XmlConvert.EncodeName(m.Value)))
         Dim objs As Collection(Of Obj)
         Try
-            objs = New Xml.XmlToObj().FileToObjs(fileName)
+            ' An element that is neither a property nor a section is passed over.
+            Dim read = Task.Run(Function() New Xml.XmlToObj().FileToObjs(fileName))
+            Assert.True(read.Wait(10000))
+            objs = read.Result
         Finally
             IO.File.Delete(fileName)
         End Try

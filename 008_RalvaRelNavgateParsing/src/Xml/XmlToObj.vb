@@ -156,6 +156,10 @@ Partial Public NotInheritable Class XmlToObj
                         sectionContainer.Sections = New Collection(Of CALObject.Sections.ISection)
                     End If
                     sectionContainer.Sections.Add(ReadSection(sectionContainer, definition, reader.Depth))
+                Else
+                    ' Neither a property nor a section: skipped, with the whitespace after it.
+                    reader.Skip()
+                    reader.Read()
                 End If
             Loop
             reader.Read()
