@@ -18,16 +18,19 @@ Partial Public NotInheritable Class XmlToObj
         ' The paired Read calls throughout assume one whitespace node after each element, as in an
         ' indented export.
         reader = New NameDecodingReader(fileName)
-        ' These three reads must land on the top-level element. If its name differs from the one
-        ' tested below, an empty collection is returned.
-        reader.Read()
-        reader.Read()
-        reader.Read()
+        Try
+            ' These three reads must land on the top-level element. If its name differs from the one
+            ' tested below, an empty collection is returned.
+            reader.Read()
+            reader.Read()
+            reader.Read()
 
-        If reader.Name = StaticInitializer.awo("p]UZ\KL") Then
-            ReadObjects(ret, reader.Depth)
-        End If
-        reader.Close()
+            If reader.Name = StaticInitializer.awo("p]UZ\KL") Then
+                ReadObjects(ret, reader.Depth)
+            End If
+        Finally
+            reader.Close()
+        End Try
         Return ret
     End Function
 
