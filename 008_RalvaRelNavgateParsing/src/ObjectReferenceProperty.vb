@@ -37,7 +37,7 @@ Friend NotInheritable Class ObjectReferenceProperty
             Return ReferenceManager.GetObjectName(ObjectType.Table, _TableNo)
         End Get
         Set(ByVal value As Object)
-            Dim TableNo As Int32 = ReferenceManager.ObjectNoOfInputName(ObjectType.Table, value.ToString)
+            Dim TableNo As Int32 = ReferenceManager.ObjectNoOfInputName(ObjectType.Table, CStr(value))
             If TableNo <> 0 Then
                 _TableNo = TableNo
                 RebuildText()

@@ -77,7 +77,7 @@ Partial Friend NotInheritable Class PageNoProperty
       Return ReferenceManager.GetObjectName(ObjectType.Page, Me.PageNo)
     End Get
     Set(ByVal value As Object)
-      Dim objectNo As Integer = ReferenceManager.ObjectNoOfInputName(ObjectType.Page, value.ToString())
+      Dim objectNo As Integer = ReferenceManager.ObjectNoOfInputName(ObjectType.Page, CStr(value))
       If objectNo = 0 Then
         If IsNumeric(value) Then
           objectNo = CInt(value)

@@ -78,7 +78,7 @@ Partial Friend NotInheritable Class TableReferenceProperty
             Return ReferenceManager.GetObjectName(ObjectType.Table, TableNo)
         End Get
         Set(ByVal value As Object)
-            Dim NewTableNo As Int32 = ReferenceManager.ObjectNoOfInputName(ObjectType.Table, value.ToString)
+            Dim NewTableNo As Int32 = ReferenceManager.ObjectNoOfInputName(ObjectType.Table, CStr(value))
             If NewTableNo <> 0 Then
                 TableNo = NewTableNo
                 RebuildText()

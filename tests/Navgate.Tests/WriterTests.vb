@@ -1,3 +1,4 @@
+Imports RalvaRel.Navgate.Parsing
 Imports RalvaRel.Navgate.Parsing.CALObject
 Imports RalvaRel.Navgate.Parsing.CALObject.Elements
 Imports RalvaRel.Navgate.Parsing.CALObject.Properties
@@ -187,6 +188,12 @@ Public Class WriterTests
         Dim again As Obj = ParseHelper.Parse(text).Objs(0)
         Assert.Equal("Confirm", DirectCast(again.Procedures(1), IPropertyContainer).GetPropertyByPropertyType(PropertyType.HandlerFunctions).Text)
         Assert.Equal({"Reset", "True"}, {again.Procedures(1).Name, CStr(again.Procedures(1).Local)})
+        ' A value cleared in the grid passes the check of a table or page number and is ignored.
+        For Each reference As IProperty In {New TableReferenceProperty, New PageNoProperty, New ObjectReferenceProperty}
+            Assert.True(reference.ValidPropertyGridValue(Nothing))
+            reference.PropertyGridValue = Nothing
+            Assert.Null(reference.Text)
+        Next
     End Sub
 
     <Fact>
