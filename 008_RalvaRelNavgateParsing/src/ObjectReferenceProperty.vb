@@ -26,8 +26,9 @@ Friend NotInheritable Class ObjectReferenceProperty
         If ReferenceManager.ObjectNoOfInputName(ObjectType.Table, propertyValue.ToString) <> 0 Then
             Return True
         End If
-        If IsNumeric(propertyValue) Then
-            Return ReferenceManager.HasCachedObject(ObjectType.Table, CInt(propertyValue))
+        Dim number As Int32
+        If Integer.TryParse(propertyValue.ToString, number) Then
+            Return ReferenceManager.HasCachedObject(ObjectType.Table, number)
         End If
         Return False
     End Function

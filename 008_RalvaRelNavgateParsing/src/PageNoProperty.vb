@@ -66,10 +66,11 @@ Partial Friend NotInheritable Class PageNoProperty
     If ReferenceManager.ObjectNoOfInputName(ObjectType.Page, propertyValue.ToString()) <> 0 Then
       Return True
     End If
-    If Not IsNumeric(propertyValue) Then
+    Dim number As Integer
+    If Not Integer.TryParse(propertyValue.ToString(), number) Then
       Return False
     End If
-    Return ReferenceManager.HasCachedObject(ObjectType.Page, CInt(propertyValue))
+    Return ReferenceManager.HasCachedObject(ObjectType.Page, number)
   End Function
 
  Friend Overrides Property PropertyGridValue() As Object

@@ -47,7 +47,7 @@ Public NotInheritable Class ReferenceBox
                     namesByNo = NamesByType(objectType)
                 Else
                     namesByNo = New System.Collections.Concurrent.ConcurrentDictionary(Of Integer, String)
-                    NamesByType.TryAdd(objectType, namesByNo)
+                    namesByNo = NamesByType.GetOrAdd(objectType, namesByNo)
                 End If
 
                 If namesByNo.ContainsKey(objectNo) Then
@@ -67,7 +67,7 @@ Public NotInheritable Class ReferenceBox
                     numbersByName = NumbersByType(objectType)
                 Else
                     numbersByName = New System.Collections.Concurrent.ConcurrentDictionary(Of String, Integer)
-                    NumbersByType.TryAdd(objectType, numbersByName)
+                    numbersByName = NumbersByType.GetOrAdd(objectType, numbersByName)
                 End If
 
                 If numbersByName.ContainsKey(nameKey) Then
@@ -94,10 +94,10 @@ Public NotInheritable Class ReferenceBox
         ' Insert the metadata reference object when it is not there yet
         If Not EntriesByKey.ContainsKey(entryKey) Then
             GetReferenceObjectInsert(objectType, objectNo)
-            Return EntriesByKey(entryKey)
+            Return EntriesByKey.GetOrAdd(entryKey, Function(k) New ObjectEntry(objectType, objectNo))
         End If
 
-        Return EntriesByKey(entryKey)
+        Return EntriesByKey.GetOrAdd(entryKey, Function(k) New ObjectEntry(objectType, objectNo))
     End Function
 
     Friend Shared Function GetPropertyCaption(objectType As Integer, objectNo As Integer) As PropertyCaption

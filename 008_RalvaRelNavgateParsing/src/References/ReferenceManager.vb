@@ -21,7 +21,7 @@ Namespace References
             Dim ref As New Initialize.GetReferences
             For Each refItem In ref.CollectReferences(obj)
 
-                Dim objno As Integer
+                Dim objno As Integer = 0
                 ' A number of 0 means the reference came by name only. Resolution tries the stored
                 ' names first, then NodeCache, and asks the host last.
                 If refItem.ObjectNo = 0 Then
@@ -115,8 +115,9 @@ Namespace References
         End Function
 
         ''' <summary>
-        ''' Lookup order: a stored name wins, then a numeric input is taken as the number itself,
-        ''' and only then is the host asked. A name stored as "18" therefore beats the literal 18.
+        ''' Lookup order: a stored name wins, then a numeric input is taken as the number itself (0
+        ''' when it is no whole number of Integer's range), and only then is the host asked. A name
+        ''' stored as "18" therefore beats the literal 18.
         ''' </summary>
         Public Shared Function ObjectNoOfInputName(objectType As Integer, objectName As String) As Integer
 
@@ -129,7 +130,8 @@ Namespace References
 
             End If
 
-            If IsNumeric(objectName) Then Return CInt(objectName)
+            Dim number As Integer
+            If IsNumeric(objectName) Then Return If(Integer.TryParse(objectName, number), number, 0)
 
             Dim answer As InfoRequestEventArgs
             Dim objectNo As Integer
@@ -217,7 +219,7 @@ Namespace References
         Friend Shared Function HasCachedObject(objectType As Integer, objectNo As Integer) As Boolean
 
             Dim entryKey As Double = Key(objectType, objectNo)
-            ' Creating the entry first keeps the Item lookup below from failing on an unknown key.
+            ' The entry is created and loaded first, so that its flag below answers.
             If Not ReferenceBox.EntriesByKey.ContainsKey(entryKey) Then ReferenceBox.UpdateReferenceObject(objectType, objectNo)
 
             If objectType = RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table Then
@@ -227,7 +229,7 @@ Namespace References
 
             End If
 
-            Return ReferenceBox.EntriesByKey.Item(entryKey).dkX
+            Return ReferenceBox.GetEntry(objectType, objectNo).dkX
 
         End Function
 
