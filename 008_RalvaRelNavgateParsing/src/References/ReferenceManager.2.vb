@@ -4,7 +4,8 @@ Namespace References
 
         ''' <summary>
         ''' Takes a number written as a quoted string: strips the surrounding quotes and, when the
-        ''' rest is numeric, sets objectNo to it. Other input leaves objectNo unchanged.
+        ''' rest is numeric, sets objectNo to it (0 when it is no whole number of Integer's range).
+        ''' Other input leaves objectNo unchanged.
         ''' </summary>
         Private Shared Sub SetObjectNoAndQuoteString(objectName As String, ByRef objectNo As Integer)
 
@@ -12,7 +13,7 @@ Namespace References
             If Not (objectName.StartsWith("""") AndAlso objectName.EndsWith("""")) Then Return
 
             Dim unquoted As String = objectName.Substring(1, objectName.Length - 2)
-            If IsNumeric(unquoted) Then objectNo = CInt(unquoted)
+            If IsNumeric(unquoted) Then Integer.TryParse(unquoted, objectNo)
 
         End Sub
 
