@@ -26,8 +26,9 @@ Friend NotInheritable Class ObjectReferenceProperty
         If ReferenceManager.ObjectNoOfInputName(ObjectType.Table, propertyValue.ToString) <> 0 Then
             Return True
         End If
-        If IsNumeric(propertyValue) Then
-            Return ReferenceManager.HasCachedObject(ObjectType.Table, CInt(propertyValue))
+        Dim number As Int32
+        If Integer.TryParse(propertyValue.ToString, number) Then
+            Return ReferenceManager.HasCachedObject(ObjectType.Table, number)
         End If
         Return False
     End Function
@@ -37,7 +38,7 @@ Friend NotInheritable Class ObjectReferenceProperty
             Return ReferenceManager.GetObjectName(ObjectType.Table, _TableNo)
         End Get
         Set(ByVal value As Object)
-            Dim TableNo As Int32 = ReferenceManager.ObjectNoOfInputName(ObjectType.Table, value.ToString)
+            Dim TableNo As Int32 = ReferenceManager.ObjectNoOfInputName(ObjectType.Table, CStr(value))
             If TableNo <> 0 Then
                 _TableNo = TableNo
                 RebuildText()

@@ -66,10 +66,11 @@ Partial Friend NotInheritable Class PageNoProperty
     If ReferenceManager.ObjectNoOfInputName(ObjectType.Page, propertyValue.ToString()) <> 0 Then
       Return True
     End If
-    If Not IsNumeric(propertyValue) Then
+    Dim number As Integer
+    If Not Integer.TryParse(propertyValue.ToString(), number) Then
       Return False
     End If
-    Return ReferenceManager.HasCachedObject(ObjectType.Page, CInt(propertyValue))
+    Return ReferenceManager.HasCachedObject(ObjectType.Page, number)
   End Function
 
  Friend Overrides Property PropertyGridValue() As Object
@@ -77,7 +78,7 @@ Partial Friend NotInheritable Class PageNoProperty
       Return ReferenceManager.GetObjectName(ObjectType.Page, Me.PageNo)
     End Get
     Set(ByVal value As Object)
-      Dim objectNo As Integer = ReferenceManager.ObjectNoOfInputName(ObjectType.Page, value.ToString())
+      Dim objectNo As Integer = ReferenceManager.ObjectNoOfInputName(ObjectType.Page, CStr(value))
       If objectNo = 0 Then
         If IsNumeric(value) Then
           objectNo = CInt(value)

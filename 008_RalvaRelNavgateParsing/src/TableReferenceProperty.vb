@@ -67,8 +67,9 @@ Partial Friend NotInheritable Class TableReferenceProperty
         If ReferenceManager.ObjectNoOfInputName(ObjectType.Table, propertyValue.ToString) <> 0 Then
             Return True
         End If
-        If IsNumeric(propertyValue) Then
-            Return ReferenceManager.HasCachedObject(ObjectType.Table, CInt(propertyValue))
+        Dim number As Int32
+        If Integer.TryParse(propertyValue.ToString, number) Then
+            Return ReferenceManager.HasCachedObject(ObjectType.Table, number)
         End If
         Return False
     End Function
@@ -78,7 +79,7 @@ Partial Friend NotInheritable Class TableReferenceProperty
             Return ReferenceManager.GetObjectName(ObjectType.Table, TableNo)
         End Get
         Set(ByVal value As Object)
-            Dim NewTableNo As Int32 = ReferenceManager.ObjectNoOfInputName(ObjectType.Table, value.ToString)
+            Dim NewTableNo As Int32 = ReferenceManager.ObjectNoOfInputName(ObjectType.Table, CStr(value))
             If NewTableNo <> 0 Then
                 TableNo = NewTableNo
                 RebuildText()
