@@ -252,4 +252,28 @@ OBJECT Page 50005 Ledger Card
         Assert.True(If(line.Contains("}"), line.IndexOf("}"c), line.Length) = message.StartPosition.Character, fault)
     End Sub
 
+    ''' <summary>
+    ''' A value that ends without its bracket or closing quote is read to its end, and the rest of
+    ''' the object after it.
+    ''' </summary>
+    <Theory>
+    <InlineData("CalcFormula=Exist")>
+    <InlineData("TableRelation=""Customer Ext")>
+    Public Sub ValueCutShortLeavesTheRestOfTheObjectRead(value As String)
+        Dim parser = ParseHelper.Parse(Table.Replace("CaptionML=ENU=No. }", value & " }"))
+
+        Assert.Equal("Check", Assert.Single(parser.Objs(0).Procedures).Name)
+    End Sub
+
+    <Fact>
+    Public Sub TextWithoutObjectsGivesOneMessageAtTheStart()
+        RalvaRel.Navgate.Parsing.Settings.ErrorHandling = False
+        Try
+            Dim message = Assert.Single(ParseHelper.Parse("").CodeMessages.Messages)
+            Assert.Equal({0, 0}, {message.StartPosition.Line, message.StartPosition.Character})
+        Finally
+            RalvaRel.Navgate.Parsing.Settings.ErrorHandling = True
+        End Try
+    End Sub
+
 End Class

@@ -265,7 +265,7 @@ Namespace Parsing
             ' An empty result is reported at 0,0 and counts as failure, whether or not a parse
             ' error was also set.
             If Me.Objs.Count = 0 Then
-                Me.CodeMessages.Add(New Navigate.Position(0, 0), New Navigate.Position(0, 0), "#RTN_VALUE_MISSING#", Nothing)
+                Me.CodeMessages.Add(New Navigate.Position(0, 0), "#RTN_VALUE_MISSING#", Nothing)
                 Return False
             End If
 

@@ -80,7 +80,7 @@ Public NotInheritable Class PropReader
 				'Line change 1.
 				If Me.CALCode(Me._offset) = 13 Then
 
-					If Me.CALCode(Me._offset + 1) = 10 Then
+					If Me._offset + 1 < Me.CP AndAlso Me.CALCode(Me._offset + 1) = 10 Then
 						Me.LineOffSet = Me._offset + 2
 					Else
 						Me.LineOffSet = Me._offset + 1
@@ -185,6 +185,7 @@ Public NotInheritable Class PropReader
 
 	Private Function IsSingleAt(ByRef e As Integer) As Boolean
 
+		If Me.Eos Then Return False
 		If Me.OffSet + 1 = Me.CP Then Return Me.CALCode(Me.OffSet) = e
 
 		Return Me.CALCode(Me.OffSet) = e And Not Me.CALCode(Me.OffSet + 1) = e
@@ -216,6 +217,7 @@ Public NotInheritable Class PropReader
 		Dim cp As Integer = Me.OffSet
 
 		While Not Me.IsAt({stopCharacter})
+			If Me.Eos Then Return Me.BaMid(cp, Me.OffSet - cp)
 			Me.OffSet += 1
 		End While
 
@@ -230,6 +232,7 @@ Public NotInheritable Class PropReader
 		Dim cp As Integer = Me.OffSet
 
 		While Not Me.IsSingleAt(stopCharacter)
+			If Me.Eos Then Return Replace(Me.BaMid(cp, Me.OffSet - cp), stopCharacter.AsChar & stopCharacter.AsChar, stopCharacter.AsChar)
 			If Me.IsAt({stopCharacter}) Then
 				Me.OffSet += 2
 			Else
