@@ -178,6 +178,8 @@ Public Class CompilerTests
     <Theory>
     <InlineData("FOR Step := 1 TO Amount DO", "FOR Step := 1 Amount DO", "Amount", Nothing)>
     <InlineData("FOR Step := 1 TO Amount DO", "FOR Step := 1 TO Amount", "IF", Nothing)>
+    <InlineData("FOR Step := 1 TO Amount DO", "FOR Step := 1 TO Amount;", ";", Nothing)>
+    <InlineData("FOR Step := 1 TO Amount DO", "FOREACH Step IN Amount;", ";", Nothing)>
     <InlineData("WITH Cust DO", "WITH Cust", ";", "Expected DO.")>
     <InlineData("= 0 THEN", "= 0", "Total", "Expected THEN.")>
     Public Sub StatementErrorGivesItsMessage(statement As String, faulty As String, at As String, description As String)

@@ -5,7 +5,7 @@ Namespace Compiler
     Public NotInheritable Class Keywords
 
 
-        Public Shared ReadOnly KeywordTokens As Dictionary(Of String, TokenId) = New Dictionary(Of String, TokenId)
+        Public Shared ReadOnly KeywordTokens As Dictionary(Of String, TokenId) = New Dictionary(Of String, TokenId)(StringComparer.OrdinalIgnoreCase)
 
         Private Shared _initialized As Boolean
 

@@ -135,11 +135,11 @@ Namespace Compiler.SyntaxNodes
                 Case STT_FOR_ASSIGN_VALUE
                     CompileUnit.AddMessage(token, Nothing)
 
-                Case STT_FOR_TO
+                Case STT_FOR_TO, STT_FOR_TO_VALUE
                     CompileUnit.AddMessage(token, Nothing)
 
                 Case Else
-                    If _value.NodeToken.Identity.ReturnValue.ValueType = ValueType.Boolean And _limitVal.NodeToken.Identity.ReturnValue.ValueType = ValueType.Undefined Then
+                    If _value IsNot Nothing AndAlso _limitVal IsNot Nothing AndAlso _value.NodeToken.Identity.ReturnValue.ValueType = ValueType.Boolean AndAlso _limitVal.NodeToken.Identity.ReturnValue.ValueType = ValueType.Undefined Then
                         Return
                     End If
 

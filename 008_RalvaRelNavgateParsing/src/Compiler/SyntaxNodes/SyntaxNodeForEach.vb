@@ -114,7 +114,7 @@ Namespace Compiler.SyntaxNodes
                 Case STT_FOR
                     CompileUnit.AddMessage(token, "i^MV^]SZ" & ChrW(31) & "ZGOZ\KZ[" & ChrW(17))
 
-                Case STT_FOR_EACH
+                Case STT_FOR_EACH, STT_FOR_EACH_IN, STT_FOR_EACH_IN_OBJ
                     CompileUnit.AddMessage(token, Nothing)
 
                 Case Else
