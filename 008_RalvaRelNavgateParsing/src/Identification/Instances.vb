@@ -37,6 +37,7 @@ Public NotInheritable Class Instances
 
     Friend Sub RebuildIndex(ByVal Members As Members)
         If IsNothing(Members) Then Return
+        KeyedInstances.Clear()
         For Each mbr As References.Entities.IEntity In Members.Items.Values
             If Not IsNothing(mbr.Name) Then
                 Dim tInst As New Instance

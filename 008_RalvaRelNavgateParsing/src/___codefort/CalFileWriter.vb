@@ -24,7 +24,7 @@ Partial Friend NotInheritable Class CalFileWriter
 
         ' Overwrites any existing file. Encoding.Unicode writes UTF-16 little-endian with a byte
         ' order mark.
-        Dim writer As StreamWriter = New StreamWriter(fileName, False, Encoding.Unicode)
+        Using writer As StreamWriter = New StreamWriter(fileName, False, Encoding.Unicode)
 
         For Each obj As CALObject.Obj In objs
             ' Each object is built in a fresh builder and written on its own, followed by a line
@@ -35,7 +35,7 @@ Partial Friend NotInheritable Class CalFileWriter
             Me.mBuilder.Clear()
         Next
 
-        writer.Close()
+        End Using
 
     End Sub
     Private Sub AddObject(obj As CALObject.Obj)

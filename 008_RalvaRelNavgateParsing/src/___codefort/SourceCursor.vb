@@ -40,7 +40,7 @@ Friend NotInheritable Partial Class SourceCursor
             Else
                 Do While value > Me.C1
                     If Me.CALCode(Me.C1) = 13 Then
-                        If Me.CALCode(Me.C1 + 1) = 10 Then
+                        If Me.C1 + 1 < Me.CP AndAlso Me.CALCode(Me.C1 + 1) = 10 Then
                             Me.CLineStartPos = Me.C1 + 2
                         Else
                             Me.CLineStartPos = Me.C1 + 1
