@@ -233,6 +233,15 @@ OBJECT Page 50005 Ledger Card
         Assert.Equal({1, 2}, DirectCast(actions, IElementContainer).Elements.Select(Function(e) e.Id))
     End Sub
 
+    <Fact>
+    Public Sub FieldTakesValuesOfItsDataType()
+        Dim parser = ParseHelper.Parse(Table.Replace(";Code20        ;CaptionML=ENU=No. }", ";BigInteger    ;CaptionML=ENU=No. }"))
+        Dim field = DirectCast(DirectCast(parser.Objs(0).GetSectionBySectionType(SectionType.Fields), IElementContainer).Elements(0), ElementField)
+
+        Assert.True(field.CanHaveValue("3000000000"))
+        Assert.False(field.CanHaveValue("Many"))
+    End Sub
+
     <Theory>
     <InlineData("    { 1   ;   ;No.                 ;Code20        ", "no closing brace")>
     <InlineData("    { 1   ;   No.                 ;Code20         }", "a missing semicolon")>

@@ -120,12 +120,14 @@ Namespace CALObject.Elements
 		Public Function CanHaveValue(text As String) As Boolean
 			Dim dt = DataType()
 			Dim size As Integer
+			Dim bigSize As Long
 			Dim doub As Double
 			Dim dateValue As DateTime
 			Dim guidValue As Guid
 
 			Select Case dt.ValueType
-				Case ValueType.Integer, ValueType.BigInteger : Return Integer.TryParse(text, size)
+				Case ValueType.Integer : Return Integer.TryParse(text, size)
+				Case ValueType.BigInteger : Return Long.TryParse(text, bigSize)
 				Case ValueType.Decimal : Return Double.TryParse(text, doub)
 				Case ValueType.Date, ValueType.Time, ValueType.DateTime : Return DateTime.TryParse(text, dateValue)
 				Case ValueType.GUID : Return Guid.TryParse(text, guidValue)
