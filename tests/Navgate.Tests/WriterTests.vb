@@ -187,6 +187,13 @@ Public Class WriterTests
         Dim again As Obj = ParseHelper.Parse(text).Objs(0)
         Assert.Equal("Confirm", DirectCast(again.Procedures(1), IPropertyContainer).GetPropertyByPropertyType(PropertyType.HandlerFunctions).Text)
         Assert.Equal({"Reset", "True"}, {again.Procedures(1).Name, CStr(again.Procedures(1).Local)})
+        ' A permissions value set replaces the one read; the object type is set by its name.
+        Dim permissions As Integer = PropertyType.GetByKey("Permissions").Id
+        Dim ledger As Obj = ParseHelper.Parse(Table.Replace("Description=Posted entries;", "Permissions=TableData 18=MV;")).Objs(0)
+        DirectCast(ledger, IPropertyContainer).SetPropertyGridValue(permissions, "TableData 18=MVR")
+        Assert.True(Assert.Single(DirectCast(ledger.GetPropertyByPropertyType(permissions), PropertyPermissions).Permissions).Modify)
+        DirectCast(ledger, IPropertyContainer).SetPropertyGridValue(PropertyType.ObjectType, "Codeunit")
+        Assert.Equal(ObjectType.GetByKey("Codeunit").Id, ledger.ObjectType)
     End Sub
 
     <Fact>

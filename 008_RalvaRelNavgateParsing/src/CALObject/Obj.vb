@@ -136,7 +136,9 @@ Public NotInheritable Class Obj
 
         Select Case propertyId
             Case PropertyType.ObjectType
-                [Enum].TryParse(propertyValue.ToString(), ObjectType)
+                If Not IsNothing(CALObject.ObjectType.GetByKey(propertyValue.ToString())) Then
+                    ObjectType = CALObject.ObjectType.GetByKey(propertyValue.ToString()).Id
+                End If
             Case PropertyType.ObjectNo
                 If IsNumeric(propertyValue) Then
                     ObjectNo = CInt(propertyValue)

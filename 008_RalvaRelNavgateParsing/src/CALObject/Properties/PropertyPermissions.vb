@@ -24,6 +24,7 @@ End Property
 
     Dim permission As Permission
     Dim reader As PropReader = New PropReader(Text, ValueRange.StartLocation)
+    Permissions = New Collections.ObjectModel.Collection(Of Permission)
 
     Do Until reader.Eos = True
 
