@@ -17,13 +17,15 @@ Friend NotInheritable Class Sentinel
     ''' <summary>
     ''' Fills ActiveParseObject.Globals (variables, procedures, data items, system functions) and Bg,
     ''' the table of the object (a table's own, otherwise its source table), whose fields are then
-    ''' in scope. Sets parser.Ready to skip the object when Settings.Parsing is off.
+    ''' in scope; Depth, the table of the data item being checked, starts at it. Sets parser.Ready
+    ''' to skip the object when Settings.Parsing is off.
     ''' </summary>
     Friend Shared Sub Prepare(parser As Parser, obj As Obj)
         parser.Ready = Not Settings.Parsing
         Dim active As ParseObject = parser.ActiveParseObject
         Dim globals As Instances = active.Globals
         active.Bg = ReferenceManager.ResolveFieldNo(obj.ObjectType, obj.ObjectNo)
+        active.Depth = active.Bg
         For Each var As Variable In obj.Variables
             Add(globals, var.Name, ObjectEntities.ToEntity(obj, var))
         Next

@@ -167,12 +167,15 @@ Public Class CompilerTests
         Dim text = ReaderTests.Table & ReaderTests.Table.Replace("50000 Customer Ext", "50001 Customer Place").
             Replace("CaptionML=ENU=No. }", "TableRelation=Nowhere }").
             Replace("CaptionML=ENU=Name;", "TableRelation=" & related & "Nofield;").
-            Replace("Description=Full name }", "Description=Full name }" & vbLf & "    { 3   ;   ;Customer No.        ;Code20        ;TableRelation=" & related & "No. }")
+            Replace("Description=Full name }", "Description=Full name }" & vbLf & "    { 3   ;   ;Customer No.        ;Code20        ;TableRelation=vy (Nocond=CONST(1)) " & related & "No. hwzmz(Name=FIELD(Nofrom)) }")
         Dim parser = Parse(text)
 
-        Assert.Equal({"Nowhere", "Nofield"}, parser.CodeMessages.Messages.Select(Function(m) m.Description))
+        ' A condition's field and a FIELD filter's value are fields of the table that holds the relation.
+        Assert.Equal({"Nowhere", "Nofield", "", ""}, parser.CodeMessages.Messages.Select(Function(m) m.Description))
         AssertAt(text, OffsetOf(text, "Nowhere"), parser.CodeMessages.Messages(0))
         AssertAt(text, OffsetOf(text, "Nofield"), parser.CodeMessages.Messages(1))
+        AssertAt(text, OffsetOf(text, "Nocond"), parser.CodeMessages.Messages(2))
+        AssertAt(text, OffsetOf(text, "Nofrom"), parser.CodeMessages.Messages(3))
     End Sub
 
     <Theory>

@@ -30,6 +30,7 @@ Namespace CALObject.Properties
                 End If
                 If buf = "vy" Then
                     StaticHolder.GetCALFilter(reader, relation.Conditions)
+                    reader.GotoFirstCharacter()
                     startLocation = reader.Location
                     buf = reader.GetEscaped(34, 46, 32, -1)
                 End If
