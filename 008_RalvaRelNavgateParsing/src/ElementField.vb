@@ -34,7 +34,7 @@ Partial Friend NotInheritable Class TableElement : Inherits ElementBase
         ' Without bdo, the table comes from the nearest earlier sibling one indent level up that
         ' has a table number.
         If IsNothing(prop) Then
-            For Each element As TableElement In Parent.Elements
+            For Each element As TableElement In Parent.Elements.OfType(Of TableElement)()
                 If element Is Me AndAlso result <> 0 Then Return result
                 If element.TableNo <> 0 AndAlso element.Indent = currentIndent - 1 Then result = element.TableNo
             Next

@@ -1,3 +1,4 @@
+Imports RalvaRel.Navgate.Parsing.CALObject.Elements
 Imports RalvaRel.Navgate.Parsing.CALObject.Sections
 Imports RalvaRel.Navgate.Parsing.Compiler.SyntaxNodes
 Imports RalvaRel.Navgate.Parsing.Compiler.Tokens
@@ -176,6 +177,24 @@ Public Class CompilerTests
         AssertAt(text, OffsetOf(text, "Nofield"), parser.CodeMessages.Messages(1))
         AssertAt(text, OffsetOf(text, "Nocond"), parser.CodeMessages.Messages(2))
         AssertAt(text, OffsetOf(text, "Nofrom"), parser.CodeMessages.Messages(3))
+    End Sub
+
+    ''' <summary>
+    ''' An element of an array of records is a record of the same table; a data item takes its filter
+    ''' table from the data item above it, past elements of other kinds.
+    ''' </summary>
+    <Fact>
+    Public Sub ArrayElementAndDataItemKeepTheirTables()
+        Dim records As New RalvaRel.Navgate.Parsing.CALObject.Value(RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table, 50000) With {.FillLength = 1}
+        records.AddDimensions("2")
+        Dim element = records.RemoveDimension()
+        Assert.Equal({50000, 1}, {element.ObjectNo, element.FillLength})
+
+        Dim fields = DirectCast(Parse(ReaderTests.Table).Objs(0).GetSectionBySectionType(SectionType.Fields), IElementContainer)
+        Dim child As New RalvaRel.Navgate.Parsing.TableElement(fields) With {.Indent = 1}
+        fields.Elements.Insert(0, New RalvaRel.Navgate.Parsing.TableElement(fields) With {.TableNo = 18})
+        fields.Elements.Add(child)
+        Assert.Equal(18, child.FilterTableNo())
     End Sub
 
     <Theory>

@@ -763,6 +763,8 @@ Namespace CALObject
         Public Function Clone() As Value
             Dim value As New Value(ValueType)
             value.Length = Length
+            value.FillLength = FillLength
+            value.ObjectNo = ObjectNo
             If Not IsNothing(Dimensions) Then
                 value.Dimensions = New Collection(Of Integer)()
                 For Each dimension As Integer In Dimensions
