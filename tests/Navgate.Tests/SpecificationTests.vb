@@ -17,4 +17,19 @@ Public Class SpecificationTests
         Assert.Equal("yVZS[L", SectionType.GetById(SectionType.Fields))
     End Sub
 
+    <Fact>
+    Public Sub ElementLookedUpBeforeAnyIsAddedIsFound()
+        ' A domain of its own, where no specification is loaded yet.
+        Dim domain = AppDomain.CreateDomain("Fresh", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            domain.DoCallBack(AddressOf LookUpField)
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+    End Sub
+
+    Private Shared Sub LookUpField()
+        Assert.Equal("Field", Elements.ElementType.GetById(Elements.ElementType.Field).Name)
+    End Sub
+
 End Class

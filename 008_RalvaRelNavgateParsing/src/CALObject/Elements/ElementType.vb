@@ -97,6 +97,7 @@ Public NotInheritable Class ElementType
     ''' <returns>element defination object</returns>
     Public Shared ReadOnly Property GetById(ByVal elementId As Integer) As ElementDefinition
         Get
+            Initialize()
             Return ElementLookupById(elementId)
         End Get
     End Property
@@ -108,6 +109,7 @@ Public NotInheritable Class ElementType
     ''' <remarks></remarks>
     Public Shared ReadOnly Property GetByName(ByVal name As String) As ElementDefinition
         Get
+            Initialize()
             If ElementLookupByName.ContainsKey(name) Then
                 Return ElementLookupByName(name)
             End If
