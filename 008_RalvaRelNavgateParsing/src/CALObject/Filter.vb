@@ -122,6 +122,7 @@ Namespace CALObject
                     previousIsOperator = False
                 End If
                 reader.OffSet += 1
+                endReached = reader.Eos
             Loop Until endReached
             Return Nothing
         End Function

@@ -124,7 +124,6 @@ Namespace CALObject
 
         Friend Sub ParseHeader(reader As ObjReader, ByRef text As String)
 
-            Dim codeText As String = Nothing
             Dim startLocation As Location = Nothing
 
             If Left(text, 1) = "d" Then
@@ -177,7 +176,7 @@ Namespace CALObject
             'Set the position back to start of line
             reader.GotoFirstCharacter()
 
-            ParseCode(reader, codeText)
+            ParseCode(reader, text)
         End Sub
 
         Friend Function ParseCode(reader As ObjReader, ByRef text As String) As Boolean

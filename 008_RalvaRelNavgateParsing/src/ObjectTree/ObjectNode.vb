@@ -307,7 +307,7 @@ Namespace ObjectTree
         End Property
 
         Friend Overrides Sub AddElements(ByRef addElementItems As Collection(Of AddElementBase))
-            Dim foundParam As Boolean
+            Dim foundExitValue As Boolean = Procedure.ExitValue IsNot Nothing
             Dim Variable As CALObject.Variables.Variable
 
             addElementItems.Add(New AddElementVariable(Procedure, VariableType.LocalVariable))
@@ -316,13 +316,13 @@ Namespace ObjectTree
                 addElementItems.Add(New AddElementVariable(Procedure, VariableType.Parameter))
 
                 For Each Variable In Procedure.Variables
-                    If Variable.VariableType = VariableType.Parameter Then
-                        foundParam = True
+                    If Variable.VariableType = VariableType.ExitValue Then
+                        foundExitValue = True
                     End If
                 Next
 
-                If foundParam = False Then
-                    addElementItems.Add(New AddElementVariable(Procedure, VariableType.Parameter))
+                If foundExitValue = False Then
+                    addElementItems.Add(New AddElementVariable(Procedure, VariableType.ExitValue))
                 End If
             End If
 

@@ -171,6 +171,7 @@ Namespace CALObject.Sections
                     If Me.Elements(j).Id = Me.Elements(i).Id Then
                         Dim headToken As IToken = PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, Me.Elements(i).IdRange, "V[")
                         parser.AddError(headToken, "V[" & Me.Elements(i).Id, New ElementCorrectableError(Me.Elements(i)))
+                        Exit For
                     End If
                 Next
 
