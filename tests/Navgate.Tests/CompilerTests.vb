@@ -1,3 +1,4 @@
+Imports RalvaRel.Navgate.Parsing.CALObject.Elements
 Imports RalvaRel.Navgate.Parsing.CALObject.Sections
 Imports RalvaRel.Navgate.Parsing.Compiler.SyntaxNodes
 Imports RalvaRel.Navgate.Parsing.Compiler.Tokens
@@ -167,12 +168,33 @@ Public Class CompilerTests
         Dim text = ReaderTests.Table & ReaderTests.Table.Replace("50000 Customer Ext", "50001 Customer Place").
             Replace("CaptionML=ENU=No. }", "TableRelation=Nowhere }").
             Replace("CaptionML=ENU=Name;", "TableRelation=" & related & "Nofield;").
-            Replace("Description=Full name }", "Description=Full name }" & vbLf & "    { 3   ;   ;Customer No.        ;Code20        ;TableRelation=" & related & "No. }")
+            Replace("Description=Full name }", "Description=Full name }" & vbLf & "    { 3   ;   ;Customer No.        ;Code20        ;TableRelation=vy (Nocond=CONST(1)) " & related & "No. hwzmz(Name=FIELD(Nofrom)) }")
         Dim parser = Parse(text)
 
-        Assert.Equal({"Nowhere", "Nofield"}, parser.CodeMessages.Messages.Select(Function(m) m.Description))
+        ' A condition's field and a FIELD filter's value are fields of the table that holds the relation.
+        Assert.Equal({"Nowhere", "Nofield", "", ""}, parser.CodeMessages.Messages.Select(Function(m) m.Description))
         AssertAt(text, OffsetOf(text, "Nowhere"), parser.CodeMessages.Messages(0))
         AssertAt(text, OffsetOf(text, "Nofield"), parser.CodeMessages.Messages(1))
+        AssertAt(text, OffsetOf(text, "Nocond"), parser.CodeMessages.Messages(2))
+        AssertAt(text, OffsetOf(text, "Nofrom"), parser.CodeMessages.Messages(3))
+    End Sub
+
+    ''' <summary>
+    ''' An element of an array of records is a record of the same table; a data item takes its filter
+    ''' table from the data item above it, past elements of other kinds.
+    ''' </summary>
+    <Fact>
+    Public Sub ArrayElementAndDataItemKeepTheirTables()
+        Dim records As New RalvaRel.Navgate.Parsing.CALObject.Value(RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table, 50000) With {.FillLength = 1}
+        records.AddDimensions("2")
+        Dim element = records.RemoveDimension()
+        Assert.Equal({50000, 1}, {element.ObjectNo, element.FillLength})
+
+        Dim fields = DirectCast(Parse(ReaderTests.Table).Objs(0).GetSectionBySectionType(SectionType.Fields), IElementContainer)
+        Dim child As New RalvaRel.Navgate.Parsing.TableElement(fields) With {.Indent = 1}
+        fields.Elements.Insert(0, New RalvaRel.Navgate.Parsing.TableElement(fields) With {.TableNo = 18})
+        fields.Elements.Add(child)
+        Assert.Equal(18, child.FilterTableNo())
     End Sub
 
     <Theory>
