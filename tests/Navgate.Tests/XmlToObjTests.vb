@@ -36,7 +36,7 @@ Public Class XmlToObjTests
       </GlobalVariable>
     </i^MV^]SZL>
     <oMP\Z[JMZL>
-      <Procedure v{=""1"" q^RZ=""Check"">
+      <Procedure v{=""1"" q^RZ=""Check"" vLzIZQK=""true"" zIZQKv[=""OnPosted"">
         <i^MV^]SZL>
           <Parameter v{=""1000"" q^RZ=""Rec"" kFOZ=""Record"" qP=""50000"" />
           <LocalVariable v{=""1001"" q^RZ=""Kind"" kFOZ=""Option"">
@@ -92,6 +92,8 @@ Public Class XmlToObjTests
         Assert.Equal({"Parameter", "LocalVariable"}, check.Variables.Select(Function(v) v.VariableType.ToString()))
         Assert.Equal(50000, check.Variables(0).Value.ObjectNo)
         Assert.Equal({"A"}, check.Variables(1).Options)
+        ' An event procedure whose event has no variable of the object is written with its event.
+        Assert.StartsWith("zizqk" & ChrW(31) & "OnPosted::Check@1(", Trim(DirectCast(check, IPropertyContainer).GetCal()))
     End Sub
 
 End Class

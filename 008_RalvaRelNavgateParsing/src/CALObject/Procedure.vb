@@ -65,7 +65,7 @@ Namespace CALObject
                     Dim eventSuffix As String = Mid(Me.EventId, InStr(Me.EventId, ChrW(127), CompareMethod.Binary))
                     NavCodeBuilder.Code.Append(String.Format(NavText.Procedure.EventHeader, ParseFunctions.EscapeName(eventName), eventSuffix, ParseFunctions.EscapeName(Me.Name), Me.Id))
                 Else
-                    NavCodeBuilder.Code.Append(String.Format(NavText.Procedure.EventHeader, ParseFunctions.EscapeName(Me.EventId), ParseFunctions.EscapeName(Me.Name), Me.Id))
+                    NavCodeBuilder.Code.Append(String.Format(NavText.Procedure.EventHeader, ParseFunctions.EscapeName(Me.EventId), "", ParseFunctions.EscapeName(Me.Name), Me.Id))
                 End If
             Else
                 NavCodeBuilder.Code.Append(String.Format(NavText.Procedure.MethodHeaderNew, ParseFunctions.EscapeName(Me.Name), Me.Id))
