@@ -201,6 +201,9 @@ Public Class WriterTests
         Assert.True(Assert.Single(DirectCast(ledger.GetPropertyByPropertyType(permissions), PropertyPermissions).Permissions).Modify)
         DirectCast(ledger, IPropertyContainer).SetPropertyGridValue(PropertyType.ObjectType, "Codeunit")
         Assert.Equal(ObjectType.GetByKey("Codeunit").Id, ledger.ObjectType)
+        ' A permissions value the object lacked is added.
+        DirectCast(obj, IPropertyContainer).SetPropertyGridValue(permissions, "TableData 18=MV")
+        Assert.Equal(18, Assert.Single(DirectCast(obj.GetPropertyByPropertyType(permissions), PropertyPermissions).Permissions).ObjectNo)
     End Sub
 
     <Fact>

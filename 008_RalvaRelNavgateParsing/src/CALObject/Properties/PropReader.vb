@@ -50,7 +50,8 @@ Public NotInheritable Class PropReader
 
 		Me.CALCode = MyModule.Encoding.GetBytes(text)
 		Me.CP = Me.CALCode.Length
-		Me.StartLocation = startlocation2
+		' A property added in the grid has no start yet: its locations count from the start of its text.
+		Me.StartLocation = If(startlocation2, New Location)
 
 	End Sub
 
