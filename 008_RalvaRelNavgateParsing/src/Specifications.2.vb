@@ -144,7 +144,7 @@ Partial Public NotInheritable Class Specifications
             End If
         Next
         If name Is Nothing Then name = key
-        definitions.Add2(CALObject.Sections.SectionType.Add(key), key, name, mainType, elementId, skipIfEmpty)
+        definitions.AddDefinition(CALObject.Sections.SectionType.Add(key), key, name, mainType, elementId, skipIfEmpty)
         Reader.Read()
         Reader.Read()
     End Sub

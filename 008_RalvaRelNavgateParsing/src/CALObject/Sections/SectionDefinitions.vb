@@ -18,7 +18,7 @@ Namespace CALObject.Sections
         ''' <param name="elementId"></param>
         ''' <param name="skipIfEmpty"></param>
         ''' <remarks></remarks>
-        Public Sub Add2(sectionId As Integer, key As String, name As String, sectionMainType As SectionMainType, elementId As Integer, skipIfEmpty As Boolean)
+        Public Sub AddDefinition(sectionId As Integer, key As String, name As String, sectionMainType As SectionMainType, elementId As Integer, skipIfEmpty As Boolean)
             Dim definition As New SectionDefinition() With {
                 .SectionId = sectionId, .Key = key, .Name = name, .MainType = sectionMainType, .ElementId = elementId, .SkipIfEmpty = skipIfEmpty}
             Add(name, definition)
