@@ -127,7 +127,7 @@ Namespace CALObject
             Dim startLocation As Location = Nothing
 
             If Left(text, 1) = "d" Then
-                ProcedureAttributes.ParseProcedureParameters(reader, Me, text, startLocation)
+                ProcedureAttributes.ParseProcedureAttributes(reader, Me, text, startLocation)
             End If
 
             Do While text = "" Or text = "" Or text = "zizqk"

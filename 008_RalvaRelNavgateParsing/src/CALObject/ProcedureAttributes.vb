@@ -34,7 +34,7 @@ Friend NotInheritable Class ProcedureAttributes
     ''' arguments as its text. text holds the first word of the first line, the reader stands after
     ''' it; every following line that opens with the same mark is an attribute too.
     ''' </remarks>
-    Friend Shared Sub ParseProcedureParameters(reader As ObjReader, procedure As Procedure, ByRef text As String, ByRef start As Location)
+    Friend Shared Sub ParseProcedureAttributes(reader As ObjReader, procedure As Procedure, ByRef text As String, ByRef start As Location)
         Dim mark As String = Left(text, 1)
         If procedure.Properties Is Nothing Then procedure.Properties = New Collection(Of IProperty)
         Do While Left(text, 1) = mark
