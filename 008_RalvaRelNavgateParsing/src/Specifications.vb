@@ -421,7 +421,7 @@ Partial Public NotInheritable Class Specifications
             ElseIf attribute = NAME_AX Then
                 element.IsHidden = (Reader.Value = NAME_J)
             ElseIf attribute = NAME_BU Then
-                element.ValueCount = PropertyType.Add(Reader.Value).Id
+                element.ContainerPropertyId = PropertyType.Add(Reader.Value).Id
             End If
         Next
         Reader.Read()

@@ -110,7 +110,7 @@ Namespace CALObject.Elements
                     End With
                 End If
 
-                Dim p As IProperty = GetPropertyByPropertyType(Me.ElementDefinition.ValueCount)
+                Dim p As IProperty = GetPropertyByPropertyType(Me.ElementDefinition.ContainerPropertyId)
                 If p IsNot Nothing Then
                     With ElementType.GetById(Me.ElementId).PropertyContainers
                         If .ContainsKey(p.Text) Then

@@ -22,7 +22,7 @@ Namespace CALObject.Elements
 		Friend Property IsHidden As Boolean
 		Friend Property Properties As Collection(Of PropertyLocation) = New Collection(Of PropertyLocation)
 		Friend Property Sections As SectionDefinitions = New SectionDefinitions
-		Friend Property ValueCount As Integer
+		Friend Property ContainerPropertyId As Integer
 
 
 		Public Sub New(id2 As Integer, name2 As String)
