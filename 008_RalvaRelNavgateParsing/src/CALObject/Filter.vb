@@ -38,13 +38,13 @@ Namespace CALObject
             End Select
             If ValueIsFilter Then bytesWritten += calCode.AppendSb(Is_SemiColon) + 1
             If UpperLimit Then bytesWritten += calCode.AppendSb(IS_DoubleDot) + 1
-            bytesWritten += calCode.AppendSb(AmlescapeFilter(Me.Value) & Is_Close)
+            bytesWritten += calCode.AppendSb(EscapeFilter(Me.Value) & Is_Close)
             If ValueIsFilter Then calCode.Append(Is_Close)
             If UpperLimit Then calCode.Append(Is_Close)
             Return bytesWritten
         End Function
 
-        Private Shared Function AmlescapeFilter(ByVal value As String) As String
+        Private Shared Function EscapeFilter(ByVal value As String) As String
             Dim needsQuotes As Boolean = False, inLiteral As Boolean = False
             Dim character As String
             For index As Integer = 1 To Len(value)
