@@ -8,9 +8,9 @@ Partial Public NotInheritable Class Caption
 
     End Sub
 
-    Sub New(ByVal languageCode2 As String, ByVal value2 As String)
-        LanguageCode = languageCode2
-        Value = value2
+    Sub New(ByVal languageCode As String, ByVal value As String)
+        Me.LanguageCode = languageCode
+        Me.Value = value
     End Sub
 
     Public Property LanguageCode As String

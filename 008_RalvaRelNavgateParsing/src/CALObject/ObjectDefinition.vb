@@ -10,9 +10,9 @@ Public NotInheritable Class ObjectDefinition
     Friend Property IsLoaded As Boolean
     Friend Property PropertyContainerDefinition As CALObject.Properties.PropertyContainerDefinition
 
-    Public Sub New(id2 As Integer, name2 As String)
-        Id = id2
-        Name = name2
+    Public Sub New(id As Integer, name As String)
+        Me.Id = id
+        Me.Name = name
     End Sub
 
     Public Overrides Function ToString() As String

@@ -33,14 +33,14 @@ Namespace CALObject
         Public Property ParentProperty() As IProperty
 
         'This constructor is used for Object Procedures
-        Public Sub New(obj2 As Obj)
+        Public Sub New(obj As Obj)
             MyBase.New()
-            Me.Obj = obj2
+            Me.Obj = obj
         End Sub
         'This Constructor used for Other Procedures (Property Procedures)
-        Public Sub New(parentProperty2 As IProperty)
+        Public Sub New(parentProperty As IProperty)
             MyBase.New()
-            Me.ParentProperty = parentProperty2
+            Me.ParentProperty = parentProperty
         End Sub
 
         Friend Sub WriteProcedureCode(codeBuilder As CodeBuilder, startPos As Integer)

@@ -6,24 +6,24 @@ Namespace CALObject
         Public Sub New()
         End Sub
 
-        Public Sub New(valueType2 As CALObject.ValueType)
-            ValueType = valueType2
+        Public Sub New(valueType As CALObject.ValueType)
+            Me.ValueType = valueType
         End Sub
 
-        Public Sub New(valueType2 As CALObject.ValueType, length2 As Integer)
-            ValueType = valueType2
-            Length = length2
+        Public Sub New(valueType As CALObject.ValueType, length As Integer)
+            Me.ValueType = valueType
+            Me.Length = length
         End Sub
 
-        Public Sub New(valueType2 As CALObject.ValueType, length2 As Integer, fillLength2 As Integer)
-            ValueType = valueType2
-            Length = length2
-            FillLength = fillLength2
+        Public Sub New(valueType As CALObject.ValueType, length As Integer, fillLength As Integer)
+            Me.ValueType = valueType
+            Me.Length = length
+            Me.FillLength = fillLength
         End Sub
 
-        Public Sub New(objectType As Integer, objectNo2 As Integer)
+        Public Sub New(objectType As Integer, objectNo As Integer)
             ValueType = CType(objectType, CALObject.ValueType)
-            ObjectNo = objectNo2
+            Me.ObjectNo = objectNo
         End Sub
 
         Public Overrides Function ToString() As String

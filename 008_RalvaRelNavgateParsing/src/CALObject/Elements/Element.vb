@@ -2,8 +2,8 @@ Namespace CALObject.Elements
     Friend NotInheritable Class Element
         Inherits ElementBase
 
-        Public Sub New(ByVal parent2 As IElementContainer)
-            MyBase.New(parent2)
+        Public Sub New(ByVal parent As IElementContainer)
+            MyBase.New(parent)
         End Sub
 
     End Class

@@ -11,8 +11,8 @@ Namespace CALObject.Elements
 
         Public Property Parent() As IElementContainer Implements IElement.Parent
 
-        Public Sub New(ByVal parent2 As IElementContainer)
-            Me.Parent = parent2
+        Public Sub New(ByVal parent As IElementContainer)
+            Me.Parent = parent
         End Sub
 
         Public Property ElementId() As Integer Implements IElement.ElementId

@@ -25,9 +25,9 @@ Namespace CALObject.Elements
 		Friend Property ContainerPropertyId As Integer
 
 
-		Public Sub New(id2 As Integer, name2 As String)
-			Id = id2
-			Name = name2
+		Public Sub New(id As Integer, name As String)
+			Me.Id = id
+			Me.Name = name
 		End Sub
 
 		''' <summary>
@@ -87,8 +87,8 @@ Namespace CALObject.Elements
 
 	Public NotInheritable Class ElementField : Inherits ElementBase
 
-		Public Sub New(parent2 As IElementContainer)
-			MyBase.New(parent2)
+		Public Sub New(parent As IElementContainer)
+			MyBase.New(parent)
 		End Sub
 
 		Public Function DataType() As Value

@@ -29,8 +29,8 @@ Partial Public NotInheritable Class ElementQueryElement
 
 #Region "Constructor(s)"
 
-    Public Sub New(ByVal parent2 As IElementContainer)
-        MyBase.New(parent2)
+    Public Sub New(ByVal parent As IElementContainer)
+        MyBase.New(parent)
     End Sub
 
 #End Region ' Constructor(s)
@@ -225,10 +225,10 @@ Friend NotInheritable Class PageLinkElement
 
     ''' <summary>
     ''' </summary>
-    ''' <param name="parent2"></param>
+    ''' <param name="parent"></param>
     ''' <remarks></remarks>
-    Public Sub New(ByVal parent2 As IElementContainer)
-        MyBase.New(parent2)
+    Public Sub New(ByVal parent As IElementContainer)
+        MyBase.New(parent)
     End Sub
 
 #End Region ' Constructor(s)
@@ -288,9 +288,9 @@ Friend NotInheritable Class TableLinkElement
 
     ''' <summary>
     ''' </summary>
-    ''' <param name="parent2"></param>
-    Public Sub New(ByVal parent2 As IElementContainer)
-        MyBase.New(parent2)
+    ''' <param name="parent"></param>
+    Public Sub New(ByVal parent As IElementContainer)
+        MyBase.New(parent)
 
     End Sub
 

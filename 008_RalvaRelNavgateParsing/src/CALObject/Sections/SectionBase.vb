@@ -62,10 +62,10 @@ Namespace CALObject.Sections
         ''' <summary>
         ''' Initialize class and set parent
         ''' </summary>
-        ''' <param name="parent2">Parent object</param>
+        ''' <param name="parent">Parent object</param>
         ''' <remarks></remarks>
-        Public Sub New(parent2 As ISectionContainer)
-            Me.Parent = parent2
+        Public Sub New(parent As ISectionContainer)
+            Me.Parent = parent
         End Sub
 
         ''' <summary>
