@@ -48,9 +48,9 @@ Namespace CALObject
             WriteCode(codeBuilder, startPos)
         End Sub
 
-        Friend Sub BuildCode(e As Procedure, NavCodeBuilder As CodeBuilder)
-            If e.Properties Is Nothing = False Then
-                ProcedureAttributes.WriteProcedureAttributes(e, NavCodeBuilder)
+        Friend Sub BuildCode(procedure As Procedure, NavCodeBuilder As CodeBuilder)
+            If procedure.Properties Is Nothing = False Then
+                ProcedureAttributes.WriteProcedureAttributes(procedure, NavCodeBuilder)
             End If
             If Local = True Then
                 NavCodeBuilder.Code.Append("sp|~s" & ChrW(31))
@@ -237,10 +237,10 @@ Namespace CALObject
 
         End Function
 
-        Private Sub ParseParameter(reader As ObjReader, ByRef secondPos As Integer, VariableType As VariableType)
+        Private Sub ParseParameter(reader As ObjReader, ByRef bodyIndent As Integer, VariableType As VariableType)
 
             reader.GotoNextCharacter()
-            Do While reader.Character <> secondPos - 2
+            Do While reader.Character <> bodyIndent - 2
                 ParseParameter(reader, VariableType)
                 reader.SkipLineEnding()
                 ' Spaces only: the line of the body's first word may hold no word.
@@ -362,10 +362,10 @@ Namespace CALObject
         Public Function GetPropertyValue(propertyId As Integer) As Object
 
             If IsNothing(Me.Properties) = False Then
-                For Each property11 As IProperty In Me.Properties
-                    If property11.PropertyId = propertyId Then
-                        If IsNothing(property11.Text) = False Then
-                            Return property11.Text
+                For Each item As IProperty In Me.Properties
+                    If item.PropertyId = propertyId Then
+                        If IsNothing(item.Text) = False Then
+                            Return item.Text
                         End If
                     End If
                 Next
