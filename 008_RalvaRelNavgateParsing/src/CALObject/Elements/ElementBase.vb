@@ -125,13 +125,13 @@ Namespace CALObject.Elements
         End Property
 
         Public Function ValidPropertyGridValue(ByVal propertyId As Integer, ByVal propertyValue As Object) As Boolean Implements IPropertyContainer.ValidPropertyGridValue
-            Dim property0 = GetPropertyByPropertyType(propertyId)
-            If property0 IsNot Nothing Then
-                Return property0.ValidPropertyGridValue(CStr(propertyValue))
+            Dim existingProperty = GetPropertyByPropertyType(propertyId)
+            If existingProperty IsNot Nothing Then
+                Return existingProperty.ValidPropertyGridValue(CStr(propertyValue))
             Else
                 If PropertyFunctions.PropertyInContainerDefinition(Me, propertyId) Then
-                    Dim property1 = PropertyType.CreateNew(Me, propertyId)
-                    Return property1.ValidPropertyGridValue(CStr(propertyValue))
+                    Dim newProperty = PropertyType.CreateNew(Me, propertyId)
+                    Return newProperty.ValidPropertyGridValue(CStr(propertyValue))
 
                 End If
             End If

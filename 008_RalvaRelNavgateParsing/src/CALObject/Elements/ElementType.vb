@@ -76,9 +76,9 @@ Public NotInheritable Class ElementType
     ''' <param name="elementId">The elements id text</param>
     ''' <param name="elementName">the elements name</param>
     Private Shared Sub Add(ByVal elementId As Integer, ByVal elementName As String)
-        Dim pro As New ElementDefinition(elementId, elementName)
-        ElementLookupById.Add(elementId, pro)
-        ElementLookupByName(elementName) = pro
+        Dim definition As New ElementDefinition(elementId, elementName)
+        ElementLookupById.Add(elementId, definition)
+        ElementLookupByName(elementName) = definition
     End Sub
 
     ''' <summary>
