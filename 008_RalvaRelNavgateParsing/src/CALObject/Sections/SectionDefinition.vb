@@ -60,11 +60,11 @@ Namespace CALObject.Sections
         ''' <summary>
         ''' Create new element of type ElementType
         ''' </summary>
-        ''' <param name="e">Parent</param>
+        ''' <param name="parent">Parent</param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Friend Function CreateElement(e As IElementContainer) As IElement
-            Return ElementType.GetById(ElementId).CreateElement(e)
+        Friend Function CreateElement(parent As IElementContainer) As IElement
+            Return ElementType.GetById(ElementId).CreateElement(parent)
         End Function
 
         ''' <summary>

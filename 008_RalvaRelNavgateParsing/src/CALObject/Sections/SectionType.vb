@@ -80,9 +80,9 @@ Namespace CALObject.Sections
             IsInitialized = False
         End Sub
 
-        Public Shared ReadOnly Property GetById(ByVal elementId As Integer) As String
+        Public Shared ReadOnly Property GetById(ByVal sectionId As Integer) As String
             Get
-                Return KeysById(elementId)
+                Return KeysById(sectionId)
             End Get
         End Property
 
