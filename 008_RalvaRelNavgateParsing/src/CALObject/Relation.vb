@@ -57,14 +57,14 @@ Public NotInheritable Class Relation
             calCode As StringBuilder,
             startPos As Integer,
             ByRef newStartPos As Integer)
-        startPos += BuildProperties(
+        startPos += BuildConditions(
             calCode,
             startPos,
             newStartPos)
         If Not newStartPos = 0 And newStartPos > startPos Then
             startPos = newStartPos
         End If
-        startPos += BuildBefore(calCode)
+        startPos += BuildTableAndField(calCode)
         RebuildText(
             calCode,
             startPos,
@@ -72,7 +72,7 @@ Public NotInheritable Class Relation
             newStartPos)
     End Sub
 
-    Private Function BuildProperties(
+    Private Function BuildConditions(
         builder As StringBuilder, startPos As Integer, ByRef _
         newStartPos As Integer) As Integer
         Dim first As Boolean = True
@@ -100,14 +100,14 @@ Public NotInheritable Class Relation
         Return length
     End Function
 
-    Private Function BuildBefore(
-        e As StringBuilder) As Integer
-        Dim o As Integer
-        o += ParseFunctions.AppendSb(e, ParseFunctions.Escape(TableName, ChrW(31), ChrW(17)))
+    Private Function BuildTableAndField(
+        builder As StringBuilder) As Integer
+        Dim length As Integer
+        length += ParseFunctions.AppendSb(builder, ParseFunctions.Escape(TableName, ChrW(31), ChrW(17)))
         If FieldName <> "" Then
-            o += ParseFunctions.AppendSb(e, ChrW(17) & ParseFunctions.Escape(FieldName, ChrW(31)))
+            length += ParseFunctions.AppendSb(builder, ChrW(17) & ParseFunctions.Escape(FieldName, ChrW(31)))
         End If
-        Return o
+        Return length
     End Function
 
     Friend Shared Sub RebuildText(
