@@ -59,8 +59,8 @@ Public NotInheritable Class Obj
     End Function
 
     Public Function GetSectionBySectionType(sectionId As Integer) As SectionBase Implements ISectionContainer.GetSectionBySectionType
-        For Each pageSection In From s In Sections Where CType(s, SectionBase).SectionId = sectionId
-            Return CType(pageSection, SectionBase)
+        For Each section In From s In Sections Where s.SectionId = sectionId
+            Return CType(section, SectionBase)
         Next
         Return Nothing
     End Function
