@@ -115,23 +115,22 @@ Partial Public NotInheritable Class ElementQueryElement
     ''' <returns>Returns a value object </returns>
     Default Public ReadOnly Property ReturnValue(ByVal tableNo As Integer) As Value
         Get
-            Dim tbl As IEntity = Nothing
+            Dim entity As IEntity = Nothing
             If IsNothing(Me._ReturnValue) Then
                 If tableNo <> 0 Then
 
                     ' schema source
-                    Dim tbl2 As Members = ReferenceManager.GetPublicMembers(ObjectType.Table, tableNo)
+                    Dim tableMembers As Members = ReferenceManager.GetPublicMembers(ObjectType.Table, tableNo)
                     Dim srcPro As IProperty = GetPropertyByPropertyType(PropertyType.DataSource)
                     If Not srcPro Is Nothing Then
-                        If Not IsNothing(tbl2) Then
-                            Dim ffe As String = srcPro.Text
-                            tbl = tbl2.FindEntity(Trim(ffe))
+                        If Not IsNothing(tableMembers) Then
+                            entity = tableMembers.FindEntity(Trim(srcPro.Text))
                         End If
 
-                        If Not IsNothing(tbl) Then
-                            Me._ReturnValue = tbl.ReturnValue
-                            If tbl.ReturnValue.ValueType = ValueType.Option AndAlso tbl.EntityType = EntityType.Field Then
-                                Dim fld As FieldEntity = CType(tbl, FieldEntity)
+                        If Not IsNothing(entity) Then
+                            Me._ReturnValue = entity.ReturnValue
+                            If entity.ReturnValue.ValueType = ValueType.Option AndAlso entity.EntityType = EntityType.Field Then
+                                Dim fld As FieldEntity = CType(entity, FieldEntity)
                                 Me.Options = fld.Options
                             End If
                         End If
