@@ -94,22 +94,22 @@ Namespace CALObject.Elements
 		Public Function DataType() As Value
 			Dim parsedType As ValueType
 			Dim result = New Value
-			Dim element = GetPropertyByPropertyType(PropertyType.bdg)
+			Dim prop = GetPropertyByPropertyType(PropertyType.bdg)
 
-			If Not IsNothing(element) Then
-				[Enum].TryParse(Of ValueType)(element.Text, parsedType)
+			If Not IsNothing(prop) Then
+				[Enum].TryParse(Of ValueType)(prop.Text, parsedType)
 			End If
 
 			If Not IsNothing(parsedType) Then
 				result = New Value(parsedType)
 			End If
 
-			element = GetPropertyByPropertyType(PropertyType.bdf)
+			prop = GetPropertyByPropertyType(PropertyType.bdf)
 
 			' Only numeric text sets a length. Otherwise the Value keeps the length it was
 			' constructed with.
-			If Not IsNothing(element) AndAlso IsNumeric(element.Text) Then
-				result.Length = CInt(element.Text)
+			If Not IsNothing(prop) AndAlso IsNumeric(prop.Text) Then
+				result.Length = CInt(prop.Text)
 			End If
 			Return result
 		End Function

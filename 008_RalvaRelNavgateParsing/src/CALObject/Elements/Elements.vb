@@ -243,8 +243,8 @@ Friend NotInheritable Class PageLinkElement
         Dim relationProp As IProperty = GetPropertyByPropertyType(PropertyType.bcO)
 
         If relationProp IsNot Nothing Then
-            Dim op As PageNoProperty = DirectCast(relationProp, PageNoProperty)
-            Return ReferenceManager.ResolveFieldNo(ObjectType.Page, op.PageNo)
+            Dim pageProperty As PageNoProperty = DirectCast(relationProp, PageNoProperty)
+            Return ReferenceManager.ResolveFieldNo(ObjectType.Page, pageProperty.PageNo)
         End If
 
         ' Else return calling tables tableno
