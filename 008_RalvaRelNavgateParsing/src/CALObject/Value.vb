@@ -28,8 +28,7 @@ Namespace CALObject
 
         Public Overrides Function ToString() As String
             If (Length > 0) Then
-                Dim valueType2 As ValueType = ValueType
-                Return String.Format("{0}({1})", valueType2, Length)
+                Return String.Format("{0}({1})", ValueType, Length)
             End If
             Return ValueType.ToString()
         End Function
@@ -792,8 +791,7 @@ Namespace CALObject
             Dim value As Value
             If IsNothing(Dimensions) Then
                 If (ValueType = ValueType.Text) Or (ValueType = ValueType.Code) Or (ValueType = ValueType.BigText) Then
-                    value = New Value(ValueType.Char)
-                    Return value
+                    Return New Value(ValueType.Char)
                 End If
                 Return Nothing
             End If
