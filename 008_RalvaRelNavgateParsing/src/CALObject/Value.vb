@@ -6,30 +6,29 @@ Namespace CALObject
         Public Sub New()
         End Sub
 
-        Public Sub New(valueType2 As CALObject.ValueType)
-            ValueType = valueType2
+        Public Sub New(valueType As CALObject.ValueType)
+            Me.ValueType = valueType
         End Sub
 
-        Public Sub New(valueType2 As CALObject.ValueType, length2 As Integer)
-            ValueType = valueType2
-            Length = length2
+        Public Sub New(valueType As CALObject.ValueType, length As Integer)
+            Me.ValueType = valueType
+            Me.Length = length
         End Sub
 
-        Public Sub New(valueType2 As CALObject.ValueType, length2 As Integer, fillLength2 As Integer)
-            ValueType = valueType2
-            Length = length2
-            FillLength = fillLength2
+        Public Sub New(valueType As CALObject.ValueType, length As Integer, fillLength As Integer)
+            Me.ValueType = valueType
+            Me.Length = length
+            Me.FillLength = fillLength
         End Sub
 
-        Public Sub New(objectType As Integer, objectNo2 As Integer)
+        Public Sub New(objectType As Integer, objectNo As Integer)
             ValueType = CType(objectType, CALObject.ValueType)
-            ObjectNo = objectNo2
+            Me.ObjectNo = objectNo
         End Sub
 
         Public Overrides Function ToString() As String
             If (Length > 0) Then
-                Dim valueType2 As ValueType = ValueType
-                Return String.Format("{0}({1})", valueType2, Length)
+                Return String.Format("{0}({1})", ValueType, Length)
             End If
             Return ValueType.ToString()
         End Function
@@ -792,8 +791,7 @@ Namespace CALObject
             Dim value As Value
             If IsNothing(Dimensions) Then
                 If (ValueType = ValueType.Text) Or (ValueType = ValueType.Code) Or (ValueType = ValueType.BigText) Then
-                    value = New Value(ValueType.Char)
-                    Return value
+                    Return New Value(ValueType.Char)
                 End If
                 Return Nothing
             End If

@@ -11,8 +11,8 @@ Namespace CALObject.Elements
 
         Public Property Parent() As IElementContainer Implements IElement.Parent
 
-        Public Sub New(ByVal parent2 As IElementContainer)
-            Me.Parent = parent2
+        Public Sub New(ByVal parent As IElementContainer)
+            Me.Parent = parent
         End Sub
 
         Public Property ElementId() As Integer Implements IElement.ElementId
@@ -110,7 +110,7 @@ Namespace CALObject.Elements
                     End With
                 End If
 
-                Dim p As IProperty = GetPropertyByPropertyType(Me.ElementDefinition.ValueCount)
+                Dim p As IProperty = GetPropertyByPropertyType(Me.ElementDefinition.ContainerPropertyId)
                 If p IsNot Nothing Then
                     With ElementType.GetById(Me.ElementId).PropertyContainers
                         If .ContainsKey(p.Text) Then
@@ -125,13 +125,13 @@ Namespace CALObject.Elements
         End Property
 
         Public Function ValidPropertyGridValue(ByVal propertyId As Integer, ByVal propertyValue As Object) As Boolean Implements IPropertyContainer.ValidPropertyGridValue
-            Dim property0 = GetPropertyByPropertyType(propertyId)
-            If property0 IsNot Nothing Then
-                Return property0.ValidPropertyGridValue(CStr(propertyValue))
+            Dim existingProperty = GetPropertyByPropertyType(propertyId)
+            If existingProperty IsNot Nothing Then
+                Return existingProperty.ValidPropertyGridValue(CStr(propertyValue))
             Else
                 If PropertyFunctions.PropertyInContainerDefinition(Me, propertyId) Then
-                    Dim property1 = PropertyType.CreateNew(Me, propertyId)
-                    Return property1.ValidPropertyGridValue(CStr(propertyValue))
+                    Dim newProperty = PropertyType.CreateNew(Me, propertyId)
+                    Return newProperty.ValidPropertyGridValue(CStr(propertyValue))
 
                 End If
             End If

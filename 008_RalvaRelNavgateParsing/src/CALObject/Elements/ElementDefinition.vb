@@ -22,12 +22,12 @@ Namespace CALObject.Elements
 		Friend Property IsHidden As Boolean
 		Friend Property Properties As Collection(Of PropertyLocation) = New Collection(Of PropertyLocation)
 		Friend Property Sections As SectionDefinitions = New SectionDefinitions
-		Friend Property ValueCount As Integer
+		Friend Property ContainerPropertyId As Integer
 
 
-		Public Sub New(id2 As Integer, name2 As String)
-			Id = id2
-			Name = name2
+		Public Sub New(id As Integer, name As String)
+			Me.Id = id
+			Me.Name = name
 		End Sub
 
 		''' <summary>
@@ -87,29 +87,29 @@ Namespace CALObject.Elements
 
 	Public NotInheritable Class ElementField : Inherits ElementBase
 
-		Public Sub New(parent2 As IElementContainer)
-			MyBase.New(parent2)
+		Public Sub New(parent As IElementContainer)
+			MyBase.New(parent)
 		End Sub
 
 		Public Function DataType() As Value
 			Dim parsedType As ValueType
 			Dim result = New Value
-			Dim element = GetPropertyByPropertyType(PropertyType.bdg)
+			Dim prop = GetPropertyByPropertyType(PropertyType.bdg)
 
-			If Not IsNothing(element) Then
-				[Enum].TryParse(Of ValueType)(element.Text, parsedType)
+			If Not IsNothing(prop) Then
+				[Enum].TryParse(Of ValueType)(prop.Text, parsedType)
 			End If
 
 			If Not IsNothing(parsedType) Then
 				result = New Value(parsedType)
 			End If
 
-			element = GetPropertyByPropertyType(PropertyType.bdf)
+			prop = GetPropertyByPropertyType(PropertyType.bdf)
 
 			' Only numeric text sets a length. Otherwise the Value keeps the length it was
 			' constructed with.
-			If Not IsNothing(element) AndAlso IsNumeric(element.Text) Then
-				result.Length = CInt(element.Text)
+			If Not IsNothing(prop) AndAlso IsNumeric(prop.Text) Then
+				result.Length = CInt(prop.Text)
 			End If
 			Return result
 		End Function
