@@ -48,7 +48,7 @@ Friend NotInheritable Class PropertyFilters
             filterTableNo = provider.FilterTableNo()
         End If
         If tableNo = 0 Then
-            tableNo = parser.ActiveParseObject.Bg
+            tableNo = parser.ActiveParseObject.TableNo
         End If
         '
         For Each filter As Filter In Filters

@@ -15,7 +15,7 @@ Friend NotInheritable Class Sentinel
     End Sub
 
     ''' <summary>
-    ''' Fills ActiveParseObject.Globals (variables, procedures, data items, system functions) and Bg,
+    ''' Fills ActiveParseObject.Globals (variables, procedures, data items, system functions) and TableNo,
     ''' the table of the object (a table's own, otherwise its source table), whose fields are then
     ''' in scope; Depth, the table of the data item being checked, starts at it. Sets parser.Ready
     ''' to skip the object when Settings.Parsing is off.
@@ -24,8 +24,8 @@ Friend NotInheritable Class Sentinel
         parser.Ready = Not Settings.Parsing
         Dim active As ParseObject = parser.ActiveParseObject
         Dim globals As Instances = active.Globals
-        active.Bg = ReferenceManager.ResolveFieldNo(obj.ObjectType, obj.ObjectNo)
-        active.Depth = active.Bg
+        active.TableNo = ReferenceManager.ResolveFieldNo(obj.ObjectType, obj.ObjectNo)
+        active.Depth = active.TableNo
         For Each var As Variable In obj.Variables
             Add(globals, var.Name, ObjectEntities.ToEntity(obj, var))
         Next
@@ -52,8 +52,8 @@ Friend NotInheritable Class Sentinel
             Dim groupType As Integer = DirectCast(group.Entity, EntityBase).ObjectType
             If groupType = 0 OrElse groupType = obj.ObjectType Then Add(globals, group.Name, group.Entity)
         Next
-        If active.Bg <> 0 Then
-            active.Scope.AddObject(New Identity With {.Entity = ReferenceManager.GetObjectSnapshot(ObjectType.Table, active.Bg)})
+        If active.TableNo <> 0 Then
+            active.Scope.AddObject(New Identity With {.Entity = ReferenceManager.GetObjectSnapshot(ObjectType.Table, active.TableNo)})
         End If
     End Sub
 

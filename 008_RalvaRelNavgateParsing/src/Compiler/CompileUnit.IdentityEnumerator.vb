@@ -7,7 +7,7 @@ Namespace Compiler
     ''' the record of that table is a local under the key MZ\ unless the procedure declares one.
     ''' </summary>
     Private Sub afh()
-      Dim tableNo As Integer = ActiveParseObject.Bg
+      Dim tableNo As Integer = ActiveParseObject.TableNo
       Dim key As String = StaticInitializer.awo("MZ\")
       If tableNo = 0 OrElse Locals.KeyedInstances.ContainsKey(key) Then Return
       Dim record As New BasicEntity With {.Name = key, .TableNo = tableNo, .EntityType = References.Entities.EntityType.LocalVariable, .ReturnValue = New CALObject.Value(CALObject.ObjectType.Table, tableNo)}

@@ -2,18 +2,18 @@ Namespace Parsing
 
     Partial Public NotInheritable Class ParseObject
 
-        Private pBg As Integer
+        Private pTableNo As Integer
         Private ReadOnly pSourceCode As New SourceCode(Me)
 
         ''' <summary>
         ''' The table no. of the object under check.
         ''' </summary>
-        Friend Property Bg As Integer
+        Friend Property TableNo As Integer
             Set(value As Integer)
-                pBg = value
+                pTableNo = value
             End Set
             Get
-                Return pBg
+                Return pTableNo
             End Get
         End Property
 

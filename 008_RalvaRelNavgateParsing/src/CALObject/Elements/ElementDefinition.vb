@@ -140,7 +140,7 @@ Namespace CALObject.Elements
 			' name.
 			Dim nameToken = PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, NameRange, Name)
 
-			If Not Identifier.FindFieldByName(parser.ActiveParseObject.Bg, nameToken) Then
+			If Not Identifier.FindFieldByName(parser.ActiveParseObject.TableNo, nameToken) Then
 				parser.AddError(nameToken, StaticInitializer.awo("yVZS[" & ChrW(31) & "QPK" & ChrW(31) & "YPJQ[" & ChrW(17)))
 			End If
 		End Sub

@@ -155,7 +155,7 @@ Namespace CALObject.Properties
 
 			If Not IsNothing(Filters) Then
 				For Each loFilter As Filter In Filters
-					loFilter.Parse(parser, liObjectNo, parser.ActiveParseObject.Bg)
+					loFilter.Parse(parser, liObjectNo, parser.ActiveParseObject.TableNo)
 				Next
 			End If
 
