@@ -6,7 +6,7 @@ Namespace Compiler
     ''' Prepares the procedure scope before the procedure is tokenized: in an object with a table,
     ''' the record of that table is a local under the key MZ\ unless the procedure declares one.
     ''' </summary>
-    Private Sub afh()
+    Private Sub AddTableRecordLocal()
       Dim tableNo As Integer = ActiveParseObject.TableNo
       Dim key As String = StaticInitializer.awo("MZ\")
       If tableNo = 0 OrElse Locals.KeyedInstances.ContainsKey(key) Then Return

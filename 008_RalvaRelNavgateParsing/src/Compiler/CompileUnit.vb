@@ -143,7 +143,7 @@ Namespace Compiler
     Friend Sub BuildProcedure()
       Locals = New Identification.Instances
       Locals.AddProcedureInstances(ActiveParseObject.Obj, Procedure)
-      afh()
+      AddTableRecordLocal()
       ' Code is read only after a line that Procedure recognises (see ParseCode); without it there
       ' is no code range and nothing to compile.
       If Procedure.CodeRange.StartLocation Is Nothing Then Return
