@@ -17,7 +17,7 @@ Friend NotInheritable Class Sentinel
     ''' <summary>
     ''' Fills ActiveParseObject.Globals (variables, procedures, data items, system functions) and TableNo,
     ''' the table of the object (a table's own, otherwise its source table), whose fields are then
-    ''' in scope; Depth, the table of the data item being checked, starts at it. Sets parser.Ready
+    ''' in scope; DataItemTableNo, the table of the data item being checked, starts at it. Sets parser.Ready
     ''' to skip the object when Settings.Parsing is off.
     ''' </summary>
     Friend Shared Sub Prepare(parser As Parser, obj As Obj)
@@ -25,7 +25,7 @@ Friend NotInheritable Class Sentinel
         Dim active As ParseObject = parser.ActiveParseObject
         Dim globals As Instances = active.Globals
         active.TableNo = ReferenceManager.ResolveFieldNo(obj.ObjectType, obj.ObjectNo)
-        active.Depth = active.TableNo
+        active.DataItemTableNo = active.TableNo
         For Each var As Variable In obj.Variables
             Add(globals, var.Name, ObjectEntities.ToEntity(obj, var))
         Next

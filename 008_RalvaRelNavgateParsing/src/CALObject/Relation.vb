@@ -153,7 +153,7 @@ Public NotInheritable Class Relation
         If Conditions IsNot Nothing Then
             For Each condition As Filter In Conditions
                 condition.Parse(parser,
-                                parser.ActiveParseObject.Depth,
+                                parser.ActiveParseObject.DataItemTableNo,
                                 0)
             Next
         End If
@@ -183,7 +183,7 @@ Public NotInheritable Class Relation
         If Filters IsNot Nothing Then
             For Each item As Filter In Filters
                 item.Parse(parser, tableNo,
-                           parser.ActiveParseObject.Depth)
+                           parser.ActiveParseObject.DataItemTableNo)
             Next
         End If
     End Sub

@@ -124,7 +124,7 @@ Namespace ObjectTree
 
                     parser.ActiveParseObject.Scope.PushLayer(New Identification.Identity(parser.ActiveParseObject.Globals.Instances(UCase(currentElement.TableName))))
 
-                    parser.ActiveParseObject.Depth = currentElement.TableNo
+                    parser.ActiveParseObject.DataItemTableNo = currentElement.TableNo
 
                     childParseResetDone = True
                 ElseIf elementId = CALObject.Elements.ElementType.Line Then
@@ -132,7 +132,7 @@ Namespace ObjectTree
 
                     parser.ActiveParseObject.Scope.PushLayer(New Identification.Identity(parser.ActiveParseObject.Globals.Instances(UCase(currentElement.TableName))))
 
-                    parser.ActiveParseObject.Depth = currentElement.TableNo
+                    parser.ActiveParseObject.DataItemTableNo = currentElement.TableNo
 
                     childParseResetDone = True
                 ElseIf elementId = CALObject.Elements.ElementType.Row Then
@@ -145,7 +145,7 @@ Namespace ObjectTree
 
                         parser.ActiveParseObject.Scope.PushLayer(New Identification.Identity(parser.ActiveParseObject.Globals.Instances(UCase(currentElement.TableName))))
 
-                        parser.ActiveParseObject.Depth = currentElement.TableNo
+                        parser.ActiveParseObject.DataItemTableNo = currentElement.TableNo
 
                         parser.ReadPosition += 1
                     End If

@@ -17,7 +17,7 @@ Namespace Parsing
         Private pObj As CALObject.Obj
         Private pGlobals As Identification.Instances
         Private pScope As IndentationCollector
-        Private pDepth As Integer
+        Private pDataItemTableNo As Integer
 
 
         Public Sub New()
@@ -53,12 +53,12 @@ Namespace Parsing
             End Get
         End Property
 
-        Friend Property Depth As Integer
+        Friend Property DataItemTableNo As Integer
             Set(value As Integer)
-                pDepth = value
+                pDataItemTableNo = value
             End Set
             Get
-                Return pDepth
+                Return pDataItemTableNo
             End Get
         End Property
 
