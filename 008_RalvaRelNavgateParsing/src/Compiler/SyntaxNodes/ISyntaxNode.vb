@@ -40,7 +40,7 @@ Namespace Compiler.SyntaxNodes
 
     Function TokenAtOffset(offset As Integer) As IToken
 
-    Function FullTree2(indent As Integer) As String
+    Function FullTree(indent As Integer) As String
 
     Function ReturnToken(token As IToken) As Boolean
 

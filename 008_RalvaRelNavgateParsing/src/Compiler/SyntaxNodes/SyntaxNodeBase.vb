@@ -167,13 +167,13 @@ Namespace Compiler.SyntaxNodes
             Return New NoneToken
         End Function
 
-        Friend Function FullTree2(indent As Integer) As String Implements ISyntaxNode.FullTree2
+        Friend Function FullTree(indent As Integer) As String Implements ISyntaxNode.FullTree
             Dim sb As New System.Text.StringBuilder
             sb.Append(New String(" "c, indent))
             sb.Append(String.Format("{0} [{1}..{2}]", Type, StartOffset, EndOffset))
             sb.AppendLine()
             For Each childNode In ChildNodes
-                sb.Append(childNode.FullTree2(indent + 2))
+                sb.Append(childNode.FullTree(indent + 2))
             Next
             Return sb.ToString
         End Function
