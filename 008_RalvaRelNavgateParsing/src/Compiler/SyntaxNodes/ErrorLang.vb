@@ -14,13 +14,13 @@ Namespace Compiler.SyntaxNodes
             End Get
         End Property
 
-        Friend Shared ReadOnly Property ExpectedToIteratorFoundOther() As String
+        Friend Shared ReadOnly Property ExpectedDoAfterRecord() As String
             Get
                 Return "Expected DO after the record, found another token."
             End Get
         End Property
 
-        Friend Shared ReadOnly Property ExpectedTo() As String
+        Friend Shared ReadOnly Property ExpectedRecord() As String
             Get
                 Return "Expected a record after WITH."
             End Get

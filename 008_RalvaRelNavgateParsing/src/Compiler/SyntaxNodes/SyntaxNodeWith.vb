@@ -40,7 +40,7 @@ Namespace Compiler.SyntaxNodes
                 Case 2
                     CompileUnit.ActiveParseObject.Scope.AddVariable(CompileUnit, mVariable.NodeToken)
                     If token.Id <> TokenId.Do Then
-                        CompileUnit.AddMessage(token, ErrorLang.ExpectedToIteratorFoundOther)
+                        CompileUnit.AddMessage(token, ErrorLang.ExpectedDoAfterRecord)
                     End If
             End Select
         End Sub
@@ -57,7 +57,7 @@ Namespace Compiler.SyntaxNodes
         Friend Overrides Sub Close(ByVal token As Tokens.IToken)
             Select Case mTokenCount
                 Case 0
-                    CompileUnit.AddMessage(token, ErrorLang.ExpectedTo)
+                    CompileUnit.AddMessage(token, ErrorLang.ExpectedRecord)
                 Case 1
                     CompileUnit.AddMessage(token, ErrorLang.ExpectedDo)
             End Select
