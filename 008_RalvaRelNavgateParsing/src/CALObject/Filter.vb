@@ -36,8 +36,8 @@ Namespace CALObject
                 Case FilterType.Field
                     bytesWritten += calCode.AppendSb(Is_FieldStart)
             End Select
-            If ValueIsFilter Then bytesWritten += calCode.AppendSb(Is_SemiColon) + 1
-            If UpperLimit Then bytesWritten += calCode.AppendSb(IS_DoubleDot) + 1
+            If ValueIsFilter Then bytesWritten += calCode.AppendSb(Is_ValueFilterStart) + 1
+            If UpperLimit Then bytesWritten += calCode.AppendSb(Is_UpperLimitStart) + 1
             bytesWritten += calCode.AppendSb(AmlescapeFilter(Me.Value) & Is_Close)
             If ValueIsFilter Then calCode.Append(Is_Close)
             If UpperLimit Then calCode.Append(Is_Close)
