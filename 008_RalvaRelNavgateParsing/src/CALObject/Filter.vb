@@ -110,7 +110,7 @@ Namespace CALObject
                     ElseIf previousIsOperator Then
                         inLiteral = True
                     End If
-                ElseIf character = Is_Operator1 OrElse character = Is_Operator2 OrElse character = Is_Operator3 OrElse character = Is_Bracketstring OrElse character = Is_Equals OrElse character = Is_Operator4 Then
+                ElseIf character = Is_Or OrElse character = Is_And OrElse character = Is_LessThan OrElse character = Is_Bracketstring OrElse character = Is_Equals OrElse character = Is_GreaterThan Then
                     previousIsOperator = True
                 ElseIf character = Is_Close Then
                     If inLiteral Then
