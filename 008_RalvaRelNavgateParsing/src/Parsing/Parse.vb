@@ -77,7 +77,7 @@ Namespace Parsing
         Private pDocumentId As Integer
         Private pDockId As Integer
         Private pCALCode As Byte()
-        Private pIdentifierStatements As Collection(Of IToken)
+        Private pIdentificationTokens As Collection(Of IToken)
         Private pReadPosition As Integer
 
 
@@ -169,10 +169,10 @@ Namespace Parsing
 
         Public Property IdentificationTokens As Collection(Of IToken)
             Set(value As Collection(Of IToken))
-                pIdentifierStatements = value
+                pIdentificationTokens = value
             End Set
             Get
-                Return pIdentifierStatements
+                Return pIdentificationTokens
             End Get
         End Property
 
@@ -254,13 +254,13 @@ Namespace Parsing
 
         End Function
 
-        Private Function LoadObjects(CALReader As Conversion.ObjReader, ObjReader As Conversion.CALCodeToObj) As Boolean
+        Private Function LoadObjects(CALReader As Conversion.ObjReader, ObjectReader As Conversion.CALCodeToObj) As Boolean
 
             ' The reader reads the bytes held by the new cursor, so CALCode must be set before
             ' Parse is called.
             Me.CodeStream = New SourceCursor(pCALCode)
             CALReader.CALCode = Me.CodeStream.CALCode
-            Me.Objs = ObjReader.Objs(CALReader)
+            Me.Objs = ObjectReader.Objs(CALReader)
 
             ' An empty result is reported at 0,0 and counts as failure, whether or not a parse
             ' error was also set.
@@ -269,12 +269,12 @@ Namespace Parsing
                 Return False
             End If
 
-            If IsNothing(ObjReader.ParseError) Then
+            If IsNothing(ObjectReader.ParseError) Then
                 Return True
             End If
 
             ' Objs stays assigned even when a parse error makes this return False.
-            Me.CodeMessages.Add(CALReader.CurrentLocation.Position, ObjReader.ParseError, Nothing)
+            Me.CodeMessages.Add(CALReader.CurrentLocation.Position, ObjectReader.ParseError, Nothing)
             Return False
 
         End Function
