@@ -328,38 +328,37 @@ Namespace Compiler
 
 #Region "   Static Methods"
     Public Shared Function NodeBeforeOffset(baseNode As SyntaxNodes.ISyntaxNode, nodeType As SyntaxNodes.NodeType, offset As Integer) As SyntaxNodes.ISyntaxNode
-      Dim x = baseNode.NodeAtOffset(offset)
-      Return x.GetNodeBeforeOffset(nodeType, offset)
+      Return baseNode.NodeAtOffset(offset).GetNodeBeforeOffset(nodeType, offset)
     End Function
 #End Region
 
     Public Function TokenAtOffset(ByVal offset As Integer) As Tokens.IToken
       If Me.SyntaxNodeMain Is Nothing Then Return New NoneToken
-      Dim y = Me.SyntaxNodeMain.TokenAtOffset(offset)
-      If y.Id = Tokens.TokenId.None Then
+      Dim token = Me.SyntaxNodeMain.TokenAtOffset(offset)
+      If token.Id = Tokens.TokenId.None Then
         _previousTokenOffset = 0
-        Return y
+        Return token
       End If
-      _previousTokenOffset = y.StartOffset
-      Return y
+      _previousTokenOffset = token.StartOffset
+      Return token
     End Function
 
     Public Function LineTokenAtOffset(ByVal offset As Integer, identifierIsPreferred As Boolean) As Tokens.IToken
       If Me.SyntaxNodeLine Is Nothing Then Return New NoneToken
-      Dim y = Me.SyntaxNodeLine.TokenAtOffset(offset)
+      Dim token = Me.SyntaxNodeLine.TokenAtOffset(offset)
       ' When an identifier is preferred and the token at offset fails StandardHelpers.ago, the
       ' token one position to the left is used if it passes, as when the caret sits just after a
       ' word.
-      If identifierIsPreferred AndAlso Not StandardHelpers.ago(y) Then
-        Dim z = Me.SyntaxNodeLine.TokenAtOffset(offset - 1)
-        If StandardHelpers.ago(z) Then y = z
+      If identifierIsPreferred AndAlso Not StandardHelpers.ago(token) Then
+        Dim tokenBefore = Me.SyntaxNodeLine.TokenAtOffset(offset - 1)
+        If StandardHelpers.ago(tokenBefore) Then token = tokenBefore
       End If
-      If y.Id = Tokens.TokenId.None Then
+      If token.Id = Tokens.TokenId.None Then
         _previousTokenOffset = 0
-        Return y
+        Return token
       End If
-      _previousTokenOffset = y.StartOffset
-      Return y
+      _previousTokenOffset = token.StartOffset
+      Return token
     End Function
 
     Public Function GetPreviousToken() As Tokens.IToken
