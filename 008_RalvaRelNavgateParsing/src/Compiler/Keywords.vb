@@ -49,7 +49,7 @@ Namespace Compiler
         End Function
 
 
-        Public Shared Function TokenTypeOfKeyword(ByVal textString As String) As TokenId
+        Public Shared Function TokenIdOfKeyword(ByVal textString As String) As TokenId
             Return KeywordTokens(textString)
         End Function
 
