@@ -55,12 +55,12 @@ Namespace Compiler.Tokens
 
         'Public Methods --------------------------------------------
         Friend Function CreateSpanFrom(ByVal newToken As IToken) As ValueToken
-            Dim name = New ValueToken()
-            name.StartLocation = StartLocation
-            name.EndLocation = newToken.EndLocation
-            name.Identity = Identity.Clone()
+            Dim span = New ValueToken()
+            span.StartLocation = StartLocation
+            span.EndLocation = newToken.EndLocation
+            span.Identity = Identity.Clone()
 
-            Return name
+            Return span
         End Function
 
         Friend Function IsIdentifierOrValue() As Boolean
