@@ -36,8 +36,8 @@ Namespace CALObject
                 Case FilterType.Field
                     bytesWritten += calCode.AppendSb(Is_FieldStart)
             End Select
-            If ValueIsFilter Then bytesWritten += calCode.AppendSb(Is_SemiColon) + 1
-            If UpperLimit Then bytesWritten += calCode.AppendSb(IS_DoubleDot) + 1
+            If ValueIsFilter Then bytesWritten += calCode.AppendSb(Is_ValueFilterStart) + 1
+            If UpperLimit Then bytesWritten += calCode.AppendSb(Is_UpperLimitStart) + 1
             bytesWritten += calCode.AppendSb(EscapeFilter(Me.Value) & Is_Close)
             If ValueIsFilter Then calCode.Append(Is_Close)
             If UpperLimit Then calCode.Append(Is_Close)
@@ -110,7 +110,7 @@ Namespace CALObject
                     ElseIf previousIsOperator Then
                         inLiteral = True
                     End If
-                ElseIf character = Is_Operator1 OrElse character = Is_Operator2 OrElse character = Is_Operator3 OrElse character = Is_Bracketstring OrElse character = Is_Equals OrElse character = Is_Operator4 Then
+                ElseIf character = Is_Or OrElse character = Is_And OrElse character = Is_LessThan OrElse character = Is_Bracketstring OrElse character = Is_Equals OrElse character = Is_GreaterThan Then
                     previousIsOperator = True
                 ElseIf character = Is_Close Then
                     If inLiteral Then
