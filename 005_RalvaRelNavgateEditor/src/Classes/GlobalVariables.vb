@@ -1,73 +1,58 @@
-Imports System.Collections.ObjectModel
+Imports RalvaRel.Navgate.CALSyntaxLanguage.Actipro
+Imports RalvaRel.Navgate.Editor.Commands
 
 Namespace Classes
-    Partial Public NotInheritable Class GlobalVariables
+    ''' <summary>
+    ''' Shared application state; further members live in other partial files.
+    ''' </summary>
+    Public NotInheritable Class GlobalVariables
+
+#Region "Variables"
+
+        Friend Shared Property CommandGoBack As CommandGoBack = New CommandGoBack
+        Friend Shared Property CommandGoForward As CommandGoForward = New CommandGoForward
+        Public Shared CALDockSite As CALDockSite
+
+#End Region
+
+#Region "Properties"
 
         ''' <summary>
-        ''' Returns Nothing until AddErrors has run at least once.
+        ''' Created on first read and reused afterwards.
         ''' </summary>
-        Public Shared ReadOnly Property ParseErrors As IEnumerable(Of RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALParseError)
+        Public Shared ReadOnly Property CALLanguage As CAL
             Get
-                Return _parseErrors2
+                If IsNothing(_calLanguage2) Then
+                    _calLanguage2 = New CAL
+                End If
+                Return _calLanguage2
             End Get
         End Property
 
-        ''' <summary>
-        ''' Replaces the errors of the given document with the new list, then raises RefreshErrors.
-        ''' Entries whose DocumentId is Nothing are dropped on both sides.
-        ''' </summary>
-        Public Shared Sub AddErrors(parseErrors2 As IEnumerable(Of ActiproSoftware.Text.Parsing.IParseError), calEditorDocument As RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALEditorDocument)
-            Dim index As Integer
-
-            If IsNothing(_parseErrors2) Then
-                _parseErrors2 = New ObservableCollection(Of RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALParseError)
-            Else
-                ' The index advances only when nothing was removed, because RemoveAt shifts the
-                ' next item into the current slot.
-                Do While (index < _parseErrors2.Count)
-                    If IsNothing(_parseErrors2(index).DocumentId) OrElse _parseErrors2(index).DocumentId = calEditorDocument.GetHashCode Then
-                        _parseErrors2.RemoveAt(index)
-                    Else
-                        index += 1
-                    End If
-                Loop
-            End If
-
-            ' The typed loop variable converts each item to CALParseError, so an IParseError of
-            ' another type throws InvalidCastException.
-            For Each parseError As RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALParseError In parseErrors2
-                If Not IsNothing(parseError.DocumentId) Then
-                    _parseErrors2.Add(parseError)
-                End If
-            Next
-            RaiseEvent RefreshErrors(Nothing, Nothing)
-
-        End Sub
+        Public Shared Event RefreshErrors(sender As Object, e As EventArgs)
 
         ''' <summary>
-        ''' Nothing is created if no errors were ever added, but RefreshErrors is raised either way.
+        ''' One options instance shared by every editor.
         ''' </summary>
-        Public Shared Sub RemoveErrors(document As RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALEditorDocument)
-            Dim index As Integer
+        Public Shared Property EditorSearchOptions As New ActiproSoftware.Windows.Controls.SyntaxEditor.Implementation.EditorSearchOptions
 
-            If Not IsNothing(_parseErrors2) Then
-                Do While (index < _parseErrors2.Count)
-                    If IsNothing(_parseErrors2(index).DocumentId) OrElse _parseErrors2(index).DocumentId = document.GetHashCode Then
-                        _parseErrors2.RemoveAt(index)
-                    Else
-                        index += 1
-                    End If
-                Loop
-            End If
-            RaiseEvent RefreshErrors(Nothing, Nothing)
+        Friend Shared UserWindowsSettings As New WindowsSettings
 
-        End Sub
+        Friend Shared Property ProgressbarAllowed As Boolean
 
-#Region " Variables "
+        ''' <summary>
+        ''' Starts at 1; WindowsSettings saves and restores it.
+        ''' </summary>
+        Public Shared ZoomLevel As Double = 1
 
-        Private Shared _parseErrors2 As ObservableCollection(Of RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALParseError)
+#End Region
+
+#Region "Variables"
+
+        Private Shared _calLanguage2 As CAL
 
 #End Region
 
     End Class
+
 End Namespace
