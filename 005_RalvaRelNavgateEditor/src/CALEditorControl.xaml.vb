@@ -605,9 +605,9 @@ Public NotInheritable Class CALEditor
             Dim parseData As CALParseData = TryCast(Me.CALSyntaxEditor.Document.ParseData, CALParseData)
             If Not IsNothing(parseData) AndAlso Not IsNothing(parseData.Parser) Then
                 Dim propertyContainers As Collection(Of IPropertyContainer) = parseData.Parser.ActivePropertyContainers(Me.CALSyntaxEditor.ActiveView.Selection.StartOffset, Me.CALSyntaxEditor.ActiveView.Selection.EndOffset)
-                Dim troep As New PropertyGridItems()
-                troep.SetPropertyContainers(Me, propertyContainers)
-                GlobalVariables.PropertyGridItems = troep
+                Dim items As New PropertyGridItems()
+                items.SetPropertyContainers(Me, propertyContainers)
+                GlobalVariables.PropertyGridItems = items
             End If
         End If
 
