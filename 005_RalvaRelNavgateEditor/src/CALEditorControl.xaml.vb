@@ -804,8 +804,7 @@ Public NotInheritable Class CALEditor
 
         ' When no documents remain, the property grid is emptied and no editor stays active.
         If Me.CALDockSite.NoOfDocuments() = 0 Then
-            Dim propField As New PropertyGridItems()
-            GlobalVariables.PropertyGridItems = propField
+            GlobalVariables.PropertyGridItems = New PropertyGridItems()
             Me.CALDockSite.ActiveCALEditor = Nothing
         End If
 
