@@ -439,15 +439,15 @@ Public NotInheritable Class CALEditor
     ''' </summary>
     Private Function CALContextMenu() As ContextMenu
         Dim menu As New ContextMenu()
-        menu.Items.Add(CALMenuItem("_Undo", "Ctrl+Z", CType(EditorCommands.Undo, ICommand)))
-        menu.Items.Add(CALMenuItem("_Redo", "Ctrl+Y", CType(EditorCommands.Redo, ICommand)))
+        menu.Items.Add(CALMenuItem("_Undo", "Ctrl+Z", EditorCommands.Undo))
+        menu.Items.Add(CALMenuItem("_Redo", "Ctrl+Y", EditorCommands.Redo))
         menu.Items.Add(New Separator())
-        menu.Items.Add(CALMenuItem("Cu_t", "Ctrl+X", CType(EditorCommands.CutToClipboard, ICommand)))
-        menu.Items.Add(CALMenuItem("_Copy", "Ctrl+C", CType(EditorCommands.CopyToClipboard, ICommand)))
-        menu.Items.Add(CALMenuItem("_Paste", "Ctrl+V", CType(EditorCommands.PasteFromClipboard, ICommand)))
-        menu.Items.Add(CALMenuItem("_Delete", "", CType(EditorCommands.Delete, ICommand)))
+        menu.Items.Add(CALMenuItem("Cu_t", "Ctrl+X", EditorCommands.CutToClipboard))
+        menu.Items.Add(CALMenuItem("_Copy", "Ctrl+C", EditorCommands.CopyToClipboard))
+        menu.Items.Add(CALMenuItem("_Paste", "Ctrl+V", EditorCommands.PasteFromClipboard))
+        menu.Items.Add(CALMenuItem("_Delete", "", EditorCommands.Delete))
         menu.Items.Add(New Separator())
-        menu.Items.Add(CALMenuItem("Select _All", "Ctrl+A", CType(EditorCommands.SelectAll, ICommand)))
+        menu.Items.Add(CALMenuItem("Select _All", "Ctrl+A", EditorCommands.SelectAll))
         menu.Items.Add(CALMenuItem("Find", "Ctrl+F", Me._commandOpenSearchControl))
         menu.Items.Add(CALMenuItem("Replace", "Ctrl+H", Me._commandOpenReplaceControl))
 
