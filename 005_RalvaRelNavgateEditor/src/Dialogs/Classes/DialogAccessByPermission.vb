@@ -70,7 +70,7 @@ Public NotInheritable Class DialogAccessByPermission
     ''' </summary>
     Public ReadOnly Property ReferenceObjectType As Integer
         Get
-            If ObjectType = 0 Then
+            If ObjectType = CALObject.PermissionType.TableData Then
                 Return CALObject.ObjectType.Table
             Else
                 Return CType(ObjectType, Integer)
