@@ -8,7 +8,7 @@ Namespace Classes
         ''' </summary>
         Public Shared ReadOnly Property ParseErrors As IEnumerable(Of RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALParseError)
             Get
-                Return _parseErrors2
+                Return _parseErrors
             End Get
         End Property
 
@@ -19,14 +19,14 @@ Namespace Classes
         Public Shared Sub AddErrors(parseErrors2 As IEnumerable(Of ActiproSoftware.Text.Parsing.IParseError), calEditorDocument As RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALEditorDocument)
             Dim index As Integer
 
-            If IsNothing(_parseErrors2) Then
-                _parseErrors2 = New ObservableCollection(Of RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALParseError)
+            If IsNothing(_parseErrors) Then
+                _parseErrors = New ObservableCollection(Of RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALParseError)
             Else
                 ' The index advances only when nothing was removed, because RemoveAt shifts the
                 ' next item into the current slot.
-                Do While (index < _parseErrors2.Count)
-                    If IsNothing(_parseErrors2(index).DocumentId) OrElse _parseErrors2(index).DocumentId = calEditorDocument.GetHashCode Then
-                        _parseErrors2.RemoveAt(index)
+                Do While (index < _parseErrors.Count)
+                    If IsNothing(_parseErrors(index).DocumentId) OrElse _parseErrors(index).DocumentId = calEditorDocument.GetHashCode Then
+                        _parseErrors.RemoveAt(index)
                     Else
                         index += 1
                     End If
@@ -37,7 +37,7 @@ Namespace Classes
             ' another type throws InvalidCastException.
             For Each parseError As RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALParseError In parseErrors2
                 If Not IsNothing(parseError.DocumentId) Then
-                    _parseErrors2.Add(parseError)
+                    _parseErrors.Add(parseError)
                 End If
             Next
             RaiseEvent RefreshErrors(Nothing, Nothing)
@@ -50,10 +50,10 @@ Namespace Classes
         Public Shared Sub RemoveErrors(document As RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALEditorDocument)
             Dim index As Integer
 
-            If Not IsNothing(_parseErrors2) Then
-                Do While (index < _parseErrors2.Count)
-                    If IsNothing(_parseErrors2(index).DocumentId) OrElse _parseErrors2(index).DocumentId = document.GetHashCode Then
-                        _parseErrors2.RemoveAt(index)
+            If Not IsNothing(_parseErrors) Then
+                Do While (index < _parseErrors.Count)
+                    If IsNothing(_parseErrors(index).DocumentId) OrElse _parseErrors(index).DocumentId = document.GetHashCode Then
+                        _parseErrors.RemoveAt(index)
                     Else
                         index += 1
                     End If
@@ -65,7 +65,7 @@ Namespace Classes
 
 #Region " Variables "
 
-        Private Shared _parseErrors2 As ObservableCollection(Of RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALParseError)
+        Private Shared _parseErrors As ObservableCollection(Of RalvaRel.Navgate.CALSyntaxLanguage.Actipro.CALParseError)
 
 #End Region
 

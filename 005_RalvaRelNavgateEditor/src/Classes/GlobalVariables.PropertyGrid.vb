@@ -8,23 +8,23 @@ Namespace Classes
         ''' </summary>
         Public Shared Property PropertyGridCombined As Boolean
             Get
-                Return _propertyGridCombined2
+                Return _propertyGridCombined
             End Get
             Set(value As Boolean)
-                _propertyGridCombined2 = value
+                _propertyGridCombined = value
             End Set
         End Property
-        Private Shared _propertyGridCombined2 As Boolean
+        Private Shared _propertyGridCombined As Boolean
 
         Public Shared Property PropertyItemsShowType As PropertyItemsShowType
             Get
-                Return _propertyGridShowType2
+                Return _propertyItemsShowType
             End Get
             Set(value As PropertyItemsShowType)
-                _propertyGridShowType2 = value
+                _propertyItemsShowType = value
             End Set
         End Property
-        Private Shared _propertyGridShowType2 As PropertyItemsShowType
+        Private Shared _propertyItemsShowType As PropertyItemsShowType
 
         ''' <summary>
         ''' Setting this also pushes the items into the property grid. CALDockSite must therefore be
@@ -32,14 +32,14 @@ Namespace Classes
         ''' </summary>
         Public Shared Property PropertyGridItems As PropertyGridItems
             Get
-                Return _propertyGridItems2
+                Return _propertyGridItems
             End Get
             Set(value As PropertyGridItems)
-                _propertyGridItems2 = value
+                _propertyGridItems = value
                 CALDockSite.PropertyGridControl.PropertyGridItems = value
             End Set
         End Property
-        Private Shared _propertyGridItems2 As PropertyGridItems
+        Private Shared _propertyGridItems As PropertyGridItems
 
 
     End Class

@@ -22,10 +22,10 @@ Namespace Classes
         ''' </summary>
         Public Shared ReadOnly Property CALLanguage As CAL
             Get
-                If IsNothing(_calLanguage2) Then
-                    _calLanguage2 = New CAL
+                If IsNothing(_calLanguage) Then
+                    _calLanguage = New CAL
                 End If
-                Return _calLanguage2
+                Return _calLanguage
             End Get
         End Property
 
@@ -49,7 +49,7 @@ Namespace Classes
 
 #Region "Variables"
 
-        Private Shared _calLanguage2 As CAL
+        Private Shared _calLanguage As CAL
 
 #End Region
 
