@@ -439,15 +439,15 @@ Public NotInheritable Class CALEditor
     ''' </summary>
     Private Function CALContextMenu() As ContextMenu
         Dim menu As New ContextMenu()
-        menu.Items.Add(CALMenuItem("_Undo", "Ctrl+Z", CType(EditorCommands.Undo, ICommand)))
-        menu.Items.Add(CALMenuItem("_Redo", "Ctrl+Y", CType(EditorCommands.Redo, ICommand)))
+        menu.Items.Add(CALMenuItem("_Undo", "Ctrl+Z", EditorCommands.Undo))
+        menu.Items.Add(CALMenuItem("_Redo", "Ctrl+Y", EditorCommands.Redo))
         menu.Items.Add(New Separator())
-        menu.Items.Add(CALMenuItem("Cu_t", "Ctrl+X", CType(EditorCommands.CutToClipboard, ICommand)))
-        menu.Items.Add(CALMenuItem("_Copy", "Ctrl+C", CType(EditorCommands.CopyToClipboard, ICommand)))
-        menu.Items.Add(CALMenuItem("_Paste", "Ctrl+V", CType(EditorCommands.PasteFromClipboard, ICommand)))
-        menu.Items.Add(CALMenuItem("_Delete", "", CType(EditorCommands.Delete, ICommand)))
+        menu.Items.Add(CALMenuItem("Cu_t", "Ctrl+X", EditorCommands.CutToClipboard))
+        menu.Items.Add(CALMenuItem("_Copy", "Ctrl+C", EditorCommands.CopyToClipboard))
+        menu.Items.Add(CALMenuItem("_Paste", "Ctrl+V", EditorCommands.PasteFromClipboard))
+        menu.Items.Add(CALMenuItem("_Delete", "", EditorCommands.Delete))
         menu.Items.Add(New Separator())
-        menu.Items.Add(CALMenuItem("Select _All", "Ctrl+A", CType(EditorCommands.SelectAll, ICommand)))
+        menu.Items.Add(CALMenuItem("Select _All", "Ctrl+A", EditorCommands.SelectAll))
         menu.Items.Add(CALMenuItem("Find", "Ctrl+F", Me._commandOpenSearchControl))
         menu.Items.Add(CALMenuItem("Replace", "Ctrl+H", Me._commandOpenReplaceControl))
 
@@ -605,9 +605,9 @@ Public NotInheritable Class CALEditor
             Dim parseData As CALParseData = TryCast(Me.CALSyntaxEditor.Document.ParseData, CALParseData)
             If Not IsNothing(parseData) AndAlso Not IsNothing(parseData.Parser) Then
                 Dim propertyContainers As Collection(Of IPropertyContainer) = parseData.Parser.ActivePropertyContainers(Me.CALSyntaxEditor.ActiveView.Selection.StartOffset, Me.CALSyntaxEditor.ActiveView.Selection.EndOffset)
-                Dim troep As New PropertyGridItems()
-                troep.SetPropertyContainers(Me, propertyContainers)
-                GlobalVariables.PropertyGridItems = troep
+                Dim items As New PropertyGridItems()
+                items.SetPropertyContainers(Me, propertyContainers)
+                GlobalVariables.PropertyGridItems = items
             End If
         End If
 
@@ -804,8 +804,7 @@ Public NotInheritable Class CALEditor
 
         ' When no documents remain, the property grid is emptied and no editor stays active.
         If Me.CALDockSite.NoOfDocuments() = 0 Then
-            Dim propField As New PropertyGridItems()
-            GlobalVariables.PropertyGridItems = propField
+            GlobalVariables.PropertyGridItems = New PropertyGridItems()
             Me.CALDockSite.ActiveCALEditor = Nothing
         End If
 
