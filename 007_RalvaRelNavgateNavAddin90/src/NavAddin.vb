@@ -185,13 +185,13 @@ Public NotInheritable Class NavAddin
         Try
             Select Case e.InfoRequestType
                 Case InfoRequestType.ObjectNo
-                    ProcessInfoRequest(e, New InfoRequest(1, e.ObjectType, e.ObjectName))
+                    ProcessInfoRequest(e, New InfoRequest(InfoRequestType.ObjectNo, e.ObjectType, e.ObjectName))
                 Case InfoRequestType.ObjectName
-                    ProcessInfoRequest(e, New InfoRequest(2, e.ObjectType, e.ObjectNo))
+                    ProcessInfoRequest(e, New InfoRequest(InfoRequestType.ObjectName, e.ObjectType, e.ObjectNo))
                 Case InfoRequestType.CALCode
-                    ProcessInfoRequest(e, New InfoRequest(3, e.ObjectType, e.ObjectNo))
+                    ProcessInfoRequest(e, New InfoRequest(InfoRequestType.CALCode, e.ObjectType, e.ObjectNo))
                 Case InfoRequestType.ObjectNoOfInputName
-                    ProcessInfoRequest(e, New InfoRequest(4, e.ObjectType, e.ObjectName))
+                    ProcessInfoRequest(e, New InfoRequest(InfoRequestType.ObjectNoOfInputName, e.ObjectType, e.ObjectName))
             End Select
             ResetClearCacheTimer()
         Catch ex As Exception
@@ -495,7 +495,7 @@ Public NotInheritable Class NavAddin
 
     Private Sub EditDocumentHandler(ByVal sender As Object, ByVal e As EditDocumentEventArgs)
         EditDocumentEventArgs = e
-        RaiseControlAddInEvent(6, "")
+        RaiseControlAddInEvent(AddInEventType.EditDocument, "")
     End Sub
 
     ''' <summary>
@@ -503,7 +503,7 @@ Public NotInheritable Class NavAddin
     ''' </summary>
     Private Sub SaveDocumentHandler(ByVal sender As Object, ByVal e As SaveDocumentEventArgs)
         SaveDocumentEventArgs = e
-        RaiseControlAddInEvent(7, CStr(e.DocumentNo))
+        RaiseControlAddInEvent(AddInEventType.SaveDocument, CStr(e.DocumentNo))
     End Sub
 
     ''' <summary>
@@ -516,7 +516,7 @@ Public NotInheritable Class NavAddin
                 _processingRequests = True
                 ' Cleared however the event ends, so later requests are still processed.
                 Try
-                    RaiseControlAddInEvent(4, "")
+                    RaiseControlAddInEvent(AddInEventType.ProcessInfoRequests, "")
                 Finally
                     _processingRequests = False
                 End Try
@@ -529,7 +529,7 @@ Public NotInheritable Class NavAddin
     ''' When the focus is changed to another Page
     ''' </summary>
     Private Sub FocusChanges(ByVal sender As Object, ByVal e As EventArgs)
-        RaiseControlAddInEvent(2, "")
+        RaiseControlAddInEvent(AddInEventType.DocumentLoaded, "")
     End Sub
 
     ''' <summary>
@@ -537,7 +537,7 @@ Public NotInheritable Class NavAddin
     ''' </summary>
     Private Sub EscapePressed(ByVal sender As Object, ByVal e As EscapePressedEventArg)
         If e.DockSiteId <> _dockSite.Id Then Exit Sub
-        RaiseControlAddInEvent(10, "")
+        RaiseControlAddInEvent(AddInEventType.Close, "")
     End Sub
 
     ''' <summary>
@@ -546,7 +546,7 @@ Public NotInheritable Class NavAddin
     ''' </summary>
     Private Sub UpdateControls(ByVal sender As Object, ByVal e As UpdateControlsEventArgs)
         If e.DockSiteId <> _dockSite.Id Then Exit Sub
-        RaiseControlAddInEvent(5, String.Format("{0}-{1}-{2}-{3}", IIf(e.ActiveModified, 1, 0), IIf(e.AnyModified, 1, 0), IIf(e.BookmarksPresent, 1, 0), IIf(e.DocumentEditable, 1, 0)))
+        RaiseControlAddInEvent(AddInEventType.UpdateControls, String.Format("{0}-{1}-{2}-{3}", IIf(e.ActiveModified, 1, 0), IIf(e.AnyModified, 1, 0), IIf(e.BookmarksPresent, 1, 0), IIf(e.DocumentEditable, 1, 0)))
     End Sub
 
 
@@ -652,9 +652,9 @@ Public NotInheritable Class NavAddin
     ''' </summary>
     Private Sub ToggleBreakpoint(ByVal sender As Object, ByVal e As ToggleBreakpointEventArgs)
         If e.Add Then
-            RaiseControlAddInEvent(8, String.Format("", e.DisplayLineNo))
+            RaiseControlAddInEvent(AddInEventType.ToggleBreakpoint, String.Format("", e.DisplayLineNo))
         Else
-            RaiseControlAddInEvent(8, String.Format("", e.DisplayLineNo))
+            RaiseControlAddInEvent(AddInEventType.ToggleBreakpoint, String.Format("", e.DisplayLineNo))
         End If
     End Sub
 
@@ -682,7 +682,7 @@ Public NotInheritable Class NavAddin
     ''' <remarks>Only one request is processed at a time. that is why a mainThreadRequest is needed</remarks>
     Public Sub ProcessMainThreadRequest(ByVal infoRequest As InfoRequest)
         MainThreadRequest = infoRequest
-        RaiseControlAddInEvent(3, "")
+        RaiseControlAddInEvent(AddInEventType.ProcessInfoRequest, "")
     End Sub
 
     ''' <summary>
@@ -826,7 +826,7 @@ Public NotInheritable Class NavAddin
     End Property
 
     Private Sub ClearCache(ByVal sender As Object, ByVal e As EventArgs)
-        RaiseControlAddInEvent(1, "")
+        RaiseControlAddInEvent(AddInEventType.AddinReady, "")
         TabItem.ActiveCode = "q~i" & ChrW(31) & "|SVZQK"
     End Sub
 
@@ -853,7 +853,7 @@ Public NotInheritable Class NavAddin
     End Sub
 
     Private Sub BubbleKeyStroke(ByVal sender As Object, ByVal e As BubbleKeyStrokeEventArgs)
-        RaiseControlAddInEvent(9, e.ToString())
+        RaiseControlAddInEvent(AddInEventType.BubbleKeyStroke, e.ToString())
     End Sub
 
 End Class
