@@ -4,9 +4,9 @@ Imports RalvaRel.Navgate.Parsing
 Imports ActiproSoftware.Text
 Imports RalvaRel.Navgate.Parsing.Navigate
 Partial Friend NotInheritable Class IndentProvider
-    Private Shared Function GetProcedureIndent(ByVal e As Procedure, ByVal o As Int32) As Int32
-        If e.CompileUnit Is Nothing Then Return o
-        Return GetCompileUnitIndent(e.CompileUnit, o)
+    Private Shared Function GetProcedureIndent(ByVal procedure As Procedure, ByVal defaultAmount As Int32) As Int32
+        If procedure.CompileUnit Is Nothing Then Return defaultAmount
+        Return GetCompileUnitIndent(procedure.CompileUnit, defaultAmount)
     End Function
     ''' <summary>
     ''' With Parsing.Settings.ErrorHandling on, a failure is logged and defaultAmount is returned instead of throwing.
@@ -18,23 +18,23 @@ Partial Friend NotInheritable Class IndentProvider
         Return CalculateIndentAmount(snapshotOffset, defaultAmount)
     End Function
     ''' <summary>
-    ''' On any exception, o, the caller's default amount, is the result.
+    ''' On any exception, the caller's defaultAmount is the result.
     ''' </summary>
-    Private Shared Function GetIndentAmountSafe(ByVal e As TextSnapshotOffset, ByVal o As Int32) As Int32
+    Private Shared Function GetIndentAmountSafe(ByVal snapshotOffset As TextSnapshotOffset, ByVal defaultAmount As Int32) As Int32
         Try
-            Return CalculateIndentAmount(e, o)
+            Return CalculateIndentAmount(snapshotOffset, defaultAmount)
         Catch ex As Exception
             ErrorDisplay.Display(ex)
-            Return o
+            Return defaultAmount
         End Try
     End Function
 
     ''' <summary>
-    ''' The result never falls below the procedure's indent (Procedure.Indent). With indent 8: o=4
-    ''' gives 8, o=12 gives 12.
+    ''' The result never falls below the procedure's indent (Procedure.Indent). With indent 8: defaultAmount=4
+    ''' gives 8, defaultAmount=12 gives 12.
     ''' </summary>
-    Private Shared Function GetCompileUnitIndent(ByVal e As CompileUnit, ByVal o As Int32) As Int32
-        If o >= e.Procedure.Indent() Then Return o
-        Return e.Procedure.Indent()
+    Private Shared Function GetCompileUnitIndent(ByVal compileUnit As CompileUnit, ByVal defaultAmount As Int32) As Int32
+        If defaultAmount >= compileUnit.Procedure.Indent() Then Return defaultAmount
+        Return compileUnit.Procedure.Indent()
     End Function
 End Class
