@@ -17,52 +17,52 @@ Partial Public NotInheritable Class ParameterInfo
     ' When the switch is on, any exception is reported and yields no session instead of reaching
     ' the editor.
     If Parsing.Settings.ErrorHandling Then
-      Return getParameterInfoOnTextAfterAsync(snapshot, offSet, functionOffset)
+      Return getParameterInfoSafe(snapshot, offSet, functionOffset)
     End If
     Return getParameterInfoOn(snapshot, offSet, functionOffset)
   End Function
 
-  Private Shared Function getParameterInfoOnTextAfterAsync(e As ITextSnapshot, o As Integer, ByRef s As Integer) As ParameterInfoSession
+  Private Shared Function getParameterInfoSafe(snapshot As ITextSnapshot, offset As Integer, ByRef functionOffset As Integer) As ParameterInfoSession
     Try
-      Return getParameterInfoOn(e, o, s)
+      Return getParameterInfoOn(snapshot, offset, functionOffset)
     Catch ex As Exception
       ErrorDisplay.Display(ex)
     End Try
     Return Nothing
   End Function
 
-  Private Shared Function getParameterInfoOn(e As ITextSnapshot, o As Integer, ByRef s As Integer) As ParameterInfoSession
-    Dim currentParser As Parser = EditorFunctions.GetParser(e)
+  Private Shared Function getParameterInfoOn(snapshot As ITextSnapshot, offset As Integer, ByRef functionOffset As Integer) As ParameterInfoSession
+    Dim currentParser As Parser = EditorFunctions.GetParser(snapshot)
     If currentParser IsNot Nothing Then
       If currentParser.ObjectTree IsNot Nothing Then
-        Dim n As IObjectNode = currentParser.ObjectTree.FindDescendantNode(EditorFunctions.GetParseData(e).OldOffset(e, o))
-        If n IsNot Nothing Then
-          Return getParameterinfoAsync(n, e, o, s)
+        Dim node As IObjectNode = currentParser.ObjectTree.FindDescendantNode(EditorFunctions.GetParseData(snapshot).OldOffset(snapshot, offset))
+        If node IsNot Nothing Then
+          Return getParameterInfoFromNode(node, snapshot, offset, functionOffset)
         End If
       End If
     End If
     Return Nothing
   End Function
 
-  Private Shared Function getParameterInfoFromProcedure(e As Procedure, o As ITextSnapshot, s As Integer, ByRef x As Integer) As ParameterInfoSession
-    If e.CompileUnit Is Nothing Then
+  Private Shared Function getParameterInfoFromProcedure(procedure As Procedure, snapshot As ITextSnapshot, offset As Integer, ByRef functionOffset As Integer) As ParameterInfoSession
+    If procedure.CompileUnit Is Nothing Then
       Return Nothing
     End If
-    Return getParameterInfoFromUnit(e.CompileUnit, o, s, x)
+    Return getParameterInfoFromUnit(procedure.CompileUnit, snapshot, offset, functionOffset)
   End Function
 
-  Private Shared Function getParameterInfoFromUnit(e As CompileUnit, o As ITextSnapshot, s As Integer, ByRef x As Integer) As ParameterInfoSession
+  Private Shared Function getParameterInfoFromUnit(compileUnit As CompileUnit, snapshot As ITextSnapshot, caretOffset As Integer, ByRef functionOffset As Integer) As ParameterInfoSession
     Dim parameterIndex As Integer = 0
     Dim foundEntity As IEntity = Nothing
-    Dim offset As Integer = s
-    If CStr(o.GetReader(s - 1).Character) = "" Then
-      offset = s - 1
+    Dim offset As Integer = caretOffset
+    If CStr(snapshot.GetReader(caretOffset - 1).Character) = "" Then
+      offset = caretOffset - 1
     End If
-    Dim reader As ITextSnapshotReader = o.GetReader(offset)
+    Dim reader As ITextSnapshotReader = snapshot.GetReader(offset)
     ' Only the cursor's line is recompiled. Its start offset is passed so that node and token
     ' offsets line up with snapshot offsets.
-    e.AnalyzeLine(reader.SnapshotLine.Text, reader.SnapshotLine.StartOffset)
-    Dim mainNode As ISyntaxNode = e.SyntaxNodeLine
+    compileUnit.AnalyzeLine(reader.SnapshotLine.Text, reader.SnapshotLine.StartOffset)
+    Dim mainNode As ISyntaxNode = compileUnit.SyntaxNodeLine
     Dim node As ISyntaxNode = mainNode?.GetNodeBeforeOffset(NodeType.FunctionCall, offset)
     If node Is Nothing Then
       Return Nothing
@@ -80,12 +80,12 @@ Partial Public NotInheritable Class ParameterInfo
       If token.Type = TokenType.Empty Then
         Continue For
       End If
-      ' x must be 0 on entry. Only the first non-whitespace token before the cursor sets x and the
-      ' entity. If x is already nonzero, no entity is found and Nothing is returned.
-      If x <> 0 Then
+      ' functionOffset must be 0 on entry. Only the first non-whitespace token before the cursor sets functionOffset and the
+      ' entity. If functionOffset is already nonzero, no entity is found and Nothing is returned.
+      If functionOffset <> 0 Then
         Continue For
       End If
-      x = token.StartOffset
+      functionOffset = token.StartOffset
       Dim tokenIdentity As Identity = token.Identity
       foundEntity = tokenIdentity.Entity
     Next
@@ -97,26 +97,26 @@ Partial Public NotInheritable Class ParameterInfo
     Return session
   End Function
 
-  Private Shared Function newSignatureItem(e As IEntity, o As Integer) As ParameterizedContentProvider
-    Dim s As ParameterizedContentProvider
-    Select Case e.EntityType
+  Private Shared Function newSignatureItem(entity As IEntity, parameterIndex As Integer) As ParameterizedContentProvider
+    Dim provider As ParameterizedContentProvider
+    Select Case entity.EntityType
       Case EntityType.GlobalProcedure, EntityType.LocalProcedure
-        Dim procedureEntity As IEntity = e
-        s = New ParameterizedContentProvider(procedureEntity.Name, procedureEntity.ReturnValue, CommonImageProvider.EntityImage(procedureEntity))
-        s._parameters = procedureEntity.Parameters
-        s.ParameterIndex = o
-        Return s
+        Dim procedureEntity As IEntity = entity
+        provider = New ParameterizedContentProvider(procedureEntity.Name, procedureEntity.ReturnValue, CommonImageProvider.EntityImage(procedureEntity))
+        provider._parameters = procedureEntity.Parameters
+        provider.ParameterIndex = parameterIndex
+        Return provider
       Case EntityType.SystemFunction
-        Dim functionEntity As IEntity = e
-        s = New ParameterizedContentProvider(functionEntity.Name, functionEntity.ReturnValue, CommonImageProvider.EntityImage(functionEntity))
-        s._parameters = functionEntity.Parameters
-        s.ParameterIndex = o
-        Return s
+        Dim functionEntity As IEntity = entity
+        provider = New ParameterizedContentProvider(functionEntity.Name, functionEntity.ReturnValue, CommonImageProvider.EntityImage(functionEntity))
+        provider._parameters = functionEntity.Parameters
+        provider.ParameterIndex = parameterIndex
+        Return provider
       Case EntityType.MemberFunction
         ' An unnamed record function lists the table's first key, taken as the primary key,
         ' instead of declared parameters. With no keys, there is no signature.
-        If e.Name = "" Then
-          Dim tableKeys As KeyCollection = ReferenceManager.GetKeys(e.ObjectNo)
+        If entity.Name = "" Then
+          Dim tableKeys As KeyCollection = ReferenceManager.GetKeys(entity.ObjectNo)
           If tableKeys Is Nothing Then
             Return Nothing
           End If
@@ -124,26 +124,26 @@ Partial Public NotInheritable Class ParameterInfo
             Return Nothing
           End If
           Dim primaryKey As EntityKey = tableKeys.Keys(0)
-          s = New ParameterizedContentProvider(e.Name, e.ReturnValue, CommonImageProvider.EntityImage(primaryKey))
+          provider = New ParameterizedContentProvider(entity.Name, entity.ReturnValue, CommonImageProvider.EntityImage(primaryKey))
           Dim keyParameters As Parameters = New Parameters()
           ' Parameters follow key field order. A key field with no matching table field member
           ' adds no parameter, so the indexes then shift.
           For Each keyField As Field In primaryKey.Fields
-            Dim tableMembers As Members = ReferenceManager.GetPublicMembers(ObjectType.Table, e.ObjectNo)
+            Dim tableMembers As Members = ReferenceManager.GetPublicMembers(ObjectType.Table, entity.ObjectNo)
             For Each member As IEntity In tableMembers.Items.Values
               If member.EntityType = EntityType.Field And member.Name = keyField.Name Then
                 keyParameters.AddParameter(keyField.Name, member.ReturnValue, RepeatableType.One, False)
               End If
             Next
           Next
-          s._parameters = keyParameters
-          s.ParameterIndex = o
-          Return s
+          provider._parameters = keyParameters
+          provider.ParameterIndex = parameterIndex
+          Return provider
         End If
-        s = New ParameterizedContentProvider(e.Name, e.ReturnValue, CommonImageProvider.EntityImage(e))
-        s._parameters = e.Parameters
-        s.ParameterIndex = o
-        Return s
+        provider = New ParameterizedContentProvider(entity.Name, entity.ReturnValue, CommonImageProvider.EntityImage(entity))
+        provider._parameters = entity.Parameters
+        provider.ParameterIndex = parameterIndex
+        Return provider
       Case Else
         Return Nothing
     End Select
@@ -152,12 +152,12 @@ Partial Public NotInheritable Class ParameterInfo
   ''' <summary>
   ''' Parameter info is given inside procedure code only.
   ''' </summary>
-  Private Shared Function getParameterinfoAsync(n As IObjectNode, e As ITextSnapshot, o As Integer, ByRef s As Integer) As ParameterInfoSession
-    Dim procedureNode As ObjectNodeProcedure = TryCast(n, ObjectNodeProcedure)
+  Private Shared Function getParameterInfoFromNode(node As IObjectNode, snapshot As ITextSnapshot, offset As Integer, ByRef functionOffset As Integer) As ParameterInfoSession
+    Dim procedureNode As ObjectNodeProcedure = TryCast(node, ObjectNodeProcedure)
     If procedureNode Is Nothing OrElse procedureNode.Procedure Is Nothing Then
       Return Nothing
     End If
-    Return getParameterInfoFromProcedure(procedureNode.Procedure, e, o, s)
+    Return getParameterInfoFromProcedure(procedureNode.Procedure, snapshot, offset, functionOffset)
   End Function
 
 End Class
