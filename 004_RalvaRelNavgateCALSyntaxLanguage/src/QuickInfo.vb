@@ -13,20 +13,20 @@ Partial Public NotInheritable Class QuickInfo
     Public Shared Function GetQuickInfo(snapshot As ITextSnapshot, offset As Integer) As String
 
         If Parsing.Settings.ErrorHandling = True Then
-            Return GetQuickInfo_(snapshot, offset)
+            Return GetQuickInfoSafe(snapshot, offset)
         Else
             Return GetQuickInfoCore(snapshot, offset)
         End If
 
     End Function
 
-    Private Shared Function GetQuickInfo_(e As ITextSnapshot, o As Integer) As String
+    Private Shared Function GetQuickInfoSafe(snapshot As ITextSnapshot, offset As Integer) As String
 
 
         Try
 
 
-            Return GetQuickInfoCore(e, o)
+            Return GetQuickInfoCore(snapshot, offset)
 
         Catch ex As Exception
             ErrorDisplay.Display(ex)
@@ -37,20 +37,20 @@ Partial Public NotInheritable Class QuickInfo
 
     End Function
 
-    Private Shared Function GetQuickInfoCore(e As ITextSnapshot, o As Integer) As String
+    Private Shared Function GetQuickInfoCore(snapshot As ITextSnapshot, offset As Integer) As String
 
-        Dim _parseData As Actipro.CALParseData = EditorFunctions.GetParseData(e)
-        Dim _offset As Integer = _parseData.OldOffset(e, o)
+        Dim _parseData As Actipro.CALParseData = EditorFunctions.GetParseData(snapshot)
+        Dim parsedOffset As Integer = _parseData.OldOffset(snapshot, offset)
 
         If _parseData.Parser.ObjectTree Is Nothing Then
             Return Nothing
         End If
 
-        Dim _current As IObjectNode = _parseData.Parser.ObjectTree.FindDescendantNode(_offset)
+        Dim _current As IObjectNode = _parseData.Parser.ObjectTree.FindDescendantNode(parsedOffset)
 
         If _current IsNot Nothing Then
 
-            Return GetQuickInfo(_current, e, _offset)
+            Return GetQuickInfo(_current, snapshot, parsedOffset)
 
         End If
 
@@ -58,13 +58,13 @@ Partial Public NotInheritable Class QuickInfo
 
     End Function
 
-    Private Shared Function GetQuickInfo(e As CALObject.Procedure, o As Integer) As String
+    Private Shared Function GetQuickInfo(procedure As CALObject.Procedure, offset As Integer) As String
 
-        Dim _unit As CompileUnit = e.CompileUnit
+        Dim _unit As CompileUnit = procedure.CompileUnit
 
         If _unit IsNot Nothing Then
 
-            Return GetQuickInfo(_unit, o)
+            Return GetQuickInfo(_unit, offset)
 
         End If
 
@@ -72,15 +72,15 @@ Partial Public NotInheritable Class QuickInfo
 
     End Function
 
-    Private Shared Function GetQuickInfo(e As CompileUnit, o As Integer) As String
+    Private Shared Function GetQuickInfo(compileUnit As CompileUnit, offset As Integer) As String
 
-        Dim _token As IToken = e.TokenAtOffset(o)
+        Dim _token As IToken = compileUnit.TokenAtOffset(offset)
 
         If _token IsNot Nothing Then
-            Dim i As Identity = _token.Identity
+            Dim identity As Identity = _token.Identity
 
-            If i IsNot Nothing Then
-                Dim _entity As IEntity = i.Entity
+            If identity IsNot Nothing Then
+                Dim _entity As IEntity = identity.Entity
 
                 If _entity IsNot Nothing Then
                     Return GetQuickInfo(_entity)
@@ -93,19 +93,19 @@ Partial Public NotInheritable Class QuickInfo
 
     End Function
 
-    Private Shared Function GetQuickInfo(e As IEntity) As String
+    Private Shared Function GetQuickInfo(entity As IEntity) As String
 
         Dim builder As New StringBuilder()
         builder.Append("")
-        builder.Append(SecurityElement.Escape(CommonImageProvider.EntityImage(e).ToString()))
+        builder.Append(SecurityElement.Escape(CommonImageProvider.EntityImage(entity).ToString()))
         builder.Append("")
-        builder.Append("<Bold>" + SecurityElement.Escape(e.Name) + "</Bold>")
-        builder.Append(SecurityElement.Escape(ParseFunctions.EscapeName(e.Description())))
-        builder.Append(e.ParameterDescription())
-        builder.Append(e.ReturnValueDescription())
+        builder.Append("<Bold>" + SecurityElement.Escape(entity.Name) + "</Bold>")
+        builder.Append(SecurityElement.Escape(ParseFunctions.EscapeName(entity.Description())))
+        builder.Append(entity.ParameterDescription())
+        builder.Append(entity.ReturnValueDescription())
 
-        If e.ExtraQuickInfo(Nothing) IsNot Nothing Then
-            builder.Append("<br> " + e.ExtraQuickInfo(Nothing))
+        If entity.ExtraQuickInfo(Nothing) IsNot Nothing Then
+            builder.Append("<br> " + entity.ExtraQuickInfo(Nothing))
         End If
 
         Return builder.ToString()
@@ -113,15 +113,15 @@ Partial Public NotInheritable Class QuickInfo
     End Function
 
 
-    Private Shared Function GetQuickInfoFromParser(e As ITextSnapshot, o As Integer) As String
+    Private Shared Function GetQuickInfoFromParser(snapshot As ITextSnapshot, offset As Integer) As String
 
-        Dim _parser As Parser = EditorFunctions.GetParser(e)
+        Dim _parser As Parser = EditorFunctions.GetParser(snapshot)
 
         If _parser Is Nothing Then
             Return Nothing
         End If
 
-        Dim _entity As IEntity = _parser.GetIdentifierEntity(o)
+        Dim _entity As IEntity = _parser.GetIdentifierEntity(offset)
 
         If _entity IsNot Nothing Then
 
@@ -137,18 +137,18 @@ Partial Public NotInheritable Class QuickInfo
     ''' Inside a procedure the entity comes from its code; elsewhere, or where the code holds
     ''' none, from the identifiers the parser registered.
     ''' </summary>
-    Private Shared Function GetQuickInfo(n As IObjectNode, e As ITextSnapshot, o As Integer) As String
+    Private Shared Function GetQuickInfo(node As IObjectNode, snapshot As ITextSnapshot, offset As Integer) As String
 
-        Dim procedureNode As ObjectNodeProcedure = TryCast(n, ObjectNodeProcedure)
+        Dim procedureNode As ObjectNodeProcedure = TryCast(node, ObjectNodeProcedure)
 
         If procedureNode IsNot Nothing AndAlso procedureNode.Procedure IsNot Nothing Then
-            Dim text As String = GetQuickInfo(procedureNode.Procedure, o)
+            Dim text As String = GetQuickInfo(procedureNode.Procedure, offset)
             If text IsNot Nothing Then
                 Return text
             End If
         End If
 
-        Return GetQuickInfoFromParser(e, o)
+        Return GetQuickInfoFromParser(snapshot, offset)
 
     End Function
 
