@@ -13,19 +13,19 @@ Partial Public NotInheritable Class ShowFindReferences
     Public Shared Function GetWhereUsedIdentification(snapshot As ITextSnapshot, offset As Integer) As Identity
 
         If Parsing.Settings.ErrorHandling = True Then
-            Return GetWhereUsedIdentification_(snapshot, offset)
+            Return GetWhereUsedIdentificationSafe(snapshot, offset)
         Else
             Return GetWhereUsedIdentificationCore(snapshot, offset)
         End If
 
     End Function
 
-    Private Shared Function GetWhereUsedIdentification_(e As ITextSnapshot, o As Integer) As Identity
+    Private Shared Function GetWhereUsedIdentificationSafe(snapshot As ITextSnapshot, offset As Integer) As Identity
 
         Try
 
 
-            Return GetWhereUsedIdentificationCore(e, o)
+            Return GetWhereUsedIdentificationCore(snapshot, offset)
 
         Catch ex As Exception
             ErrorDisplay.Display(ex)
@@ -35,50 +35,50 @@ Partial Public NotInheritable Class ShowFindReferences
 
     End Function
 
-    Private Shared Function GetWhereUsedIdentificationCore(e As ITextSnapshot, o As Integer) As Identity
+    Private Shared Function GetWhereUsedIdentificationCore(snapshot As ITextSnapshot, offset As Integer) As Identity
 
-        Dim _parser As Parser = EditorFunctions.GetParser(e)
+        Dim _parser As Parser = EditorFunctions.GetParser(snapshot)
 
         If _parser Is Nothing Then
             Return Nothing
         End If
-        o = EditorFunctions.GetParseData(e).OldOffset(e, o)
+        offset = EditorFunctions.GetParseData(snapshot).OldOffset(snapshot, offset)
 
         If _parser.ObjectTree Is Nothing Then
-            Return _StoreWhereUsed(e, o)
+            Return GetWhereUsedIdentificationFromParser(snapshot, offset)
         End If
 
-        Dim _current As IObjectNode = _parser.ObjectTree.FindDescendantNode(o)
+        Dim _current As IObjectNode = _parser.ObjectTree.FindDescendantNode(offset)
 
         If _current IsNot Nothing Then
 
-            Return GetWhereUsedIdentification(_current, e, o)
+            Return GetWhereUsedIdentification(_current, snapshot, offset)
 
         Else
 
-            Return _StoreWhereUsed(e, o)
+            Return GetWhereUsedIdentificationFromParser(snapshot, offset)
 
         End If
 
     End Function
 
 
-    Private Shared Function GetWhereUsedIdentification(e As CALObject.Procedure, o As ITextSnapshot, s As Integer) As Identity
+    Private Shared Function GetWhereUsedIdentification(procedure As CALObject.Procedure, snapshot As ITextSnapshot, offset As Integer) As Identity
 
-        Dim _unit As CompileUnit = e.CompileUnit
+        Dim _unit As CompileUnit = procedure.CompileUnit
 
-        If _unit IsNot Nothing AndAlso ((s >= e.CodeRange.StartLocation.Offset) And (s <= e.CodeRange.EndLocation.Offset)) Then
+        If _unit IsNot Nothing AndAlso ((offset >= procedure.CodeRange.StartLocation.Offset) And (offset <= procedure.CodeRange.EndLocation.Offset)) Then
 
-            Return GetWhereUsedIdentification(_unit, s)
+            Return GetWhereUsedIdentification(_unit, offset)
         Else
-            Return _StoreWhereUsed(o, s)
+            Return GetWhereUsedIdentificationFromParser(snapshot, offset)
         End If
 
     End Function
 
-    Private Shared Function GetWhereUsedIdentification(e As CompileUnit, o As Integer) As Identity
+    Private Shared Function GetWhereUsedIdentification(compileUnit As CompileUnit, offset As Integer) As Identity
 
-        Dim _token As IToken = e.TokenAtOffset(o)
+        Dim _token As IToken = compileUnit.TokenAtOffset(offset)
 
         If _token IsNot Nothing Then
             Return _token.Identity
@@ -88,13 +88,13 @@ Partial Public NotInheritable Class ShowFindReferences
 
     End Function
 
-    Private Shared Function _StoreWhereUsed(e As ITextSnapshot, o As Integer) As Identity
+    Private Shared Function GetWhereUsedIdentificationFromParser(snapshot As ITextSnapshot, offset As Integer) As Identity
 
-        Dim _parser As Parser = EditorFunctions.GetParser(e)
+        Dim _parser As Parser = EditorFunctions.GetParser(snapshot)
 
         If _parser IsNot Nothing Then
 
-            Dim _token As IToken = _parser.GetIdentifierToken(o)
+            Dim _token As IToken = _parser.GetIdentifierToken(offset)
 
             If _token IsNot Nothing Then
                 Return _token.Identity
@@ -110,15 +110,15 @@ Partial Public NotInheritable Class ShowFindReferences
     ''' Inside a procedure the identity comes from its code; anywhere else from the identifiers
     ''' the parser registered.
     ''' </summary>
-    Private Shared Function GetWhereUsedIdentification(n As IObjectNode, e As ITextSnapshot, o As Integer) As Identity
+    Private Shared Function GetWhereUsedIdentification(node As IObjectNode, snapshot As ITextSnapshot, offset As Integer) As Identity
 
-        Dim procedureNode As ObjectNodeProcedure = TryCast(n, ObjectNodeProcedure)
+        Dim procedureNode As ObjectNodeProcedure = TryCast(node, ObjectNodeProcedure)
 
         If procedureNode IsNot Nothing AndAlso procedureNode.Procedure IsNot Nothing Then
-            Return GetWhereUsedIdentification(procedureNode.Procedure, e, o)
+            Return GetWhereUsedIdentification(procedureNode.Procedure, snapshot, offset)
         End If
 
-        Return _StoreWhereUsed(e, o)
+        Return GetWhereUsedIdentificationFromParser(snapshot, offset)
 
     End Function
 
@@ -131,10 +131,10 @@ Partial Public NotInheritable Class ShowFindReferences
             Return
         End If
 
-        For Each _teken As IToken In _parser.IdentificationTokens
+        For Each token As IToken In _parser.IdentificationTokens
 
-            If _teken.Identity IsNot Nothing AndAlso _teken.Identity.Entity Is identification.Entity Then
-                whereUsedList.Add(New FindReferenceItem(snapshot.Lines(_teken.StartLine).Text.Trim(), _parser.ObjAtOffset(_teken.StartOffset), _teken.StartLine + 1, _teken.StartCharacter + 1, _parser.DocumentId, snapshot))
+            If token.Identity IsNot Nothing AndAlso token.Identity.Entity Is identification.Entity Then
+                whereUsedList.Add(New FindReferenceItem(snapshot.Lines(token.StartLine).Text.Trim(), _parser.ObjAtOffset(token.StartOffset), token.StartLine + 1, token.StartCharacter + 1, _parser.DocumentId, snapshot))
             End If
         Next
     End Sub
