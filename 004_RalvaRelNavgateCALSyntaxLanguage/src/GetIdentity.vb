@@ -17,26 +17,26 @@ Partial Public NotInheritable Class GetIdentity
 
     Public Shared Function IdentityAt(snapshot As ITextSnapshot, offset As Integer) As Identity
         If Parsing.Settings.ErrorHandling Then
-            Return GetIdentifyerInternal(snapshot, offset)
+            Return IdentityAtSafe(snapshot, offset)
         End If
 
-        Return GetIdentifyerInternal2(snapshot, offset)
+        Return IdentityAtCore(snapshot, offset)
     End Function
 
     ''' <summary>
     ''' Lets assume that out parsing will only throw up non-framework errors.
     ''' We still don't want them to break things. 
     ''' </summary>
-    Private Shared Function GetIdentifyerInternal(snapshot As ITextSnapshot, offset As Integer) As Identity
+    Private Shared Function IdentityAtSafe(snapshot As ITextSnapshot, offset As Integer) As Identity
         Try
-            Return GetIdentifyerInternal2(snapshot, offset)
+            Return IdentityAtCore(snapshot, offset)
         Catch ex As Exception
             ErrorDisplay.Display(ex)
         End Try
         Return Nothing
     End Function
 
-    Private Shared Function GetIdentifyerInternal2(snapshot As ITextSnapshot, offset As Integer) As Identity
+    Private Shared Function IdentityAtCore(snapshot As ITextSnapshot, offset As Integer) As Identity
         Dim ParseInfo = EditorFunctions.GetParseData(snapshot)
 
         If Not ParseInfo Is Nothing Then

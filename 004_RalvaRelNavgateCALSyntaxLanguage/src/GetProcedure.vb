@@ -19,10 +19,10 @@ Partial Public NotInheritable Class GetProcedure
     ''' <returns>A procedure object containing the cal code for the procedure (Sub or Function) otherwise nothing. </returns>
     Public Shared Function ProcedureAt(snapshot As ITextSnapshot, offset As Integer) As Procedure
         If Parsing.Settings.ErrorHandling Then
-            Return GetProcedureI(snapshot, offset)
+            Return ProcedureAtSafe(snapshot, offset)
         End If
 
-        Return GetProcedure2(snapshot, offset)
+        Return ProcedureAtCore(snapshot, offset)
     End Function
 
 
@@ -30,16 +30,16 @@ Partial Public NotInheritable Class GetProcedure
     ''' Lets assume that out parsing will only throw up non-framework errors.
     ''' We still don't want them to break things. 
     ''' </summary>
-    Private Shared Function GetProcedureI(snapshot As ITextSnapshot, offset As Integer) As Procedure
+    Private Shared Function ProcedureAtSafe(snapshot As ITextSnapshot, offset As Integer) As Procedure
         Try
-            Return GetProcedure2(snapshot, offset)
+            Return ProcedureAtCore(snapshot, offset)
         Catch ex As Exception
             ErrorDisplay.Display(ex)
         End Try
         Return Nothing
     End Function
 
-    Private Shared Function GetProcedure2(snapshot As ITextSnapshot, offset As Integer) As Procedure
+    Private Shared Function ProcedureAtCore(snapshot As ITextSnapshot, offset As Integer) As Procedure
 
         Dim ParseInfo = EditorFunctions.GetParseData(snapshot)
 
