@@ -50,9 +50,7 @@ Partial Public NotInheritable Class GetIdentity
             Dim CurrentObjectNode As IObjectNode = ParseInfo.Parser.ObjectTree.FindDescendantNode(ParsedOffset)
             If Not CurrentObjectNode Is Nothing Then
 
-                Dim ID = GetVariablesFieldsControlsObjects(CurrentObjectNode, snapshot, ParsedOffset)
-
-                Return ID
+                Return GetVariablesFieldsControlsObjects(CurrentObjectNode, snapshot, ParsedOffset)
             End If
             Return Nothing
         End If
@@ -60,25 +58,25 @@ Partial Public NotInheritable Class GetIdentity
     End Function
 
     Private Shared Function GetVariablesFieldsControlsObjects(CurrentObjectNode As IObjectNode, snapshot As ITextSnapshot, offset As Integer) As Identity
-        Dim l As Identity = Nothing
+        Dim identity As Identity = Nothing
         If CurrentObjectNode.GetType Is GetType(ObjectNodeProcedure) Then
             Dim prc = DirectCast(CurrentObjectNode, ObjectNodeProcedure)
             If Not prc.Procedure Is Nothing Then
-                l = GetProcedure(prc.Procedure, offset)
+                identity = GetProcedure(prc.Procedure, offset)
             End If
         End If
 
         If CurrentObjectNode.GetType Is GetType(ObjectNodeProperty) Then
             Dim prop = DirectCast(CurrentObjectNode, ObjectNodeProperty)
             If Not prop.Property Is Nothing Then
-                l = GetProperty(prop.Property, snapshot, offset)
+                identity = GetProperty(prop.Property, snapshot, offset)
             End If
         End If
 
-        If l Is Nothing Then
-            l = GetVariable(snapshot, offset)
+        If identity Is Nothing Then
+            identity = GetVariable(snapshot, offset)
         End If
-        Return l
+        Return identity
     End Function
 
     Private Shared Function GetProcedure(ByVal p As Procedure, ByVal offset As Integer) As Identity
