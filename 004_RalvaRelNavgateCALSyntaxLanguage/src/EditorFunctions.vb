@@ -22,11 +22,10 @@ Public NotInheritable Class EditorFunctions
 
 
     Public Shared Function GetParseData(snapshot As ITextSnapshot) As CALParseData
-        Dim o As ActiproSoftware.Text.Implementation.EditorDocument = CType(snapshot.Document, EditorDocument)
-        Dim parseData As IParseData = o.ParseData
+        Dim document As ActiproSoftware.Text.Implementation.EditorDocument = CType(snapshot.Document, EditorDocument)
+        Dim parseData As IParseData = document.ParseData
 
-        Dim pd = CType(parseData, CALParseData)
-        Return pd
+        Return CType(parseData, CALParseData)
 
     End Function
 
