@@ -99,18 +99,18 @@ Public NotInheritable Class StructureMatcher
 
 
    ''' <summary>
-   ''' Collects every variable token whose OriginalIdentity is the same object as e. The
+   ''' Collects every variable token whose OriginalIdentity is the same object as entity. The
    ''' comparison is by reference, so tokens resolved to distinct but equal entities are left
    ''' out.
    ''' </summary>
-   Private Shared Sub WalkVariableDeclarations(ByVal snapshot As ITextSnapshot, ByRef vars As Collections.ObjectModel.Collection(Of IToken), ByVal e As RalvaRel.Navgate.Parsing.References.Entities.IEntity)
-      If e Is Nothing Then Return
-      Dim sp As RalvaRel.Navgate.Parsing.Parsing.Parser = EditorFunctions.GetParser(snapshot)
-      If sp Is Nothing Then Return
+   Private Shared Sub WalkVariableDeclarations(ByVal snapshot As ITextSnapshot, ByRef vars As Collections.ObjectModel.Collection(Of IToken), ByVal entity As RalvaRel.Navgate.Parsing.References.Entities.IEntity)
+      If entity Is Nothing Then Return
+      Dim parser As RalvaRel.Navgate.Parsing.Parsing.Parser = EditorFunctions.GetParser(snapshot)
+      If parser Is Nothing Then Return
 
 
-      For Each token As IToken In sp.IdentificationTokens
-         If token.Identity IsNot Nothing AndAlso token.Identity.Entity Is e Then
+      For Each token As IToken In parser.IdentificationTokens
+         If token.Identity IsNot Nothing AndAlso token.Identity.Entity Is entity Then
             vars.Add(token)
          End If
       Next
@@ -130,22 +130,22 @@ Public NotInheritable Class StructureMatcher
       ' Try to determine the cursor scope
       ' =====================================================================================
       Dim results As New StructureMatchResultCollection()
-      Dim sp As RalvaRel.Navgate.Parsing.Parsing.Parser = EditorFunctions.GetParser(snapshot)
+      Dim parser As RalvaRel.Navgate.Parsing.Parsing.Parser = EditorFunctions.GetParser(snapshot)
       ' An empty collection is returned here, not Nothing, unlike the callers above, which
       ' return Nothing when they find no match.
-      If sp Is Nothing Then Return results
+      If parser Is Nothing Then Return results
 
       Dim locationToken As IToken = parent.TokenAtOffset(EditorFunctions.GetParseData(snapshot).OldOffset(snapshot, index))
       If locationToken Is Nothing Then
          Return New StructureMatchResultCollection()
       End If
 
-      WalkPossibleVariableDeclarationTokens(snapshot, sp, index, results, locationToken)
+      WalkPossibleVariableDeclarationTokens(snapshot, parser, index, results, locationToken)
 
       Return results
    End Function
 
-   Private Shared Sub WalkPossibleVariableDeclarationTokens(ByVal snapshot As ITextSnapshot, ByVal sp As RalvaRel.Navgate.Parsing.Parsing.Parser, ByVal index As Integer, ByVal results As StructureMatchResultCollection, ByVal locationToken As IToken)
+   Private Shared Sub WalkPossibleVariableDeclarationTokens(ByVal snapshot As ITextSnapshot, ByVal parser As RalvaRel.Navgate.Parsing.Parsing.Parser, ByVal index As Integer, ByVal results As StructureMatchResultCollection, ByVal locationToken As IToken)
       Dim start As IToken = Nothing
 
 
@@ -156,9 +156,9 @@ Public NotInheritable Class StructureMatcher
       start = locationToken
 
       ' A token with no resolved identity has nothing to match, so it produces no highlight.
-      Dim e As RalvaRel.Navgate.Parsing.References.Entities.IEntity = If(locationToken.Identity Is Nothing, Nothing, locationToken.Identity.Entity)
+      Dim entity As RalvaRel.Navgate.Parsing.References.Entities.IEntity = If(locationToken.Identity Is Nothing, Nothing, locationToken.Identity.Entity)
 
-      If e Is Nothing Then
+      If entity Is Nothing Then
          Return
       End If
 
@@ -169,15 +169,15 @@ Public NotInheritable Class StructureMatcher
 
       Dim startingPlaceholderIdentifiers As New System.Collections.ObjectModel.Collection(Of IToken)
 
-      WalkVariableDeclarations(snapshot, startingPlaceholderIdentifiers, e)
+      WalkVariableDeclarations(snapshot, startingPlaceholderIdentifiers, entity)
 
-      For Each o As IToken In startingPlaceholderIdentifiers
+      For Each token As IToken In startingPlaceholderIdentifiers
 
 
          ' Only collected tokens whose text equals the cursor token's text are passed on, and
          ' Nothing entries are skipped.
-         If Not o Is Nothing AndAlso TextEquals(o, start) Then
-            AddSpanToCollection(results, innerResults, snapshot, o, start, start2, Definitions.HighlightingStyleTypes.Reference)
+         If Not token Is Nothing AndAlso TextEquals(token, start) Then
+            AddSpanToCollection(results, innerResults, snapshot, token, start, start2, Definitions.HighlightingStyleTypes.Reference)
          End If
 
       Next
