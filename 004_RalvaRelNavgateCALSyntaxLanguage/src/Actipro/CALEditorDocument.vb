@@ -135,7 +135,7 @@ Public NotInheritable Class CALEditorDocument
         If Me.Objs IsNot Nothing Then
             If Me.Objs.Count > 0 Then
                 Dim Obj = Me.Objs(0)
-                Return CInt(Obj.ObjectType)
+                Return Obj.ObjectType
             Else
                 Return Me.InitialObjectType
             End If
@@ -148,7 +148,7 @@ Public NotInheritable Class CALEditorDocument
         If Me.Objs IsNot Nothing Then
             If Me.Objs.Count > 0 Then
                 Dim Obj = Me.Objs(0)
-                Return CInt(Obj.ObjectNo)
+                Return Obj.ObjectNo
             Else
                 Return Me.InitialObjectNo
             End If
