@@ -10,16 +10,16 @@ Public NotInheritable Class InfoRequest
     Private mObjectName As String
     Private mInfo As Object
 
-    Public Sub New(ByVal requestType2 As Integer, ByVal objectType2 As Integer, ByVal objectName2 As String)
-        mRequestType = requestType2
-        mObjectType = objectType2
-        mObjectName = objectName2
+    Public Sub New(ByVal requestType As Integer, ByVal objectType As Integer, ByVal objectName As String)
+        mRequestType = requestType
+        mObjectType = objectType
+        mObjectName = objectName
     End Sub
 
-    Public Sub New(ByVal requestType2 As Integer, ByVal objectType2 As Integer, ByVal objectNo2 As Integer)
-        mRequestType = requestType2
-        mObjectType = objectType2
-        mObjectNo = objectNo2
+    Public Sub New(ByVal requestType As Integer, ByVal objectType As Integer, ByVal objectNo As Integer)
+        mRequestType = requestType
+        mObjectType = objectType
+        mObjectNo = objectNo
     End Sub
 
     Public ReadOnly Property RequestType() As Integer
