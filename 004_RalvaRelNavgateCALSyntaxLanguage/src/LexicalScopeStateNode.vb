@@ -7,10 +7,10 @@ Friend NotInheritable Class LexicalScopeStateNode
     Private lexicalState As ILexicalState
     Private parentNode As ILexicalScopeStateNode
 
-    Public Sub New(ByVal lexicalScope2 As ILexicalScope, ByVal lexicalState2 As ILexicalState, ByVal parentNode2 As ILexicalScopeStateNode)
-        Me.lexicalScope = lexicalScope2
-        Me.lexicalState = lexicalState2
-        Me.parentNode = parentNode2
+    Public Sub New(ByVal lexicalScope As ILexicalScope, ByVal lexicalState As ILexicalState, ByVal parentNode As ILexicalScopeStateNode)
+        Me.lexicalScope = lexicalScope
+        Me.lexicalState = lexicalState
+        Me.parentNode = parentNode
     End Sub
 
     Public ReadOnly Property Scope As ILexicalScope Implements ILexicalScopeStateNode.LexicalScope

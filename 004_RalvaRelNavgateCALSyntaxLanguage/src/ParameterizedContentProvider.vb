@@ -28,10 +28,10 @@ Friend NotInheritable Class ParameterizedContentProvider
 
 #Region " New "
 
-    Public Sub New(ByVal functionName2 As String, returnValue2 As RalvaRel.Navgate.Parsing.CALObject.Value, commonImage2 As ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementation.CommonImage)
-        Me.functionName = functionName2
-        Me.returnValue = returnValue2
-        Me.commonImageValue = commonImage2
+    Public Sub New(ByVal functionName As String, returnValue As RalvaRel.Navgate.Parsing.CALObject.Value, commonImage As ActiproSoftware.Windows.Controls.SyntaxEditor.IntelliPrompt.Implementation.CommonImage)
+        Me.functionName = functionName
+        Me.returnValue = returnValue
+        Me.commonImageValue = commonImage
     End Sub
 
 #End Region

@@ -151,14 +151,14 @@ Partial Public NotInheritable Class FindReferenceItem
     Public Property DocumentId As Integer
     Private Property Snapshot As ITextSnapshot
 
-    Public Sub New(code2 As String, obj2 As CALObject.Obj, displayLine2 As Integer, displayCharacter2 As Integer, documentId2 As Integer, snapshot2 As ITextSnapshot)
-        Me.Code = code2
-        Me.Obj = obj2
-        Me.Line = displayLine2 - 1
-        Me.DisplayLine = displayLine2
-        Me.DisplayCharacter = displayCharacter2
-        Me.DocumentId = documentId2
-        Me.Snapshot = snapshot2
+    Public Sub New(code As String, obj As CALObject.Obj, displayLine As Integer, displayCharacter As Integer, documentId As Integer, snapshot As ITextSnapshot)
+        Me.Code = code
+        Me.Obj = obj
+        Me.Line = displayLine - 1
+        Me.DisplayLine = displayLine
+        Me.DisplayCharacter = displayCharacter
+        Me.DocumentId = documentId
+        Me.Snapshot = snapshot
     End Sub
 
 End Class

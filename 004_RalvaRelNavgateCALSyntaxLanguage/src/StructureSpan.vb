@@ -9,9 +9,9 @@ Friend NotInheritable Class StructureSpan
 
     Public ReadOnly Property StyleType As String
 
-    Public Sub New(ByVal range2 As TextSnapshotRange, ByVal styleType2 As String)
-        MyBase.New(range2)
-        Me.StyleType = styleType2
+    Public Sub New(ByVal range As TextSnapshotRange, ByVal styleType As String)
+        MyBase.New(range)
+        Me.StyleType = styleType
     End Sub
 
 End Class

@@ -81,12 +81,12 @@ Public NotInheritable Class CALEditorDocument
 
 #Region " ContainsObj "
 
-    Function ContainsObj(objectType2 As Integer, objectNo2 As Integer) As Boolean
+    Function ContainsObj(objectType As Integer, objectNo As Integer) As Boolean
         If Me.Objs Is Nothing Then
             Return False
         End If
         For Each Obj In Me.Objs
-            If Obj.ObjectType = objectType2 And Obj.ObjectNo = objectNo2 Then
+            If Obj.ObjectType = objectType And Obj.ObjectNo = objectNo Then
                 Return True
             End If
         Next

@@ -173,9 +173,9 @@ Friend NotInheritable Class CALLexer
 
         Private ReadOnly state As ILexicalState
 
-        Public Sub New(ByVal state2 As ILexicalState, ByVal startOffset As Integer, ByVal length As Integer, ByVal startPosition As TextPosition, ByVal endPosition As TextPosition)
+        Public Sub New(ByVal state As ILexicalState, ByVal startOffset As Integer, ByVal length As Integer, ByVal startPosition As TextPosition, ByVal endPosition As TextPosition)
             MyBase.New(startOffset, length, startPosition, endPosition)
-            Me.state = state2
+            Me.state = state
         End Sub
 
         Public Overrides ReadOnly Property Id As Integer

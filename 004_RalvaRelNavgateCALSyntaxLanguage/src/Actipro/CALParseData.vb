@@ -37,17 +37,17 @@ Public NotInheritable Class CALParseData
     ''' parser's offsets are offsets in the snapshot.
     ''' The messages carry the document's hash code and dock site, which the error list filters on.
     ''' </summary>
-    Sub New(ByVal document As CALEditorDocument, ByVal snapshot2 As ITextSnapshot)
-        Me.Snapshot = snapshot2
+    Sub New(ByVal document As CALEditorDocument, ByVal snapshot As ITextSnapshot)
+        Me.Snapshot = snapshot
         Me.Parser = New Parser()
         Me.Parser.DocumentId = document.GetHashCode()
         Me.Parser.DockSiteId = document.DockSiteId
-        Me.Parser.CALCode = System.Text.Encoding.Default.GetBytes(snapshot2.GetText(LineTerminator.Newline))
+        Me.Parser.CALCode = System.Text.Encoding.Default.GetBytes(snapshot.GetText(LineTerminator.Newline))
         Me.Parser.Parse()
 
         document.Objs = Me.Parser.Objs
         For Each message As CodeMessage In Me.Parser.CodeMessages.Messages
-            _errors.Add(New CALParseError(message, snapshot2))
+            _errors.Add(New CALParseError(message, snapshot))
         Next
     End Sub
 
