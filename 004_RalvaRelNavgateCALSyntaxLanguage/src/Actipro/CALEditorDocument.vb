@@ -81,12 +81,12 @@ Public NotInheritable Class CALEditorDocument
 
 #Region " ContainsObj "
 
-    Function ContainsObj(objectType2 As Integer, objectNo2 As Integer) As Boolean
+    Function ContainsObj(objectType As Integer, objectNo As Integer) As Boolean
         If Me.Objs Is Nothing Then
             Return False
         End If
         For Each Obj In Me.Objs
-            If Obj.ObjectType = objectType2 And Obj.ObjectNo = objectNo2 Then
+            If Obj.ObjectType = objectType And Obj.ObjectNo = objectNo Then
                 Return True
             End If
         Next
@@ -135,7 +135,7 @@ Public NotInheritable Class CALEditorDocument
         If Me.Objs IsNot Nothing Then
             If Me.Objs.Count > 0 Then
                 Dim Obj = Me.Objs(0)
-                Return CInt(Obj.ObjectType)
+                Return Obj.ObjectType
             Else
                 Return Me.InitialObjectType
             End If
@@ -148,7 +148,7 @@ Public NotInheritable Class CALEditorDocument
         If Me.Objs IsNot Nothing Then
             If Me.Objs.Count > 0 Then
                 Dim Obj = Me.Objs(0)
-                Return CInt(Obj.ObjectNo)
+                Return Obj.ObjectNo
             Else
                 Return Me.InitialObjectNo
             End If
