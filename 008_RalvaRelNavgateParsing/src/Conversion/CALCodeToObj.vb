@@ -297,8 +297,8 @@ Namespace Conversion
                     Do While typeEnd > 1 AndAlso Char.IsDigit(value, typeEnd - 1)
                         typeEnd -= 1
                     Loop
-                    AddPromoted(element, PropertyType.bdg, Left(value, typeEnd), range)
-                    AddPromoted(element, PropertyType.bdf, Mid(value, typeEnd + 1), range)
+                    AddPromoted(element, PropertyType.DataType, Left(value, typeEnd), range)
+                    AddPromoted(element, PropertyType.DataLength, Mid(value, typeEnd + 1), range)
                 Else
                     AddPromoted(element, location.PropertyId, value, range)
                 End If

@@ -128,8 +128,8 @@ Namespace Conversion
                 promoted.Add(location.PropertyId)
                 ' The field type column is made of the type and length properties.
                 If location.PropertyId = Properties.PropertyType.FieldType Then
-                    promoted.Add(Properties.PropertyType.bdg)
-                    promoted.Add(Properties.PropertyType.bdf)
+                    promoted.Add(Properties.PropertyType.DataType)
+                    promoted.Add(Properties.PropertyType.DataLength)
                 End If
                 Do While columns.Count <= location.Position
                     columns.Add("")

@@ -94,7 +94,7 @@ Namespace CALObject.Elements
 		Public Function DataType() As Value
 			Dim parsedType As ValueType
 			Dim result = New Value
-			Dim element = GetPropertyByPropertyType(PropertyType.bdg)
+			Dim element = GetPropertyByPropertyType(PropertyType.DataType)
 
 			If Not IsNothing(element) Then
 				[Enum].TryParse(Of ValueType)(element.Text, parsedType)
@@ -104,7 +104,7 @@ Namespace CALObject.Elements
 				result = New Value(parsedType)
 			End If
 
-			element = GetPropertyByPropertyType(PropertyType.bdf)
+			element = GetPropertyByPropertyType(PropertyType.DataLength)
 
 			' Only numeric text sets a length. Otherwise the Value keeps the length it was
 			' constructed with.
@@ -168,8 +168,8 @@ Namespace CALObject.Elements
 			End Select
 		End Function
 		Private Function DataTypeString() As String
-			Return DataTypeString(GetPropertyByPropertyType(PropertyType.bdg),
-								  GetPropertyByPropertyType(PropertyType.bdf))
+			Return DataTypeString(GetPropertyByPropertyType(PropertyType.DataType),
+								  GetPropertyByPropertyType(PropertyType.DataLength))
 		End Function
 		Private Shared Function DataTypeString(type As IProperty, length As IProperty) As String
 			Dim withLength As Boolean

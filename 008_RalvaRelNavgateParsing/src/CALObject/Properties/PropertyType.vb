@@ -61,8 +61,8 @@ Public NotInheritable Class PropertyType
     Friend Shared Property bcy As Integer = 45
     Friend Shared Property bcZ As Integer = 46
     Friend Shared Property bdd As Integer = 47
-    Friend Shared Property bdf As Integer = 48
-    Friend Shared Property bdg As Integer = 49
+    Friend Shared Property DataLength As Integer = 48
+    Friend Shared Property DataType As Integer = 49
     Friend Shared Property bdo As Integer = 50
     Friend Shared Property bdq As Integer = 51
     Friend Shared Property bdr As Integer = 52
