@@ -16,7 +16,7 @@ Partial Friend NotInheritable Class TableElement : Inherits ElementBase
     End Sub
 
     ''' <summary>
-    ''' Parse must run before FilterTableNo reads Globals for a bdo property.
+    ''' Parse must run before FilterTableNo reads Globals for a LinkTable property.
     ''' </summary>
     Public Overrides Sub Parse(parser As Parser)
         Globals = parser.ActiveParseObject.Globals
@@ -29,9 +29,9 @@ Partial Friend NotInheritable Class TableElement : Inherits ElementBase
     Public Overrides Function FilterTableNo() As Integer
         Dim result As Integer
         Dim currentIndent = Indent
-        Dim prop = GetPropertyByPropertyType(PropertyType.bdo)
+        Dim prop = GetPropertyByPropertyType(PropertyType.LinkTable)
 
-        ' Without bdo, the table comes from the nearest earlier sibling one indent level up that
+        ' Without LinkTable, the table comes from the nearest earlier sibling one indent level up that
         ' has a table number.
         If IsNothing(prop) Then
             For Each element As TableElement In Parent.Elements.OfType(Of TableElement)()

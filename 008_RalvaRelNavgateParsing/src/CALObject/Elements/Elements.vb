@@ -96,7 +96,7 @@ Partial Public NotInheritable Class ElementQueryElement
     Public ReadOnly Property DataItemTableNo() As Integer
         Get
             If _DataItemTable Is Nothing Then
-                Dim dataitem As IProperty = GetPropertyByPropertyType(PropertyType.bdr)
+                Dim dataitem As IProperty = GetPropertyByPropertyType(PropertyType.DataItemTable)
                 If Not dataitem Is Nothing Then
                     Dim prop As TableReferenceProperty = CType(dataitem, TableReferenceProperty)
                     _DataItemTable = prop.TableNo

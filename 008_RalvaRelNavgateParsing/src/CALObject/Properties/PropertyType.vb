@@ -63,9 +63,9 @@ Public NotInheritable Class PropertyType
     Friend Shared Property bdd As Integer = 47
     Friend Shared Property DataLength As Integer = 48
     Friend Shared Property DataType As Integer = 49
-    Friend Shared Property bdo As Integer = 50
+    Friend Shared Property LinkTable As Integer = 50
     Friend Shared Property bdq As Integer = 51
-    Friend Shared Property bdr As Integer = 52
+    Friend Shared Property DataItemTable As Integer = 52
     Friend Shared Property cYP As Integer = 53
     Friend Shared Property dxh As Integer = 54
     Friend Shared Property emP As Integer = 55
