@@ -8,7 +8,7 @@ Namespace Global.___codefort
 
 		Friend Overrides Property PropertyGridValue() As Object
 			Get
-				Dim tableNo As Integer = aay()
+				Dim tableNo As Integer = GridValueObjectType()
 				If tableNo <> 0 Then
 					If IsNumeric(Text) Then
 						Return ReferenceManager.GetObjectName(tableNo, CInt(Text))

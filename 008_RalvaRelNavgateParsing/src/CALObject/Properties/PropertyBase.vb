@@ -227,7 +227,7 @@ Public MustInherit Class PropertyBase
     ''' The object type whose name stands for a numeric grid value, taken from the value kind of
     ''' the property; 0 when the value is no object number.
     ''' </summary>
-    Protected Function aay() As Integer
+    Protected Function GridValueObjectType() As Integer
         Dim definition As PropertyDefinition = PropertyType.GetById(PropertyId)
         If definition Is Nothing Then
             Return 0
