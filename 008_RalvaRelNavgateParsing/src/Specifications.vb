@@ -518,7 +518,7 @@ Partial Public NotInheritable Class Specifications
             upperValues.Add(value.ToUpper())
         Next
         PropertyType.GetById(propertyId).Options = values
-        PropertyType.GetById(propertyId).DX = upperValues
+        PropertyType.GetById(propertyId).UpperOptions = upperValues
     End Sub
 #End Region
 #Region "System Functions"

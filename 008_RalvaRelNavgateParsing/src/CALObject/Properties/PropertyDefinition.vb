@@ -11,7 +11,7 @@ Public NotInheritable Class PropertyDefinition
     Public Property Sections As CALObject.Sections.SectionDefinitions = New CALObject.Sections.SectionDefinitions
     Public Property Options As System.Collections.Specialized.StringCollection
     ''' <summary>   Options in upper case, for comparison.   </summary>
-    Public Property DX As System.Collections.Specialized.StringCollection
+    Public Property UpperOptions As System.Collections.Specialized.StringCollection
 
     Public Sub New(id2 As Integer, name2 As String)
         Id = id2
