@@ -34,17 +34,17 @@ Public NotInheritable Class PropReader
 		End Set
 	End Property
 
-	Private Property CO As Location
+	Private Property CurrentLocation As Location
 		Get
-			Return _currentoffset
+			Return _currentlocation
 		End Get
 		Set
-			_currentoffset = Value
+			_currentlocation = Value
 		End Set
 	End Property
 
 	Dim _startlocation As Location
-	Dim _currentoffset As New Location(New Position(0, 0), 0)
+	Dim _currentlocation As New Location(New Position(0, 0), 0)
 
 	Sub New(text As String, startlocation2 As Location)
 
@@ -118,8 +118,8 @@ Public NotInheritable Class PropReader
 
 	Public ReadOnly Property Location As Location
 		Get
-			Me.CO = New Location(Me.Position, Me.OffSet) + Me.StartLocation
-			Return Me.CO
+			Me.CurrentLocation = New Location(Me.Position, Me.OffSet) + Me.StartLocation
+			Return Me.CurrentLocation
 		End Get
 	End Property
 
