@@ -5,7 +5,7 @@ Namespace CALObject.Properties
 Public NotInheritable Class PropReader
 
 	Private _CALCode As Byte()
-	Private _cp As Integer
+	Private _codeLength As Integer
 
 	Private Property CALCode As Byte()
 		Get
@@ -16,12 +16,12 @@ Public NotInheritable Class PropReader
 		End Set
 	End Property
 
-	Private Property CP As Integer
+	Private Property CodeLength As Integer
 		Get
-			Return _cp
+			Return _codeLength
 		End Get
 		Set
-			_cp = Value
+			_codeLength = Value
 		End Set
 	End Property
 
@@ -49,7 +49,7 @@ Public NotInheritable Class PropReader
 	Sub New(text As String, startlocation2 As Location)
 
 		Me.CALCode = MyModule.Encoding.GetBytes(text)
-		Me.CP = Me.CALCode.Length
+		Me.CodeLength = Me.CALCode.Length
 		' A property added in the grid has no start yet: its locations count from the start of its text.
 		Me.StartLocation = If(startlocation2, New Location)
 
@@ -60,7 +60,7 @@ Public NotInheritable Class PropReader
 
 	Public ReadOnly Property Eos As Boolean
 		Get
-			Return Me.OffSet >= Me.CP
+			Return Me.OffSet >= Me.CodeLength
 		End Get
 	End Property
 
@@ -81,7 +81,7 @@ Public NotInheritable Class PropReader
 				'Line change 1.
 				If Me.CALCode(Me._offset) = 13 Then
 
-					If Me._offset + 1 < Me.CP AndAlso Me.CALCode(Me._offset + 1) = 10 Then
+					If Me._offset + 1 < Me.CodeLength AndAlso Me.CALCode(Me._offset + 1) = 10 Then
 						Me.LineOffSet = Me._offset + 2
 					Else
 						Me.LineOffSet = Me._offset + 1
@@ -187,7 +187,7 @@ Public NotInheritable Class PropReader
 	Private Function IsSingleAt(ByRef e As Integer) As Boolean
 
 		If Me.Eos Then Return False
-		If Me.OffSet + 1 = Me.CP Then Return Me.CALCode(Me.OffSet) = e
+		If Me.OffSet + 1 = Me.CodeLength Then Return Me.CALCode(Me.OffSet) = e
 
 		Return Me.CALCode(Me.OffSet) = e And Not Me.CALCode(Me.OffSet + 1) = e
 
