@@ -99,7 +99,7 @@ Namespace CALObject
             Dim previousIsOperator As Boolean = True
             If reader.ActiveCharacter = BS_Filter Then
                 reader.OffSet += 1
-                Return reader.Read2(34)
+                Return reader.ReadQuoted(34)
             End If
             startValue = reader.OffSet
             Do

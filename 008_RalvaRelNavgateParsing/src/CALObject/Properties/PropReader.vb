@@ -129,7 +129,7 @@ Public NotInheritable Class PropReader
 
 		If Me.IsAt({escapeCharacter}) Then
 			Me.OffSet += 1
-			result = Me.Read2(escapeCharacter)
+			result = Me.ReadQuoted(escapeCharacter)
 		Else
 			result = Me.ReadTill(stopCharacter)
 		End If
@@ -144,7 +144,7 @@ Public NotInheritable Class PropReader
 
 		If Me.IsAt({escapeCharacter}) Then
 			Me.OffSet += 1
-			result = Me.Read2(escapeCharacter)
+			result = Me.ReadQuoted(escapeCharacter)
 		Else
 			result = Me.ReadTill(stopCharacter, stopCharacter2)
 		End If
@@ -159,7 +159,7 @@ Public NotInheritable Class PropReader
 
 		If Me.IsAt({escapeCharacter}) Then
 			Me.OffSet += 1
-			result = Me.Read2(escapeCharacter)
+			result = Me.ReadQuoted(escapeCharacter)
 		Else
 			result = Me.ReadTill(stopCharacter, stopCharacter2, stopcharacter3)
 		End If
@@ -228,7 +228,7 @@ Public NotInheritable Class PropReader
 
 	End Function
 
-	Public Function Read2(ByRef stopCharacter As Integer) As String
+	Public Function ReadQuoted(ByRef stopCharacter As Integer) As String
 
 		Dim cp As Integer = Me.OffSet
 
@@ -243,9 +243,7 @@ Public NotInheritable Class PropReader
 
 		Me.OffSet += 1
 
-		Dim x = Replace(Me.BaMid(cp, Me.OffSet - cp - 1), stopCharacter.AsChar & stopCharacter.AsChar, stopCharacter.AsChar)
-
-		Return x
+		Return Replace(Me.BaMid(cp, Me.OffSet - cp - 1), stopCharacter.AsChar & stopCharacter.AsChar, stopCharacter.AsChar)
 
 	End Function
 
