@@ -67,7 +67,7 @@ Public NotInheritable Class PropertyGridItemProperty
             _propertyId = value
             DisplayName = PropertyType.GetById(value).Name
             PropertyValueType = PropertyType.GetById(value).PropertyValueType
-            ValueType = PropertyFunctions.PropertyValueType2(value)
+            ValueType = PropertyFunctions.PropertyGridValueType(value)
 
             ' Code values cannot be typed into the grid.
             If PropertyValueType = PropertyValueType.Code Then

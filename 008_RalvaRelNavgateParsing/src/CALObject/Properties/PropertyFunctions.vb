@@ -9,7 +9,7 @@ Public NotInheritable Class PropertyFunctions
     End Function
 
     ''' <summary>   The type of the value the property grid edits: Boolean for yes/no properties, else String.   </summary>
-    Public Shared Function PropertyValueType2(propertyId As Integer) As Type
+    Public Shared Function PropertyGridValueType(propertyId As Integer) As Type
         If PropertyType.GetById(propertyId).PropertyValueType = PropertyValueType.YesNo Then
             Return GetType(Boolean)
         End If
