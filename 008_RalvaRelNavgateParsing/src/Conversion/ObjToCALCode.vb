@@ -116,7 +116,7 @@ Namespace Conversion
         ''' columns of its sequence, then its other properties from the column the definition
         ''' gives, then "}".
         ''' </summary>
-        Public Shared Sub AddElement2(cb As CodeBuilder, section As ISection, element As IElement)
+        Public Shared Sub AddElement(cb As CodeBuilder, section As ISection, element As IElement)
             Dim definition As ElementDefinition = element.ElementDefinition
             Dim sectionStartPos As Integer = DirectCast(section, SectionBase).StartPos
             Dim column As Integer = definition.PropertiesPosition(sectionStartPos)
@@ -191,7 +191,7 @@ Namespace Conversion
             cb.Code.AppendLine(Space(startPos) & "{")
             For Each element As IElement In section.Elements
                 cb.Code.Append(Space(startPos + 2))
-                AddElement2(cb, section, element)
+                AddElement(cb, section, element)
                 cb.Code.AppendLine()
             Next
             cb.Code.AppendLine(Space(startPos) & "}")

@@ -40,7 +40,7 @@ Partial Friend NotInheritable Class CalFileWriter
     Private Sub AddElements(section As CALObject.Elements.IElementContainer)
         For Each element As CALObject.Elements.IElement In section.Elements
             Me.mBuilder.Append(Space(4))
-            Conversion.ObjToCALCode.AddElement2(Me.CodeBuilder, DirectCast(section, CALObject.Sections.ISection), element)
+            Conversion.ObjToCALCode.AddElement(Me.CodeBuilder, DirectCast(section, CALObject.Sections.ISection), element)
             Me.mBuilder.AppendLine()
         Next
     End Sub

@@ -96,7 +96,7 @@ Namespace CALObject.Elements
             Dim cb As New CodeBuilder
             Dim s As ISection = TryCast(Me.Parent, ISection)
             If s IsNot Nothing Then
-                ObjToCALCode.AddElement2(cb, s, Me)
+                ObjToCALCode.AddElement(cb, s, Me)
             End If
 
             Return cb.Code.ToString
