@@ -25,24 +25,24 @@ Public NotInheritable Class AddElementVariable
         End Get
     End Property
 
-    Private Property CreatedHeader As CALObject.Variables.Variable
+    Private Property CreatedVariable As CALObject.Variables.Variable
 
     Public Overrides Function Execute() As Object
         Dim added As Boolean = False
-        CreatedHeader = New CALObject.Variables.Variable()
-        CreatedHeader.Parent = VariableContainer
-        CreatedHeader.VariableType = VariableType
+        CreatedVariable = New CALObject.Variables.Variable()
+        CreatedVariable.Parent = VariableContainer
+        CreatedVariable.VariableType = VariableType
         If VariableType <> CALObject.Variables.VariableType.ExitValue Then
-            CreatedHeader.Id = NewId(VariableContainer)
-            CreatedHeader.Name = NewName(VariableContainer, String.Format("qZHD" & ChrW(15) & "B", VariableType.ToString()))
+            CreatedVariable.Id = NewId(VariableContainer)
+            CreatedVariable.Name = NewName(VariableContainer, String.Format("qZHD" & ChrW(15) & "B", VariableType.ToString()))
         End If
-        CreatedHeader.Value = New CALObject.Value(CALObject.ValueType.Integer)
+        CreatedVariable.Value = New CALObject.Value(CALObject.ValueType.Integer)
 
         For i As Integer = 0 To VariableContainer.Variables.Count - 1
             If Not added Then
-                If VariableContainer.Variables(i).VariableType = CreatedHeader.VariableType _
+                If VariableContainer.Variables(i).VariableType = CreatedVariable.VariableType _
                     AndAlso VariableContainer.Variables(i).Range.OffsetInRange(Offset) Then
-                    VariableContainer.Variables.Insert(i + 1, CreatedHeader)
+                    VariableContainer.Variables.Insert(i + 1, CreatedVariable)
                     added = True
                 End If
             End If
@@ -51,11 +51,11 @@ Public NotInheritable Class AddElementVariable
         If Not added Then
             For i As Integer = 0 To VariableContainer.Variables.Count
                 If i = VariableContainer.Variables.Count Then
-                    VariableContainer.Variables.Add(CreatedHeader)
+                    VariableContainer.Variables.Add(CreatedVariable)
                 Else
                     Dim varType As CALObject.Variables.VariableType = VariableContainer.Variables(i).VariableType
-                    If varType > CreatedHeader.VariableType Then
-                        VariableContainer.Variables.Insert(i, CreatedHeader)
+                    If varType > CreatedVariable.VariableType Then
+                        VariableContainer.Variables.Insert(i, CreatedVariable)
                         Exit For
                     End If
                 End If
@@ -111,7 +111,7 @@ Public NotInheritable Class AddElementVariable
 
     Public Overrides ReadOnly Property Path As String
         Get
-            Return Navigate.GetPath.VariablePath(CreatedHeader)
+            Return Navigate.GetPath.VariablePath(CreatedVariable)
         End Get
     End Property
 End Class
