@@ -41,7 +41,7 @@ Namespace Conversion
         End Property
 
         Private _iCurrentLine As Integer
-        Private _charLine As Integer
+        Private _lineOffSet As Integer
 
         Friend Property OffSet() As Integer
             Get
@@ -57,13 +57,13 @@ Namespace Conversion
                 Do While value > _currentPos
                     If CALCode(_currentPos) = 13 Then
                         If CALCode(_currentPos + 1) = 10 Then
-                            _charLine = _currentPos + 2
+                            _lineOffSet = _currentPos + 2
                         Else
-                            _charLine = _currentPos + 1
+                            _lineOffSet = _currentPos + 1
                         End If
                         _iCurrentLine += 1
                     ElseIf CALCode(_currentPos) = 10 AndAlso _currentPos > 0 AndAlso CALCode(_currentPos - 1) <> 13 Then
-                        _charLine = _currentPos + 1
+                        _lineOffSet = _currentPos + 1
                         _iCurrentLine += 1
                     End If
                     _currentPos += 1
@@ -71,18 +71,18 @@ Namespace Conversion
             End Set
         End Property
 
-        Private ReadOnly Property EndPosition() As Integer
+        Private ReadOnly Property LineOffSet() As Integer
             Get
-                Return _charLine
+                Return _lineOffSet
             End Get
         End Property
 
         Friend Property Character As Integer
             Get
-                Return OffSet - EndPosition
+                Return OffSet - LineOffSet
             End Get
             Set(value As Integer)
-                OffSet = EndPosition + value
+                OffSet = LineOffSet + value
             End Set
         End Property
 
