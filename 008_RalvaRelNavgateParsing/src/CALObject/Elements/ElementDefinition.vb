@@ -156,7 +156,7 @@ Namespace CALObject.Elements
 		End Function
 
 		Public Function Enabled() As Boolean
-			Return GetPropertyValue(PropertyType.emP).ToString <> StaticInitializer.awo("qP")
+			Return GetPropertyValue(PropertyType.Enabled).ToString <> StaticInitializer.awo("qP")
 		End Function
 
 		Public Overrides Function GetPropertyByPropertyType(propertyId As Integer) As IProperty

@@ -68,7 +68,7 @@ Public NotInheritable Class PropertyType
     Friend Shared Property DataItemTable As Integer = 52
     Friend Shared Property cYP As Integer = 53
     Friend Shared Property dxh As Integer = 54
-    Friend Shared Property emP As Integer = 55
+    Friend Shared Property Enabled As Integer = 55
 #End Region
 
 #Region "Methods"
