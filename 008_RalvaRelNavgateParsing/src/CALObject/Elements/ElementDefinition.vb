@@ -94,7 +94,7 @@ Namespace CALObject.Elements
 		Public Function DataType() As Value
 			Dim parsedType As ValueType
 			Dim result = New Value
-			Dim prop = GetPropertyByPropertyType(PropertyType.bdg)
+			Dim prop = GetPropertyByPropertyType(PropertyType.DataType)
 
 			If Not IsNothing(prop) Then
 				[Enum].TryParse(Of ValueType)(prop.Text, parsedType)
@@ -104,7 +104,7 @@ Namespace CALObject.Elements
 				result = New Value(parsedType)
 			End If
 
-			prop = GetPropertyByPropertyType(PropertyType.bdf)
+			prop = GetPropertyByPropertyType(PropertyType.DataLength)
 
 			' Only numeric text sets a length. Otherwise the Value keeps the length it was
 			' constructed with.
@@ -156,7 +156,7 @@ Namespace CALObject.Elements
 		End Function
 
 		Public Function Enabled() As Boolean
-			Return GetPropertyValue(PropertyType.emP).ToString <> StaticInitializer.awo("qP")
+			Return GetPropertyValue(PropertyType.Enabled).ToString <> StaticInitializer.awo("qP")
 		End Function
 
 		Public Overrides Function GetPropertyByPropertyType(propertyId As Integer) As IProperty
@@ -168,8 +168,8 @@ Namespace CALObject.Elements
 			End Select
 		End Function
 		Private Function DataTypeString() As String
-			Return DataTypeString(GetPropertyByPropertyType(PropertyType.bdg),
-								  GetPropertyByPropertyType(PropertyType.bdf))
+			Return DataTypeString(GetPropertyByPropertyType(PropertyType.DataType),
+								  GetPropertyByPropertyType(PropertyType.DataLength))
 		End Function
 		Private Shared Function DataTypeString(type As IProperty, length As IProperty) As String
 			Dim withLength As Boolean

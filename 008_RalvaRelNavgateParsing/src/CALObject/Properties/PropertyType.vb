@@ -61,14 +61,14 @@ Public NotInheritable Class PropertyType
     Friend Shared Property bcy As Integer = 45
     Friend Shared Property bcZ As Integer = 46
     Friend Shared Property bdd As Integer = 47
-    Friend Shared Property bdf As Integer = 48
-    Friend Shared Property bdg As Integer = 49
-    Friend Shared Property bdo As Integer = 50
+    Friend Shared Property DataLength As Integer = 48
+    Friend Shared Property DataType As Integer = 49
+    Friend Shared Property LinkTable As Integer = 50
     Friend Shared Property bdq As Integer = 51
-    Friend Shared Property bdr As Integer = 52
+    Friend Shared Property DataItemTable As Integer = 52
     Friend Shared Property cYP As Integer = 53
     Friend Shared Property dxh As Integer = 54
-    Friend Shared Property emP As Integer = 55
+    Friend Shared Property Enabled As Integer = 55
 #End Region
 
 #Region "Methods"
