@@ -128,7 +128,7 @@ Namespace Identification
         ''' <summary>
         ''' Binds the loop variable of a for statement.
         ''' </summary>
-        Friend Shared Sub ajo(cu As CompileUnit, token As IToken)
+        Friend Shared Sub AssignLoopVariable(cu As CompileUnit, token As IToken)
             If token.Id = TokenId.Identifier Then Assign(cu, token)
         End Sub
 

@@ -75,7 +75,7 @@ Namespace Compiler.SyntaxNodes
             Select Case _state
 
                 Case STT_FOR_VARIABLE
-                    Identifier.ajo(CompileUnit, token)
+                    Identifier.AssignLoopVariable(CompileUnit, token)
 
                 Case STT_FOR_ASSIGN
                     If token.Id = TokenId.Assignment Then

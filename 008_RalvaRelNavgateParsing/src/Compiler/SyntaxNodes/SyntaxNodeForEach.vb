@@ -70,7 +70,7 @@ Namespace Compiler.SyntaxNodes
             Select Case _state
 
                 Case STT_FOR_EACH
-                    Identifier.ajo(CompileUnit, token)
+                    Identifier.AssignLoopVariable(CompileUnit, token)
 
                 Case STT_FOR_EACH_IN
 
