@@ -18,11 +18,11 @@ Namespace ObjectTree
         ''' startOffset to endOffset: a node only when none of its overlapping descendants was added,
         ''' as the caret takes the container of the innermost node.
         ''' </summary>
-        Friend Sub akz(startOffset As Integer, endOffset As Integer, nodes As Collection(Of ObjectNodeBase))
+        Friend Sub CollectNodesInRange(startOffset As Integer, endOffset As Integer, nodes As Collection(Of ObjectNodeBase))
             For Each child As ObjectNodeBase In Children
                 If child.StartOffset <= endOffset AndAlso child.EndOffset >= startOffset Then
                     Dim count As Integer = nodes.Count
-                    child.akz(startOffset, endOffset, nodes)
+                    child.CollectNodesInRange(startOffset, endOffset, nodes)
                     If nodes.Count = count AndAlso child.PropertyContainer IsNot Nothing Then nodes.Add(child)
                 End If
             Next

@@ -302,7 +302,7 @@ Namespace Parsing
                 ' A real selection collects the container of every node gathered for the range,
                 ' skipping nodes without one.
                 Dim ObjectNodes As New Collection(Of ObjectNodeBase)
-                Me.ObjectTree.akz(startOffset, endOffset, ObjectNodes)
+                Me.ObjectTree.CollectNodesInRange(startOffset, endOffset, ObjectNodes)
                 For Each Node In ObjectNodes
                     If Not IsNothing(Node.PropertyContainer) Then
                         Containers.Add(Node.PropertyContainer)
