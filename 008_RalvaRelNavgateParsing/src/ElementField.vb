@@ -63,7 +63,7 @@ Friend NotInheritable Class FormLinkElement : Inherits ElementBase
         If Not IsNothing(prop) Then
             ' The bcS property must be an ObjectProperty, or CType throws.
             Dim objectProp As ObjectProperty = CType(prop, ObjectProperty)
-            Return ReferenceManager.ResolveFieldNo(objectProp.ObjectType, objectProp.ObjectNo)
+            Return ReferenceManager.ResolveTableNo(objectProp.ObjectType, objectProp.ObjectNo)
         End If
 
         prop = GetPropertyByPropertyType(PropertyType.bcL)
@@ -71,7 +71,7 @@ Friend NotInheritable Class FormLinkElement : Inherits ElementBase
         If Not IsNothing(prop) Then
             Dim refId As FormNoProperty = CType(prop, FormNoProperty)
             ' The form number is always resolved as a Form object.
-            Return ReferenceManager.ResolveFieldNo(ObjectType.Form, refId.FormNo)
+            Return ReferenceManager.ResolveTableNo(ObjectType.Form, refId.FormNo)
         End If
 
         Return MyBase.RelatedTableNo()
@@ -90,7 +90,7 @@ Friend NotInheritable Class ObjectLinkElement : Inherits ElementBase
         If IsNothing(cp) Then Return MyBase.RelatedTableNo()
 
         Dim aucCp As ObjectProperty = CType(cp, ObjectProperty)
-        Return ReferenceManager.ResolveFieldNo(aucCp.ObjectType, aucCp.ObjectNo)
+        Return ReferenceManager.ResolveTableNo(aucCp.ObjectType, aucCp.ObjectNo)
     End Function
 
 End Class

@@ -15,6 +15,6 @@ Friend NotInheritable Class RelatedTableElement
             Return MyBase.RelatedTableNo()
         End If
         Dim sourceExpressionObj As ObjectProperty = CType(retval, ObjectProperty)
-        Return References.ReferenceManager.ResolveFieldNo(sourceExpressionObj.ObjectType, sourceExpressionObj.ObjectNo)
+        Return References.ReferenceManager.ResolveTableNo(sourceExpressionObj.ObjectType, sourceExpressionObj.ObjectNo)
     End Function
 End Class

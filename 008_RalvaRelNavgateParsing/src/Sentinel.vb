@@ -24,7 +24,7 @@ Friend NotInheritable Class Sentinel
         parser.Ready = Not Settings.Parsing
         Dim active As ParseObject = parser.ActiveParseObject
         Dim globals As Instances = active.Globals
-        active.Bg = ReferenceManager.ResolveFieldNo(obj.ObjectType, obj.ObjectNo)
+        active.Bg = ReferenceManager.ResolveTableNo(obj.ObjectType, obj.ObjectNo)
         active.Depth = active.Bg
         For Each var As Variable In obj.Variables
             Add(globals, var.Name, ObjectEntities.ToEntity(obj, var))

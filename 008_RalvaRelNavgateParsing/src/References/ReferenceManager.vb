@@ -59,7 +59,7 @@ Namespace References
                 ' table's fields and keys can be looked up.
                 If refItem.IsExternal Then
 
-                    Dim tableNo As Integer = ResolveFieldNo(refItem.ObjectType, objno)
+                    Dim tableNo As Integer = ResolveTableNo(refItem.ObjectType, objno)
                     If tableNo <> 0 Then ReferenceBox.UpdateReferenceObject(RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table, tableNo)
 
                 End If
@@ -244,7 +244,7 @@ Namespace References
         ''' Returns the table number behind an object. A table returns its own number, and a missing
         ''' entry returns 0.
         ''' </summary>
-        Friend Shared Function ResolveFieldNo(objectType As Integer, objectNo As Integer) As Integer
+        Friend Shared Function ResolveTableNo(objectType As Integer, objectNo As Integer) As Integer
 
             If objectType = RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table Then Return objectNo
 

@@ -245,7 +245,7 @@ Friend NotInheritable Class PageLinkElement
 
         If relationProp IsNot Nothing Then
             Dim op As PageNoProperty = DirectCast(relationProp, PageNoProperty)
-            Return ReferenceManager.ResolveFieldNo(ObjectType.Page, op.PageNo)
+            Return ReferenceManager.ResolveTableNo(ObjectType.Page, op.PageNo)
         End If
 
         ' Else return calling tables tableno
