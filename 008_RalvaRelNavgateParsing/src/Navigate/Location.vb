@@ -9,10 +9,10 @@ Namespace Navigate
             Me.Offset = 0
         End Sub
 
-        Public Sub New(position2 As Position,
-                       offset2 As Integer)
-            Me.Position = position2
-            Me.Offset = offset2
+        Public Sub New(position As Position,
+                       offset As Integer)
+            Me.Position = position
+            Me.Offset = offset
         End Sub
 
         Public Shared Operator +(location1 As Location, int As Integer) As Location

@@ -5,22 +5,22 @@ Namespace Navigate
         Public Property ObjectNo As Integer
         Public Property Position As Position
 
-        Public Sub New(objectType2 As Integer,
-                       objectNo2 As Integer,
-                       location1 As Location)
-            Me.ObjectType = objectType2
-            Me.ObjectNo = objectNo2
-            If location1 IsNot Nothing Then
-                Me.Position = location1.Position
+        Public Sub New(objectType As Integer,
+                       objectNo As Integer,
+                       location As Location)
+            Me.ObjectType = objectType
+            Me.ObjectNo = objectNo
+            If location IsNot Nothing Then
+                Me.Position = location.Position
             End If
         End Sub
 
-        Public Sub New(objectType2 As Integer,
-                       objectNo2 As Integer,
-                       position2 As Position)
-            Me.ObjectType = objectType2
-            Me.ObjectNo = objectNo2
-            Me.Position = position2
+        Public Sub New(objectType As Integer,
+                       objectNo As Integer,
+                       position As Position)
+            Me.ObjectType = objectType
+            Me.ObjectNo = objectNo
+            Me.Position = position
         End Sub
 
     End Class

@@ -2,14 +2,14 @@ Namespace Navigate
 
     Public NotInheritable Class Position
 
-        Public Sub New(line2 As Integer, character2 As Integer)
-            Me.Line = line2
-            Me.Character = character2
+        Public Sub New(line As Integer, character As Integer)
+            Me.Line = line
+            Me.Character = character
         End Sub
 
-        Public Sub New(position2 As Position)
-            Me.Line = position2.Line
-            Me.Character = position2.Character
+        Public Sub New(position As Position)
+            Me.Line = position.Line
+            Me.Character = position.Character
         End Sub
 
         Public Overrides Function ToString() As String

@@ -8,9 +8,9 @@ Namespace Navigate
         End Sub
 
 
-        Public Sub New(fromLocation2 As Location, tillLocation2 As Location)
-            Me.StartLocation = fromLocation2
-            Me.EndLocation = tillLocation2
+        Public Sub New(startLocation As Location, endLocation As Location)
+            Me.StartLocation = startLocation
+            Me.EndLocation = endLocation
         End Sub
 
         Public Function OffsetInRange(offset As Integer) As Boolean
