@@ -12,13 +12,13 @@ Public NotInheritable Class Parameter
 
     End Sub
 
-    Public Sub New(value2 As Value)
-        Me.Value = value2
+    Public Sub New(value As Value)
+        Me.Value = value
         Me.Repeat = RepeatableType.One
     End Sub
 
-    Public Sub New(value2 As Value, isOptional As Boolean)
-        Me.Value = value2
+    Public Sub New(value As Value, isOptional As Boolean)
+        Me.Value = value
 
         If isOptional Then
             Me.Repeat = RepeatableType.Optional
@@ -27,8 +27,8 @@ Public NotInheritable Class Parameter
         End If
     End Sub
 
-    Public Sub New(value2 As Value, isOptional As Boolean, variable2 As Boolean)
-        Me.Value = value2
+    Public Sub New(value As Value, isOptional As Boolean, variable As Boolean)
+        Me.Value = value
 
         If isOptional Then
             Me.Repeat = RepeatableType.Optional
@@ -36,18 +36,18 @@ Public NotInheritable Class Parameter
             Me.Repeat = RepeatableType.One
         End If
 
-        Me.Variable = variable2
+        Me.Variable = variable
     End Sub
 
-    Public Sub New(value2 As Value, repeatableType2 As RepeatableType)
-        Me.Value = value2
-        Me.Repeat = repeatableType2
+    Public Sub New(value As Value, repeatableType As RepeatableType)
+        Me.Value = value
+        Me.Repeat = repeatableType
     End Sub
 
-    Public Sub New(value2 As Value, repeatableType2 As RepeatableType, variable2 As Boolean)
-        Me.Value = value2
-        Me.Repeat = repeatableType2
-        Me.Variable = variable2
+    Public Sub New(value As Value, repeatableType As RepeatableType, variable As Boolean)
+        Me.Value = value
+        Me.Repeat = repeatableType
+        Me.Variable = variable
     End Sub
 
     Public Function ParameterDescription(firstParameter As Boolean) As String

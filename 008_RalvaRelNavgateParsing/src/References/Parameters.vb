@@ -54,14 +54,14 @@ Public NotInheritable Class Parameters
             ParameterList.Add(paramItems(n))
         Next
     End Sub
-    Public Sub AddParameter(name As String, value As CALObject.Value, repeatableType As RepeatableType, variable2 As Boolean)
+    Public Sub AddParameter(name As String, value As CALObject.Value, repeatableType As RepeatableType, variable As Boolean)
 
         Dim parm As New References.Parameter
         With parm
             .Name = name
             .Value = value
             .Repeat = repeatableType
-            .Variable = variable2
+            .Variable = variable
         End With
         Me.ParameterList.Add(parm)
     End Sub
