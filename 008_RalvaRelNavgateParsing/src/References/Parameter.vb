@@ -51,31 +51,31 @@ Public NotInheritable Class Parameter
     End Sub
 
     Public Function ParameterDescription(firstParameter As Boolean) As String
-        Dim strBrSbra As New System.Text.StringBuilder
+        Dim description As New System.Text.StringBuilder
 
         If Me.Repeat = RepeatableType.Optional Or Me.Repeat = RepeatableType.OptionalList Then
             If Not firstParameter Then
-                strBrSbra.Append(ChrW(31))
+                description.Append(ChrW(31))
             End If
 
-            strBrSbra.Append("d")
+            description.Append("d")
         End If
 
         If Not firstParameter Then
-            strBrSbra.Append(ChrW(19) & ChrW(31))
+            description.Append(ChrW(19) & ChrW(31))
         End If
 
-        strBrSbra.Append(Me.ToString)
+        description.Append(Me.ToString)
 
         If Me.Repeat = RepeatableType.Optional Then
-            strBrSbra.Append("b")
+            description.Append("b")
         End If
 
         If Me.Repeat = RepeatableType.OptionalList Then
-            strBrSbra.Append("")
+            description.Append("")
         End If
 
-        Return strBrSbra.ToString
+        Return description.ToString
 
     End Function
 
