@@ -6,14 +6,14 @@ Public NotInheritable Class Parameters
     Property RecordIdPossible As Boolean
     Friend Function Description() As String
         Dim sb As New Text.StringBuilder
-        ' Only the first parameter is described with count True; every later one gets False.
-        Dim count As Boolean = True
+        ' Only the first parameter is described with firstParameter True; every later one gets False.
+        Dim firstParameter As Boolean = True
         If ParameterList.Count > 0 Then
             sb.Append(vbTab)
             For Each par In ParameterList
-                sb.Append(par.ParameterDescription(count))
+                sb.Append(par.ParameterDescription(firstParameter))
 
-                count = False
+                firstParameter = False
             Next
             sb.Append(vbTab)
         End If
