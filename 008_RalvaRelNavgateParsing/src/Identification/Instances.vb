@@ -12,10 +12,10 @@ Public NotInheritable Class Instances
 
     Friend Property AlternateInstances As New Dictionary(Of String, Instance)
 
-    Friend Sub AddInstance(ByVal Name As String, ByVal EntityNo As Integer, ByVal AnchorNo As Integer)
+    Friend Sub AddInstance(ByVal Name As String, ByVal ObjectType As Integer, ByVal ObjectNo As Integer)
         Dim tInst As New Instance
         With tInst
-            .Entity = ReferenceManager.GetObjectSnapshot(EntityNo, AnchorNo)
+            .Entity = ReferenceManager.GetObjectSnapshot(ObjectType, ObjectNo)
             .Name = Name
         End With
         KeyedInstances.Add(tInst.Name.ToUpper, tInst)
