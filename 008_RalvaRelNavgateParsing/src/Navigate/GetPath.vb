@@ -22,11 +22,11 @@ Partial Public NotInheritable Class GetPath
         Return ContainerPath(CurObj.Parent) & ".o" & CurObj.Parent.Properties.IndexOf(CurObj)
     End Function
 
-    Friend Shared Function ProcedurePath(cureObj As CALObject.Procedure) As String
-        If cureObj.ParentProperty IsNot Nothing Then
-            Return PropertyPath(cureObj.ParentProperty)
+    Friend Shared Function ProcedurePath(CurObj As CALObject.Procedure) As String
+        If CurObj.ParentProperty IsNot Nothing Then
+            Return PropertyPath(CurObj.ParentProperty)
         End If
-        Return ContainerPath(cureObj.Obj) & ".j" & cureObj.Obj.Procedures.IndexOf(cureObj)
+        Return ContainerPath(CurObj.Obj) & ".j" & CurObj.Obj.Procedures.IndexOf(CurObj)
     End Function
 
     Friend Shared Function VariablePath(CurObj As CALObject.Variables.Variable) As String

@@ -26,7 +26,7 @@ Namespace ObjectTree
             Get
                 Return Nothing
             End Get
-            Set(value2 As CALObject.Properties.IPropertyContainer)
+            Set(value As CALObject.Properties.IPropertyContainer)
                 'Do nothing
             End Set
         End Property
