@@ -15,8 +15,8 @@ Partial Public NotInheritable Class GetReferences
     ''' References and Files are never cleared, so a second call on the same instance adds to the
     ''' first call's results.
     ''' </summary>
-    Public Function CollectReferences(obj2 As Obj) As Collection(Of Reference)
-        Me.Obj = obj2
+    Public Function CollectReferences(obj As Obj) As Collection(Of Reference)
+        Me.Obj = obj
         ProcessObject()
         Return References
     End Function
@@ -31,10 +31,10 @@ Partial Public NotInheritable Class GetReferences
         End If
         Me.ProcessProcedures(Obj)
     End Sub
-    Private Sub ProcessProperties(ByVal elementContainer As IPropertyContainer)
-        If elementContainer IsNot Nothing Then
-            If elementContainer.Properties IsNot Nothing Then
-                For Each prop In elementContainer.Properties
+    Private Sub ProcessProperties(ByVal container As IPropertyContainer)
+        If container IsNot Nothing Then
+            If container.Properties IsNot Nothing Then
+                For Each prop In container.Properties
                     ' Trigger properties are cast to PropertyProcedure and Container properties to
                     ' ISectionContainer; a property of another type there throws
                     ' InvalidCastException.
@@ -50,11 +50,11 @@ Partial Public NotInheritable Class GetReferences
             End If
         End If
     End Sub
-    Private Sub ProcessSections(ByVal aspects As ISectionContainer)
-        If aspects IsNot Nothing Then
-            If aspects.Sections IsNot Nothing Then
+    Private Sub ProcessSections(ByVal container As ISectionContainer)
+        If container IsNot Nothing Then
+            If container.Sections IsNot Nothing Then
                 ' Every section is cast to SectionBase, so any other section type throws here.
-                For Each section As SectionBase In aspects.Sections
+                For Each section As SectionBase In container.Sections
                     Me.AddSection(section)
                 Next
             End If
@@ -63,9 +63,9 @@ Partial Public NotInheritable Class GetReferences
     Private Sub AddSection(section As IElementContainer)
         Me.AddElements(section)
     End Sub
-    Private Sub ProcessElement(ByVal parent As IElement)
-        Me.ProcessProperties(parent)
-        Me.ProcessSections(parent)
+    Private Sub ProcessElement(ByVal element As IElement)
+        Me.ProcessProperties(element)
+        Me.ProcessSections(element)
     End Sub
     Private Sub ProcessProcedure(procedureProperty As PropertyProcedure)
         If procedureProperty.Procedure IsNot Nothing Then
@@ -83,10 +83,10 @@ Partial Public NotInheritable Class GetReferences
             Next
         End If
     End Sub
-    Private Sub ProcessProcedures(ByVal proc As Obj)
+    Private Sub ProcessProcedures(ByVal obj As Obj)
         ' Procedures must not be Nothing, unlike Variables, which is checked before use.
-        If proc.Procedures.Count > 0 Then
-            For Each item In proc.Procedures
+        If obj.Procedures.Count > 0 Then
+            For Each item In obj.Procedures
                 Me.ProcessProcedureVariables(item)
             Next
         End If
