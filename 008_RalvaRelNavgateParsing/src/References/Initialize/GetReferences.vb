@@ -77,7 +77,7 @@ Partial Public NotInheritable Class GetReferences
             For Each item In variableList
                 ' Only value types 1 through 19 are saved as references; 0 and 20 upward are
                 ' skipped.
-                If item.Value.ValueType > 0 And item.Value.ValueType < 20 Then
+                If item.Value.ValueType > ValueType.None And item.Value.ValueType < ValueType.Action Then
                     Me.SaveReference(item.Value.ValueType, item.Value.ObjectNo, "")
                 End If
             Next
