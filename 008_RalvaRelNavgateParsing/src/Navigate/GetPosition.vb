@@ -27,7 +27,7 @@ Namespace Navigate
                 Return GetPosition.Position(calObject.Procedures(ix), subPath)
             End If
             If elementName = "i" Then
-                Return GetPosition.Position(CType(calObject.Variables(ix), IPropertyContainer), subPath)
+                Return GetPosition.Position(calObject.Variables(ix), subPath)
             End If
             Return Nothing
         End Function
@@ -44,7 +44,7 @@ Namespace Navigate
             SplitPath(path, elementName, ix, subPath)
             If elementName = "i" Then
                 Dim propertyProcedure = CType(prop, PropertyProcedure)
-                Return Position(CType(propertyProcedure.Procedure.Variables(ix), IPropertyContainer), subPath)
+                Return Position(propertyProcedure.Procedure.Variables(ix), subPath)
             End If
             If elementName = "l" Then
                 Dim propertyContainer = CType(prop, PropertyContainer)
@@ -105,7 +105,7 @@ Namespace Navigate
                 Return GetPosition.Position(calProcedure.Properties(variableIx), subPath)
             End If
             If variableName = "i" Then
-                Return Position(CType(calProcedure.Variables(variableIx), IPropertyContainer), subPath)
+                Return Position(calProcedure.Variables(variableIx), subPath)
             End If
             Return Nothing
         End Function
