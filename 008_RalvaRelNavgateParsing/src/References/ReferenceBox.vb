@@ -177,9 +177,9 @@ Public NotInheritable Class ReferenceBox
         If Settings.ObjectCache <> -1 Then
 
             Dim used As Long = GC.GetTotalMemory(False)
-            Dim link As Long = CLng(Settings.ObjectCache) * 1024 * 1024
+            Dim limit As Long = CLng(Settings.ObjectCache) * 1024 * 1024
 
-            If used > link Then
+            If used > limit Then
                 ClearCache()
                 GC.Collect()
             End If

@@ -154,13 +154,13 @@ Namespace References
 
             If tableNo = Nothing Then Return Nothing
 
-            Dim bl As ObjectEntity = GetObjectSnapshot(RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table, tableNo)
+            Dim table As ObjectEntity = GetObjectSnapshot(RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table, tableNo)
 
-            If bl.Members Is Nothing Then Return Nothing
+            If table.Members Is Nothing Then Return Nothing
 
             ' First pass takes an exact case-insensitive name match or, for numeric input, a field
             ' id match. These beat any prefix match.
-            For Each en In bl.Members.Items.Values
+            For Each en In table.Members.Items.Values
 
                 If en.EntityType = Entities.EntityType.Field Then
 
@@ -186,7 +186,7 @@ Namespace References
             ' Second pass takes the first field whose name starts with the input, so "Cust" can
             ' return "Customer No.". With several candidates, the winner depends on the order of
             ' Members.Items.
-            For Each en In bl.Members.Items.Values
+            For Each en In table.Members.Items.Values
 
                 If en.EntityType = Entities.EntityType.Field AndAlso Left(en.Name, length).ToUpper = fieldname.ToUpper Then
 
@@ -248,9 +248,9 @@ Namespace References
 
             If objectType = RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table Then Return objectNo
 
-            Dim l As ObjectEntry = ReferenceBox.GetEntry(objectType, objectNo)
-            If Not IsNothing(l) Then
-                Return l.TableNo
+            Dim entry As ObjectEntry = ReferenceBox.GetEntry(objectType, objectNo)
+            If Not IsNothing(entry) Then
+                Return entry.TableNo
             End If
 
             Return Nothing
