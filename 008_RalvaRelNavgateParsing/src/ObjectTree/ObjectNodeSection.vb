@@ -34,9 +34,7 @@ Public NotInheritable Class ObjectNodeSection
 
             ' Both the start and end locations are read without checks. Unlike the property and
             ' variable nodes, a section must have a complete range.
-            Dim offset As Integer = value.Range.StartLocation.Offset
-
-            Me.StartOffset = offset
+            Me.StartOffset = value.Range.StartLocation.Offset
             Me.EndOffset = value.Range.EndLocation.Offset
 
         End Set
