@@ -7,7 +7,7 @@ Namespace References
         ''' rest is numeric, sets objectNo to it (0 when it is no whole number of Integer's range).
         ''' Other input leaves objectNo unchanged.
         ''' </summary>
-        Private Shared Sub SetObjectNoAndQuoteString(objectName As String, ByRef objectNo As Integer)
+        Private Shared Sub SetObjectNoFromQuotedNumber(objectName As String, ByRef objectNo As Integer)
 
             If objectName Is Nothing OrElse objectName.Length < 2 Then Return
             If Not (objectName.StartsWith("""") AndAlso objectName.EndsWith("""")) Then Return

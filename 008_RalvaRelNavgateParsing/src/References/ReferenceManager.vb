@@ -139,7 +139,7 @@ Namespace References
             answer = New InfoRequestEventArgs(InfoRequestType.ObjectNoOfInputName, objectType, objectName)
             objectNo = ParseEvents.ObjectNoOfInputName(answer)
             If answer.DelayedAnswer Then WaitForAnswer = True
-            If objectNo = 0 Then SetObjectNoAndQuoteString(objectName, objectNo)
+            If objectNo = 0 Then SetObjectNoFromQuotedNumber(objectName, objectNo)
             Return objectNo
 
         End Function
