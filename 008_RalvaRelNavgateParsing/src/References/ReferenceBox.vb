@@ -93,7 +93,7 @@ Public NotInheritable Class ReferenceBox
 
         ' Insert the metadata reference object when it is not there yet
         If Not EntriesByKey.ContainsKey(entryKey) Then
-            GetReferenceObjectInsert(objectType, objectNo)
+            InsertEntry(objectType, objectNo)
             Return EntriesByKey.GetOrAdd(entryKey, Function(k) New ObjectEntry(objectType, objectNo))
         End If
 
@@ -136,7 +136,7 @@ Public NotInheritable Class ReferenceBox
     ''' </summary>
     ''' <param name="objectType"></param>
     ''' <param name="objectNo"></param>
-    Private Shared Sub GetReferenceObjectInsert(objectType As Integer, objectNo As Integer)
+    Private Shared Sub InsertEntry(objectType As Integer, objectNo As Integer)
         Try
             Dim entry As New ObjectEntry(objectType, objectNo)
             EntriesByKey.TryAdd(Key(objectType, objectNo), entry)
