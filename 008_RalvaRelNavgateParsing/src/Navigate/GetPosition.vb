@@ -130,24 +130,24 @@ Namespace Navigate
         Private Shared Sub SplitPath(ByVal path As String, _
                               ByRef name As String, _
                               ByRef ix As Integer, _
-                              ByRef elementName As String)
+                              ByRef subPath As String)
             Dim indexOfDot As Integer
             indexOfDot = InStr(path, ".")
             If path = "" Then
                 name = ""
                 ix = 0
-                elementName = ""
+                subPath = ""
                 Exit Sub
             End If
             If indexOfDot = 0 Then
                 name = Left(path, 1)
                 ix = CInt(Mid(path, 2))
-                elementName = ""
+                subPath = ""
                 Exit Sub
             End If
             name = Left(path, 1)
             ix = CInt(Mid(path, 2, indexOfDot - 2))
-            elementName = Mid(path, indexOfDot + 1)
+            subPath = Mid(path, indexOfDot + 1)
         End Sub
 
     End Class
