@@ -27,7 +27,7 @@ Namespace Navigate
                 Return GetPosition.Position(calObject.Procedures(ix), subPath)
             End If
             If elementName = "i" Then
-                Return GetPosition.Position(CType(calObject.Variables(ix), IPropertyContainer), subPath)
+                Return GetPosition.Position(calObject.Variables(ix), subPath)
             End If
             Return Nothing
         End Function
@@ -44,7 +44,7 @@ Namespace Navigate
             SplitPath(path, elementName, ix, subPath)
             If elementName = "i" Then
                 Dim propertyProcedure = CType(prop, PropertyProcedure)
-                Return Position(CType(propertyProcedure.Procedure.Variables(ix), IPropertyContainer), subPath)
+                Return Position(propertyProcedure.Procedure.Variables(ix), subPath)
             End If
             If elementName = "l" Then
                 Dim propertyContainer = CType(prop, PropertyContainer)
@@ -105,7 +105,7 @@ Namespace Navigate
                 Return GetPosition.Position(calProcedure.Properties(variableIx), subPath)
             End If
             If variableName = "i" Then
-                Return Position(CType(calProcedure.Variables(variableIx), IPropertyContainer), subPath)
+                Return Position(calProcedure.Variables(variableIx), subPath)
             End If
             Return Nothing
         End Function
@@ -130,24 +130,24 @@ Namespace Navigate
         Private Shared Sub SplitPath(ByVal path As String, _
                               ByRef name As String, _
                               ByRef ix As Integer, _
-                              ByRef elementName As String)
+                              ByRef subPath As String)
             Dim indexOfDot As Integer
             indexOfDot = InStr(path, ".")
             If path = "" Then
                 name = ""
                 ix = 0
-                elementName = ""
+                subPath = ""
                 Exit Sub
             End If
             If indexOfDot = 0 Then
                 name = Left(path, 1)
                 ix = CInt(Mid(path, 2))
-                elementName = ""
+                subPath = ""
                 Exit Sub
             End If
             name = Left(path, 1)
             ix = CInt(Mid(path, 2, indexOfDot - 2))
-            elementName = Mid(path, indexOfDot + 1)
+            subPath = Mid(path, indexOfDot + 1)
         End Sub
 
     End Class

@@ -12,13 +12,13 @@ Public NotInheritable Class Parameter
 
     End Sub
 
-    Public Sub New(value2 As Value)
-        Me.Value = value2
+    Public Sub New(value As Value)
+        Me.Value = value
         Me.Repeat = RepeatableType.One
     End Sub
 
-    Public Sub New(value2 As Value, isOptional As Boolean)
-        Me.Value = value2
+    Public Sub New(value As Value, isOptional As Boolean)
+        Me.Value = value
 
         If isOptional Then
             Me.Repeat = RepeatableType.Optional
@@ -27,8 +27,8 @@ Public NotInheritable Class Parameter
         End If
     End Sub
 
-    Public Sub New(value2 As Value, isOptional As Boolean, variable2 As Boolean)
-        Me.Value = value2
+    Public Sub New(value As Value, isOptional As Boolean, variable As Boolean)
+        Me.Value = value
 
         If isOptional Then
             Me.Repeat = RepeatableType.Optional
@@ -36,46 +36,46 @@ Public NotInheritable Class Parameter
             Me.Repeat = RepeatableType.One
         End If
 
-        Me.Variable = variable2
+        Me.Variable = variable
     End Sub
 
-    Public Sub New(value2 As Value, repeatableType2 As RepeatableType)
-        Me.Value = value2
-        Me.Repeat = repeatableType2
+    Public Sub New(value As Value, repeatableType As RepeatableType)
+        Me.Value = value
+        Me.Repeat = repeatableType
     End Sub
 
-    Public Sub New(value2 As Value, repeatableType2 As RepeatableType, variable2 As Boolean)
-        Me.Value = value2
-        Me.Repeat = repeatableType2
-        Me.Variable = variable2
+    Public Sub New(value As Value, repeatableType As RepeatableType, variable As Boolean)
+        Me.Value = value
+        Me.Repeat = repeatableType
+        Me.Variable = variable
     End Sub
 
     Public Function ParameterDescription(firstParameter As Boolean) As String
-        Dim strBrSbra As New System.Text.StringBuilder
+        Dim description As New System.Text.StringBuilder
 
         If Me.Repeat = RepeatableType.Optional Or Me.Repeat = RepeatableType.OptionalList Then
             If Not firstParameter Then
-                strBrSbra.Append(ChrW(31))
+                description.Append(ChrW(31))
             End If
 
-            strBrSbra.Append("d")
+            description.Append("d")
         End If
 
         If Not firstParameter Then
-            strBrSbra.Append(ChrW(19) & ChrW(31))
+            description.Append(ChrW(19) & ChrW(31))
         End If
 
-        strBrSbra.Append(Me.ToString)
+        description.Append(Me.ToString)
 
         If Me.Repeat = RepeatableType.Optional Then
-            strBrSbra.Append("b")
+            description.Append("b")
         End If
 
         If Me.Repeat = RepeatableType.OptionalList Then
-            strBrSbra.Append("")
+            description.Append("")
         End If
 
-        Return strBrSbra.ToString
+        Return description.ToString
 
     End Function
 

@@ -93,7 +93,7 @@ Public NotInheritable Class ReferenceBox
 
         ' Insert the metadata reference object when it is not there yet
         If Not EntriesByKey.ContainsKey(entryKey) Then
-            GetReferenceObjectInsert(objectType, objectNo)
+            InsertEntry(objectType, objectNo)
             Return EntriesByKey.GetOrAdd(entryKey, Function(k) New ObjectEntry(objectType, objectNo))
         End If
 
@@ -136,7 +136,7 @@ Public NotInheritable Class ReferenceBox
     ''' </summary>
     ''' <param name="objectType"></param>
     ''' <param name="objectNo"></param>
-    Private Shared Sub GetReferenceObjectInsert(objectType As Integer, objectNo As Integer)
+    Private Shared Sub InsertEntry(objectType As Integer, objectNo As Integer)
         Try
             Dim entry As New ObjectEntry(objectType, objectNo)
             EntriesByKey.TryAdd(Key(objectType, objectNo), entry)
@@ -177,9 +177,9 @@ Public NotInheritable Class ReferenceBox
         If Settings.ObjectCache <> -1 Then
 
             Dim used As Long = GC.GetTotalMemory(False)
-            Dim link As Long = CLng(Settings.ObjectCache) * 1024 * 1024
+            Dim limit As Long = CLng(Settings.ObjectCache) * 1024 * 1024
 
-            If used > link Then
+            If used > limit Then
                 ClearCache()
                 GC.Collect()
             End If

@@ -59,7 +59,7 @@ Namespace References
                 ' table's fields and keys can be looked up.
                 If refItem.IsExternal Then
 
-                    Dim tableNo As Integer = ResolveFieldNo(refItem.ObjectType, objno)
+                    Dim tableNo As Integer = ResolveTableNo(refItem.ObjectType, objno)
                     If tableNo <> 0 Then ReferenceBox.UpdateReferenceObject(RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table, tableNo)
 
                 End If
@@ -139,7 +139,7 @@ Namespace References
             answer = New InfoRequestEventArgs(InfoRequestType.ObjectNoOfInputName, objectType, objectName)
             objectNo = ParseEvents.ObjectNoOfInputName(answer)
             If answer.DelayedAnswer Then WaitForAnswer = True
-            If objectNo = 0 Then SetObjectNoAndQuoteString(objectName, objectNo)
+            If objectNo = 0 Then SetObjectNoFromQuotedNumber(objectName, objectNo)
             Return objectNo
 
         End Function
@@ -154,13 +154,13 @@ Namespace References
 
             If tableNo = Nothing Then Return Nothing
 
-            Dim bl As ObjectEntity = GetObjectSnapshot(RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table, tableNo)
+            Dim table As ObjectEntity = GetObjectSnapshot(RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table, tableNo)
 
-            If bl.Members Is Nothing Then Return Nothing
+            If table.Members Is Nothing Then Return Nothing
 
             ' First pass takes an exact case-insensitive name match or, for numeric input, a field
             ' id match. These beat any prefix match.
-            For Each en In bl.Members.Items.Values
+            For Each en In table.Members.Items.Values
 
                 If en.EntityType = Entities.EntityType.Field Then
 
@@ -186,7 +186,7 @@ Namespace References
             ' Second pass takes the first field whose name starts with the input, so "Cust" can
             ' return "Customer No.". With several candidates, the winner depends on the order of
             ' Members.Items.
-            For Each en In bl.Members.Items.Values
+            For Each en In table.Members.Items.Values
 
                 If en.EntityType = Entities.EntityType.Field AndAlso Left(en.Name, length).ToUpper = fieldname.ToUpper Then
 
@@ -244,13 +244,13 @@ Namespace References
         ''' Returns the table number behind an object. A table returns its own number, and a missing
         ''' entry returns 0.
         ''' </summary>
-        Friend Shared Function ResolveFieldNo(objectType As Integer, objectNo As Integer) As Integer
+        Friend Shared Function ResolveTableNo(objectType As Integer, objectNo As Integer) As Integer
 
             If objectType = RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table Then Return objectNo
 
-            Dim l As ObjectEntry = ReferenceBox.GetEntry(objectType, objectNo)
-            If Not IsNothing(l) Then
-                Return l.TableNo
+            Dim entry As ObjectEntry = ReferenceBox.GetEntry(objectType, objectNo)
+            If Not IsNothing(entry) Then
+                Return entry.TableNo
             End If
 
             Return Nothing

@@ -244,7 +244,7 @@ Friend NotInheritable Class PageLinkElement
 
         If relationProp IsNot Nothing Then
             Dim pageProperty As PageNoProperty = DirectCast(relationProp, PageNoProperty)
-            Return ReferenceManager.ResolveFieldNo(ObjectType.Page, pageProperty.PageNo)
+            Return ReferenceManager.ResolveTableNo(ObjectType.Page, pageProperty.PageNo)
         End If
 
         ' Else return calling tables tableno
