@@ -1,6 +1,4 @@
 Imports System.Collections.ObjectModel
-Imports RalvaRel.Navgate.Parsing
-Namespace Global.___codefort
 
 Partial Friend NotInheritable Class CalFileWriter
 
@@ -48,4 +46,3 @@ Partial Friend NotInheritable Class CalFileWriter
 #End Region
 
 End Class
-End Namespace

@@ -1,4 +1,3 @@
-Imports RalvaRel.Navgate.Parsing
 #Region " Imports "
 
 Imports System.IO
@@ -6,7 +5,6 @@ Imports System.Text
 
 #End Region
 
-Namespace Global.___codefort
 #Region " CalFileWriter "
 
 Partial Friend NotInheritable Class CalFileWriter
@@ -58,4 +56,3 @@ Partial Friend NotInheritable Class CalFileWriter
 
 End Class
 #End Region
-End Namespace

@@ -1,5 +1,3 @@
-Imports RalvaRel.Navgate.Parsing
-Namespace Global.___codefort
     Friend NotInheritable Class ErrorProperty
         Inherits RalvaRel.Navgate.Parsing.CALObject.Properties.PropertyBase
 
@@ -12,4 +10,3 @@ Namespace Global.___codefort
         End Property
     End Class
 
-End Namespace

@@ -1,6 +1,4 @@
-Imports RalvaRel.Navgate.Parsing
 Imports RalvaRel.Navgate.Parsing.References.Entities
-Namespace Global.___codefort
 Partial Friend NotInheritable Class FieldEntry
 
     ''' <summary>
@@ -25,4 +23,3 @@ Partial Friend NotInheritable Class FieldEntry
     End Function
 
 End Class
-End Namespace

@@ -1,7 +1,5 @@
-Imports RalvaRel.Navgate.Parsing
 Imports RalvaRel.Navgate.Parsing.References
 
-Namespace Global.___codefort
 	Friend NotInheritable Class GridValueProperty
 		Inherits RalvaRel.Navgate.Parsing.CALObject.Properties.PropertyBase
 
@@ -23,4 +21,3 @@ Namespace Global.___codefort
 	End Class
 
 
-End Namespace

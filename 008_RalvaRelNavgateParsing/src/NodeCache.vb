@@ -1,5 +1,3 @@
-Imports RalvaRel.Navgate.Parsing
-Namespace Global.___codefort
 ''' <summary>
 ''' The tables read so far (name, fields and keys), kept when ReferenceBox clears its cache: Nodes by
 ''' table no., Indexes the table no. by name.
@@ -46,4 +44,3 @@ Partial Friend NotInheritable Class NodeCache
     End Sub
 
 End Class
-End Namespace

@@ -1,6 +1,4 @@
-Imports RalvaRel.Navgate.Parsing
 Imports RalvaRel.Navgate.Parsing.References.Entities
-Namespace Global.___codefort
 Partial Friend NotInheritable Class PageNode
 
     ''' <summary>
@@ -28,4 +26,3 @@ Partial Friend NotInheritable Class PageNode
     End Function
 
 End Class
-End Namespace

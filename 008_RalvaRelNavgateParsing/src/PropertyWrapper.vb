@@ -1,7 +1,5 @@
 Imports System.Xml
-Imports RalvaRel.Navgate.Parsing
 Imports RalvaRel.Navgate.Parsing.CALObject.Properties
-Namespace Global.___codefort
 
     ''' <summary>
     ''' Reads and writes the value of one property in the XML export as its C/AL text. A subclass
@@ -63,4 +61,3 @@ Namespace Global.___codefort
 
     End Class
 
-End Namespace

@@ -10,13 +10,13 @@ Friend NotInheritable Class PropertyWrapperFactory
     End Sub
 
     ''' <summary>
-    ''' The wrapper for the value kind of the property (a ___codefort.PropertyWrapper).
+    ''' The wrapper for the value kind of the property (a PropertyWrapper).
     ''' </summary>
     Friend Shared Function atn(propertyId As Integer, prop As IProperty) As IXmlPersistable
         If TypeOf prop Is PropertyYesNo Then
-            Return New ___codefort.YesNoPropertyView(prop)
+            Return New YesNoPropertyView(prop)
         End If
-        Return New ___codefort.PropertyWrapper(prop)
+        Return New PropertyWrapper(prop)
     End Function
 
 End Class

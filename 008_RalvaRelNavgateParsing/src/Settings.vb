@@ -1,5 +1,3 @@
-Imports RalvaRel.Navgate.Parsing
-Namespace Global.___codefort
 Partial Friend NotInheritable Class PageNode
     Public Property Name As String
     Public Property Fields As New System.Collections.ObjectModel.Collection(Of FieldEntry)
@@ -28,7 +26,6 @@ Friend NotInheritable Class NodeCache
     Private Shared Indexes As New System.Collections.Generic.Dictionary(Of String, Int32)
 
 End Class
-End Namespace
 
 Public NotInheritable Class Settings
     Public Shared Property ErrorHandling As Boolean = True

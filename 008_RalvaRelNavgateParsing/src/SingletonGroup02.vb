@@ -1,5 +1,3 @@
-Imports RalvaRel.Navgate.Parsing
-Namespace Global.___codefort
 ''' <summary>
 ''' Converts member names into the form they are stored under.
 ''' </summary>
@@ -15,4 +13,3 @@ Friend NotInheritable Class SingletonGroup02
     End Function
 
 End Class
-End Namespace

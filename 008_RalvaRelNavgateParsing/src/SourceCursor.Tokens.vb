@@ -1,5 +1,3 @@
-Imports RalvaRel.Navgate.Parsing
-Namespace Global.___codefort
 Partial Friend NotInheritable Class SourceCursor
 
 #Region "Data"
@@ -289,4 +287,3 @@ Partial Friend NotInheritable Class SourceCursor
 #End Region
 
 End Class
-End Namespace

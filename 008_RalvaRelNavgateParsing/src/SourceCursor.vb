@@ -1,5 +1,3 @@
-Imports RalvaRel.Navgate.Parsing
-Namespace Global.___codefort
 Friend NotInheritable Partial Class SourceCursor
     
 #Region "Constructor"
@@ -114,4 +112,3 @@ Friend NotInheritable Partial Class SourceCursor
 #End Region
 
 End Class
-End Namespace

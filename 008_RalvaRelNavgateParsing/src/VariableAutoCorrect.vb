@@ -1,9 +1,7 @@
-Imports RalvaRel.Navgate.Parsing
 Imports RalvaRel.Navgate.Parsing.AddElement
 Imports RalvaRel.Navgate.Parsing.CALObject.Properties
 Imports RalvaRel.Navgate.Parsing.CALObject.Variables
 
-Namespace Global.___codefort
     Friend NotInheritable Class VariableIdCorrector
         Inherits CorrectableErrorBase
         Private Property Variable As Variable
@@ -59,4 +57,3 @@ Namespace Global.___codefort
         End Function
 
     End Class
-End Namespace

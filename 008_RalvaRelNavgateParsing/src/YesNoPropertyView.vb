@@ -1,6 +1,4 @@
-Imports RalvaRel.Navgate.Parsing
 Imports RalvaRel.Navgate.Parsing.CALObject.Properties
-Namespace Global.___codefort
 
     Friend NotInheritable Class YesNoPropertyView : Inherits PropertyWrapper
 
@@ -31,4 +29,3 @@ Namespace Global.___codefort
 
     End Class
 
-End Namespace

@@ -96,7 +96,7 @@ Public Class EditingTests
 
         Dim messages = parser.CodeMessages.Messages
         Assert.Equal(6, messages.Count)
-        Dim duplicateId = messages.Single(Function(m) TypeOf m.Err Is ___codefort.VariableIdCorrector AndAlso m.Err.PropertyContainer() Is obj.Variables(1))
+        Dim duplicateId = messages.Single(Function(m) TypeOf m.Err Is RalvaRel.Navgate.Parsing.VariableIdCorrector AndAlso m.Err.PropertyContainer() Is obj.Variables(1))
         Assert.Equal(17, duplicateId.StartPosition.Line)
         For Each message In messages
             Assert.True(message.Err.CanAutoCorrect)

@@ -228,7 +228,7 @@ Public Class WriterTests
 ").Objs
         Dim fileName As String = IO.Path.GetTempFileName()
         Try
-            Call New ___codefort.CalFileWriter().CreateFile(objs, fileName)
+            Call New RalvaRel.Navgate.Parsing.CalFileWriter().CreateFile(objs, fileName)
 
             Dim again = ParseHelper.Parse(IO.File.ReadAllText(fileName)).Objs
             Assert.Equal(2, again.Count)

@@ -1,6 +1,5 @@
 Imports RalvaRel.Navgate.Parsing.Parsing
 Imports RalvaRel.Navgate.Parsing.Navigate
-Imports ___codefort
 
 Namespace CALObject.Properties
     Public NotInheritable Class PropertyView
