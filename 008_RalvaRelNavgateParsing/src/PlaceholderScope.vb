@@ -2,7 +2,6 @@ Imports System.Collections.ObjectModel
 Imports RalvaRel.Navgate.Parsing.Compiler.Tokens
 Imports RalvaRel.Navgate.Parsing.Navigate
 
-Namespace Global
 ''' <summary>
 ''' Makes the identifier tokens for names read outside procedure code (object, element, field,
 ''' table and variable names), so they can be bound and reported like tokens of the code.
@@ -26,4 +25,3 @@ Friend NotInheritable Class PlaceholderScope
     End Function
 
 End Class
-End Namespace

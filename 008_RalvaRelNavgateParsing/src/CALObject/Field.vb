@@ -31,7 +31,7 @@ Namespace CALObject
         End Property
 
         Friend Sub ValidateIdentifier(ByVal parser As Parser, ByVal tableNo As Integer)
-            Dim token As IToken = Global.PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, Range, Name)
+            Dim token As IToken = PlaceholderScope.AddIdentificationToken(parser.IdentificationTokens, Range, Name)
             If Not Identifier.FindFieldByName(tableNo, token) Then
                 parser.AddError(token, String.Format("", Name))
             End If
