@@ -1,5 +1,3 @@
-Imports RalvaRel.Navgate.Parsing.Interfaces
-
 Namespace Events
 Public NotInheritable Class ParseEvents
 
