@@ -29,7 +29,7 @@ Partial Friend NotInheritable Class SourceCursor
     ''' <summary>
     ''' The offset at which the current line starts.
     ''' </summary>
-    Private ReadOnly Property fn As Integer
+    Private ReadOnly Property LineStart As Integer
         Get
             Return Me.CLineStartPos
         End Get
@@ -54,22 +54,22 @@ Partial Friend NotInheritable Class SourceCursor
     ''' <summary>
     ''' True at the end of the source.
     ''' </summary>
-    Private Function aes() As Boolean
+    Private Function AtEnd() As Boolean
         Return Me.C1 >= Me.CP
     End Function
 
     ''' <summary>
     ''' True when the current character is the stop character and is not doubled.
     ''' </summary>
-    Private Function aer(ByVal stopCharacter As Integer) As Boolean
-        If Me.aes() Then Return False
-        Return Me.CALCode(Me.C1) = stopCharacter AndAlso Not Me.aek(stopCharacter)
+    Private Function IsStopCharacter(ByVal stopCharacter As Integer) As Boolean
+        If Me.AtEnd() Then Return False
+        Return Me.CALCode(Me.C1) = stopCharacter AndAlso Not Me.IsDoubledStopCharacter(stopCharacter)
     End Function
 
     ''' <summary>
     ''' True when the current character and the next one are both the stop character.
     ''' </summary>
-    Private Function aek(ByVal stopCharacter As Integer) As Boolean
+    Private Function IsDoubledStopCharacter(ByVal stopCharacter As Integer) As Boolean
         If Me.C1 + 1 >= Me.CP Then Return False
         Return Me.CALCode(Me.C1) = stopCharacter AndAlso Me.CALCode(Me.C1 + 1) = stopCharacter
     End Function
@@ -78,7 +78,7 @@ Partial Friend NotInheritable Class SourceCursor
     ''' Reads the next token. False at the end of the source.
     ''' </summary>
     Friend Function aej(ByRef token As Global.RalvaRel.Navgate.Parsing.Compiler.Tokens.IToken) As Boolean
-        If Me.aes() Then Return False
+        If Me.AtEnd() Then Return False
         Dim startOffset As Integer = Me.C1
         Dim start As New Global.RalvaRel.Navgate.Parsing.Navigate.Location(Me.Position, startOffset)
         Dim c As Integer = Me.CALCode(Me.C1)
@@ -90,7 +90,7 @@ Partial Friend NotInheritable Class SourceCursor
                 If c = 13 AndAlso Me.Peek(1) = 10 Then Me.OffSet += 2 Else Me.OffSet += 1
             Case 32, 9
                 id = TokenId.Whitespace
-                Do While Not Me.aes() AndAlso (Me.Peek(0) = 32 OrElse Me.Peek(0) = 9)
+                Do While Not Me.AtEnd() AndAlso (Me.Peek(0) = 32 OrElse Me.Peek(0) = 9)
                     Me.OffSet += 1
                 Loop
             Case 123
@@ -100,22 +100,22 @@ Partial Friend NotInheritable Class SourceCursor
                 ' A quoted name: the text is the name without its quotes.
                 id = TokenId.Identifier
                 Me.OffSet += 1
-                Do While Not Me.aes() AndAlso Me.Peek(0) <> 34 AndAlso Me.Peek(0) <> 13 AndAlso Me.Peek(0) <> 10
+                Do While Not Me.AtEnd() AndAlso Me.Peek(0) <> 34 AndAlso Me.Peek(0) <> 13 AndAlso Me.Peek(0) <> 10
                     Me.OffSet += 1
                 Loop
                 text = Me.BaMid(startOffset + 1, Me.C1 - startOffset - 1)
-                If Not Me.aes() AndAlso Me.Peek(0) = 34 Then Me.OffSet += 1
+                If Not Me.AtEnd() AndAlso Me.Peek(0) = 34 Then Me.OffSet += 1
             Case AscW(StaticInitializer.awo(ChrW(24)))
                 id = TokenId.Text
                 Me.OffSet += 1
-                Do While Not Me.aer(c) AndAlso Not Me.aes() AndAlso Me.Peek(0) <> 13 AndAlso Me.Peek(0) <> 10
-                    If Me.aek(c) Then Me.OffSet += 2 Else Me.OffSet += 1
+                Do While Not Me.IsStopCharacter(c) AndAlso Not Me.AtEnd() AndAlso Me.Peek(0) <> 13 AndAlso Me.Peek(0) <> 10
+                    If Me.IsDoubledStopCharacter(c) Then Me.OffSet += 2 Else Me.OffSet += 1
                 Loop
-                If Me.aer(c) Then Me.OffSet += 1
+                If Me.IsStopCharacter(c) Then Me.OffSet += 1
             Case 48 To 57
                 id = Me.ReadNumber()
             Case 65 To 90, 97 To 122, 95, Is > 127
-                Do While Not Me.aes() AndAlso IsNameCharacter(Me.Peek(0))
+                Do While Not Me.AtEnd() AndAlso IsNameCharacter(Me.Peek(0))
                     Me.OffSet += 1
                 Loop
                 text = Me.BaMid(startOffset, Me.C1 - startOffset)
@@ -220,16 +220,16 @@ Partial Friend NotInheritable Class SourceCursor
             Case "::" : Me.OffSet += 2 : Return TokenId.DoubleColon
             Case ".." : Me.OffSet += 2 : Return TokenId.DoubleDot
             Case "//"
-                Do While Not Me.aes() AndAlso Me.Peek(0) <> 13 AndAlso Me.Peek(0) <> 10
+                Do While Not Me.AtEnd() AndAlso Me.Peek(0) <> 13 AndAlso Me.Peek(0) <> 10
                     Me.OffSet += 1
                 Loop
                 Return TokenId.SingleLineCommentText
             Case "/*"
                 Me.OffSet += 2
-                Do While Not Me.aes() AndAlso Not (Me.Peek(0) = 42 AndAlso Me.Peek(1) = 47)
+                Do While Not Me.AtEnd() AndAlso Not (Me.Peek(0) = 42 AndAlso Me.Peek(1) = 47)
                     Me.OffSet += 1
                 Loop
-                If Not Me.aes() Then Me.OffSet += 2
+                If Not Me.AtEnd() Then Me.OffSet += 2
                 Return TokenId.MultiLineCommentText
         End Select
         Me.OffSet += 1

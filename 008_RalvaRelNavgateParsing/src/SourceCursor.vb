@@ -60,10 +60,10 @@ Friend NotInheritable Partial Class SourceCursor
 
     Private Function Read(ByRef stopCharacter As Integer) As String
         Dim start As Integer = Me.OffSet
-        Do While Not Me.aer(stopCharacter) And Not Me.aes()
-            If Me.aek(stopCharacter) Then Me.OffSet += 2 Else Me.OffSet += 1
+        Do While Not Me.IsStopCharacter(stopCharacter) And Not Me.AtEnd()
+            If Me.IsDoubledStopCharacter(stopCharacter) Then Me.OffSet += 2 Else Me.OffSet += 1
         Loop
-        If Not Me.aes() Then Me.OffSet += 1
+        If Not Me.AtEnd() Then Me.OffSet += 1
         If start = Me.OffSet Then
             Me.OffSet += 1
             Return ""
@@ -76,10 +76,10 @@ Friend NotInheritable Partial Class SourceCursor
     Private Function ReadTill(ByRef stopCharacter As Integer) As String
         Dim start As Integer = Me.OffSet
         Me.OffSet += 1
-        Do While Not Me.aer(stopCharacter) And Not Me.aes()
-            If Me.aek(stopCharacter) Then Me.OffSet += 2 Else Me.OffSet += 1
+        Do While Not Me.IsStopCharacter(stopCharacter) And Not Me.AtEnd()
+            If Me.IsDoubledStopCharacter(stopCharacter) Then Me.OffSet += 2 Else Me.OffSet += 1
         Loop
-        If Not Me.aes() Then Me.OffSet += 1
+        If Not Me.AtEnd() Then Me.OffSet += 1
         Dim readtoString As String = Me.BaMid(startPos:=start, length:=(Me.OffSet - start))
 
         Return (readtoString)
@@ -96,8 +96,7 @@ Friend NotInheritable Partial Class SourceCursor
     End Property
     Private ReadOnly Property Character() As Integer
         Get
-            Dim x As Integer = Me.fn
-            Return Me.OffSet - x
+            Return Me.OffSet - Me.LineStart
         End Get
     End Property
     Private ReadOnly Property Position() As Global.RalvaRel.Navgate.Parsing.Navigate.Position
