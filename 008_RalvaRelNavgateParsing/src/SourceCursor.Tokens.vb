@@ -38,7 +38,7 @@ Partial Friend NotInheritable Class SourceCursor
     ''' <summary>
     ''' Property-value mode: only CloseProperty ends the value.
     ''' </summary>
-    Friend Property EJ As Boolean
+    Friend Property PropertyValueMode As Boolean
         Get
             Return Me.PrepCache
         End Get
@@ -77,7 +77,7 @@ Partial Friend NotInheritable Class SourceCursor
     ''' <summary>
     ''' Reads the next token. False at the end of the source.
     ''' </summary>
-    Friend Function aej(ByRef token As Global.RalvaRel.Navgate.Parsing.Compiler.Tokens.IToken) As Boolean
+    Friend Function ReadToken(ByRef token As Global.RalvaRel.Navgate.Parsing.Compiler.Tokens.IToken) As Boolean
         If Me.AtEnd() Then Return False
         Dim startOffset As Integer = Me.C1
         Dim start As New Global.RalvaRel.Navgate.Parsing.Navigate.Location(Me.Position, startOffset)
@@ -135,7 +135,7 @@ Partial Friend NotInheritable Class SourceCursor
     ''' <summary>
     ''' Moves the cursor back (or on) to the start of the token.
     ''' </summary>
-    Friend Sub aeu(ByVal token As Global.RalvaRel.Navgate.Parsing.Compiler.Tokens.IToken)
+    Friend Sub MoveToToken(ByVal token As Global.RalvaRel.Navgate.Parsing.Compiler.Tokens.IToken)
         Me.C1 = token.StartOffset
         Me.CLine = token.StartLine
         Me.CLineStartPos = token.StartOffset - token.StartCharacter
@@ -246,7 +246,7 @@ Partial Friend NotInheritable Class SourceCursor
             Case "("c : Return TokenId.OpenParenthesis
             Case ")"c : Return TokenId.CloseParenthesis
             Case "["c : Return TokenId.OpenSquareBrace
-            Case "]"c : Return If(Me.EJ, TokenId.CloseProperty, TokenId.CloseSquareBrace)
+            Case "]"c : Return If(Me.PropertyValueMode, TokenId.CloseProperty, TokenId.CloseSquareBrace)
         End Select
         Return TokenId.AssertError
     End Function

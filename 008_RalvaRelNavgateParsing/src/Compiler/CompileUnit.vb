@@ -186,10 +186,10 @@ Namespace Compiler
 #Region "   Procedures"
     Private Sub CollectTokens()
       Dim token As Tokens.IToken = Nothing
-      Cursor.EJ = False
+      Cursor.PropertyValueMode = False
       ' CurrentNode is read again on every call, so a node switch made inside Prepare or AddToken
       ' routes the remaining calls for this token to the new node.
-      While Cursor.aej(token)
+      While Cursor.ReadToken(token)
         If token.Id = Tokens.TokenId.Break Then
           If CurrentNode.Type = SyntaxNodes.NodeType.Switch Then
             token = DirectCast(token, BreakToken).agr()
@@ -223,14 +223,14 @@ Namespace Compiler
       Dim hasTerminatingChar As Boolean
       Dim token As Tokens.IToken = Nothing
       Dim isFirstToken As Boolean = True
-      Cursor.EJ = False
-      While Cursor.aej(token)
+      Cursor.PropertyValueMode = False
+      While Cursor.ReadToken(token)
         If token.Id = Tokens.TokenId.Identifier Then IdentificationTokens.Add(token)
-        ' A leading OpenProperty switches the cursor to EJ mode, where only CloseProperty ends the
+        ' A leading OpenProperty switches the cursor to property-value mode, where only CloseProperty ends the
         ' value; otherwise a semicolon does.
         If isFirstToken Then
           If token.Id = Tokens.TokenId.OpenProperty Then
-            Cursor.EJ = True
+            Cursor.PropertyValueMode = True
             skipToken = True
           End If
           isFirstToken = False
@@ -238,7 +238,7 @@ Namespace Compiler
         ' Reaching EndOffset ends the value in either mode; the ending token is never added to a
         ' node.
         If token.StartOffset >= EndOffset Then hasTerminatingChar = True
-        If Cursor.EJ Then
+        If Cursor.PropertyValueMode Then
           If token.Id = Tokens.TokenId.CloseProperty Then hasTerminatingChar = True
         ElseIf token.Id = Tokens.TokenId.SemiColon Then
           hasTerminatingChar = True
@@ -283,11 +283,11 @@ Namespace Compiler
 
       ' Replays the stored source from the first token of the enclosing line node up to and
       ' including the first token that ends at or past offset.
-      Cursor.aeu(lineSyntaxNode.Tokens(0))
+      Cursor.MoveToToken(lineSyntaxNode.Tokens(0))
       SyntaxNodeLine = New SyntaxNodes.SyntaxNodeMainProcedure(Me)
       CurrentNode = SyntaxNodeLine
 
-      While Cursor.aej(token)
+      While Cursor.ReadToken(token)
         CurrentNode.Prepare(token)
         If token.Type = Tokens.TokenType.Empty Then
           CurrentNode.Tokens.Add(token)
@@ -303,7 +303,7 @@ Namespace Compiler
         End If
       End While
 
-      While lineCursor.aej(token)
+      While lineCursor.ReadToken(token)
         With token.StartLocation
           ' Shifts line-relative offsets into source offsets; a token at 3 with offset 120 ends up
           ' at 123.

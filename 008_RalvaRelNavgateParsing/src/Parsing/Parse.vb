@@ -345,7 +345,7 @@ Namespace Parsing
             Compiler.Keywords.Initialize()
             Dim cursor As New SourceCursor(code)
             Dim token As Compiler.Tokens.IToken = Nothing
-            While cursor.aej(token)
+            While cursor.ReadToken(token)
                 Yield token
             End While
         End Function
