@@ -4,7 +4,7 @@ Partial Friend NotInheritable Class BreakToken
     ''' <summary>
     ''' The same text as an identifier token, for places where the word is not a break statement.
     ''' </summary>
-    Friend Function agr() As Compiler.Tokens.IToken
+    Friend Function AsIdentifier() As Compiler.Tokens.IToken
         Dim token As New IdentifierToken
         token.Text = Me.Text
         token.StartLocation = Me.StartLocation

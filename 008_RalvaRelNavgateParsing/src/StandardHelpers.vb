@@ -6,7 +6,7 @@ Friend NotInheritable Class StandardHelpers
     ''' <summary>
     ''' True for an identifier token.
     ''' </summary>
-    Friend Shared Function ago(ByVal token As Compiler.Tokens.IToken) As Boolean
+    Friend Shared Function IsIdentifier(ByVal token As Compiler.Tokens.IToken) As Boolean
         Return token.Type = Compiler.Tokens.TokenType.Identifier
     End Function
 

@@ -192,7 +192,7 @@ Namespace Compiler
       While Cursor.ReadToken(token)
         If token.Id = Tokens.TokenId.Break Then
           If CurrentNode.Type = SyntaxNodes.NodeType.Switch Then
-            token = DirectCast(token, BreakToken).agr()
+            token = DirectCast(token, BreakToken).AsIdentifier()
           End If
         End If
         ' Identifiers are recorded before the end check, so an identifier at or past EndOffset is
@@ -347,12 +347,12 @@ Namespace Compiler
     Public Function LineTokenAtOffset(ByVal offset As Integer, identifierIsPreferred As Boolean) As Tokens.IToken
       If Me.SyntaxNodeLine Is Nothing Then Return New NoneToken
       Dim y = Me.SyntaxNodeLine.TokenAtOffset(offset)
-      ' When an identifier is preferred and the token at offset fails StandardHelpers.ago, the
+      ' When an identifier is preferred and the token at offset fails StandardHelpers.IsIdentifier, the
       ' token one position to the left is used if it passes, as when the caret sits just after a
       ' word.
-      If identifierIsPreferred AndAlso Not StandardHelpers.ago(y) Then
+      If identifierIsPreferred AndAlso Not StandardHelpers.IsIdentifier(y) Then
         Dim z = Me.SyntaxNodeLine.TokenAtOffset(offset - 1)
-        If StandardHelpers.ago(z) Then y = z
+        If StandardHelpers.IsIdentifier(z) Then y = z
       End If
       If y.Id = Tokens.TokenId.None Then
         _previousTokenOffset = 0
