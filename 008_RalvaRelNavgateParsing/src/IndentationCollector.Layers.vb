@@ -55,7 +55,7 @@ Partial Friend NotInheritable Class IndentationCollector
     ''' <summary>
     ''' Undoes AddObject.
     ''' </summary>
-    Friend Sub amn()
+    Friend Sub RemoveObject()
         RemoveLast(IndentType.[Object])
     End Sub
 
@@ -77,7 +77,7 @@ Partial Friend NotInheritable Class IndentationCollector
 #Region "With scopes"
 
     ''' <summary>
-    ''' The layers that amj entered.
+    ''' The layers that ReenterWith entered.
     ''' </summary>
     Private ReadOnly reenteredList As New Collection(Of Indentation)
 
@@ -108,14 +108,14 @@ Partial Friend NotInheritable Class IndentationCollector
     ''' <summary>
     ''' Re-enters a with scope for the analysis of a single line.
     ''' </summary>
-    Friend Sub amj(scope As WithScope)
+    Friend Sub ReenterWith(scope As WithScope)
         reenteredList.Add(EnterWith(scope))
     End Sub
 
     ''' <summary>
-    ''' Leaves the with scopes entered by amj.
+    ''' Leaves the with scopes entered by ReenterWith.
     ''' </summary>
-    Friend Sub amo()
+    Friend Sub LeaveReenteredWiths()
         For Each item In reenteredList
             If Indentations.Remove(item) Then Depth -= 1
         Next

@@ -162,7 +162,7 @@ Namespace Compiler
       ' This runs whenever the flag is set, even if the keyed instance was missing and nothing was
       ' added to the scope above.
       If usesFormScope Then
-        ActiveParseObject.Scope.amn()
+        ActiveParseObject.Scope.RemoveObject()
       End If
     End Sub
 #End Region
@@ -277,7 +277,7 @@ Namespace Compiler
       For Each withScopeItem In WithScopes
         ' A with-scope applies when StartOffset <= offset < EndOffset.
         If Not (withScopeItem.StartOffset > offset) And withScopeItem.EndOffset > offset Then
-          ActiveParseObject.Scope.amj(withScopeItem)
+          ActiveParseObject.Scope.ReenterWith(withScopeItem)
         End If
       Next
 
@@ -322,7 +322,7 @@ Namespace Compiler
       End While
 
       CloseNodes(SyntaxNodeLine, offset + 10000)
-      ActiveParseObject.Scope.amo()
+      ActiveParseObject.Scope.LeaveReenteredWiths()
     End Sub
 #End Region
 
