@@ -15,12 +15,12 @@ Partial Friend NotInheritable Class ObjectEntry
     ''' The name of the object. Not yet known, it is asked of the host once.
     ''' </summary>
     Public Function GetName() As String
-        If Me._objectName Is Nothing AndAlso Me._objectNo <> 0 AndAlso Not Me._flag3 Then
-            Me._flag3 = True
+        If Me._objectName Is Nothing AndAlso Me._objectNo <> 0 AndAlso Not Me._nameRequested Then
+            Me._nameRequested = True
             Dim request As New InfoRequestEventArgs(InfoRequestType.ObjectName, Me._objectType, Me._objectNo)
             Dim name As String = ParseEvents.ObjectName(request)
             If request.DelayedAnswer Then
-                Me._flag3 = False
+                Me._nameRequested = False
                 ReferenceManager.WaitForAnswer = True
             ElseIf name <> "" Then
                 Me._objectName = name
@@ -50,7 +50,7 @@ Partial Friend NotInheritable Class ObjectEntry
     ''' <summary>
     ''' The snapshot of the object.
     ''' </summary>
-    Public ReadOnly Property apk As ObjectEntity
+    Public ReadOnly Property Snapshot As ObjectEntity
         Get
             Return Me._entity
         End Get
@@ -59,9 +59,9 @@ Partial Friend NotInheritable Class ObjectEntry
     ''' <summary>
     ''' True when the object is known or cached.
     ''' </summary>
-    Public ReadOnly Property dkX As Boolean
+    Public ReadOnly Property IsLoaded As Boolean
         Get
-            Return Me._flag1
+            Return Me._isLoaded
         End Get
     End Property
 
@@ -70,7 +70,7 @@ Partial Friend NotInheritable Class ObjectEntry
     ''' </summary>
     Public ReadOnly Property IsEmpty As Boolean
         Get
-            Return Me._flag2
+            Return Me._isEmpty
         End Get
     End Property
 
@@ -85,9 +85,9 @@ Partial Friend NotInheritable Class ObjectEntry
     ''' means the object does not exist.
     ''' </summary>
     Public Sub Load()
-        If Me._flag1 OrElse Me._flag2 Then Return
+        If Me._isLoaded OrElse Me._isEmpty Then Return
         If Me._objectNo = 0 Then
-            Me._flag2 = True
+            Me._isEmpty = True
             Return
         End If
         If Me._objectType = ObjectType.Table AndAlso NodeCache.aqq(Me._objectNo) Then
@@ -97,7 +97,7 @@ Partial Friend NotInheritable Class ObjectEntry
             Me._keys = node.Keys
             Me._entity = NewEntity(Me._objectType, Me._objectNo, node.Name, Me._publicMembers)
             Me._number = Me._objectNo
-            Me._flag1 = True
+            Me._isLoaded = True
             Return
         End If
         Dim request As New InfoRequestEventArgs(InfoRequestType.CALCode, Me._objectType, Me._objectNo)
@@ -107,7 +107,7 @@ Partial Friend NotInheritable Class ObjectEntry
             Return
         End If
         If String.IsNullOrEmpty(code) Then
-            Me._flag2 = True
+            Me._isEmpty = True
             Return
         End If
         Dim reader As New Conversion.ObjReader
@@ -115,11 +115,11 @@ Partial Friend NotInheritable Class ObjectEntry
         Dim objs = New Conversion.CALCodeToObj().Objs(reader)
         For Each obj In objs
             If obj.ObjectType = Me._objectType AndAlso obj.ObjectNo = Me._objectNo Then
-                apm(obj)
+                Store(obj)
                 Return
             End If
         Next
-        Me._flag2 = True
+        Me._isEmpty = True
     End Sub
 
     ''' <summary>
@@ -127,7 +127,7 @@ Partial Friend NotInheritable Class ObjectEntry
     ''' keys, caption and table no. (a table's own, otherwise its source table). A table also goes
     ''' into NodeCache.
     ''' </summary>
-    Public Sub apm(obj As Obj)
+    Public Sub Store(obj As Obj)
         Dim node As New PageNode With {.Name = obj.Name, .Context = obj.ObjectNo}
         Me._objectName = obj.Name
         Me._publicMembers = New Members
@@ -158,8 +158,8 @@ Partial Friend NotInheritable Class ObjectEntry
         Me._entity = NewEntity(obj.ObjectType, obj.ObjectNo, obj.Name, Me._publicMembers)
         Dim source As TableReferenceProperty = obj.Properties.OfType(Of TableReferenceProperty)().FirstOrDefault()
         Me._number = If(obj.ObjectType = ObjectType.Table, obj.ObjectNo, If(source Is Nothing, obj.TableNo, source.TableNo))
-        Me._flag1 = True
-        Me._flag2 = False
+        Me._isLoaded = True
+        Me._isEmpty = False
         If obj.ObjectType = ObjectType.Table Then NodeCache.Add(node)
     End Sub
 

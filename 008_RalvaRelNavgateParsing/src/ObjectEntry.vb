@@ -12,11 +12,11 @@ Friend NotInheritable Class ObjectEntry
     Private _entity As ObjectEntity
     Private _publicMembers As RalvaRel.Navgate.Parsing.References.Members
     Private _keys As RalvaRel.Navgate.Parsing.References.KeyCollection
-    Private _flag1 As Boolean
-    Private _flag2 As Boolean
+    Private _isLoaded As Boolean
+    Private _isEmpty As Boolean
     Private _number As Integer
     Private _caption As RalvaRel.Navgate.Parsing.CALObject.Properties.PropertyCaption
-    Private _flag3 As Boolean
+    Private _nameRequested As Boolean
     Private _flag4 As Boolean
     Public Sub New(objectType2 As Integer, objectNo2 As Integer)
 

@@ -67,7 +67,7 @@ Namespace References
             Next
 
             Dim rb As ObjectEntry = ReferenceBox.GetEntry(obj.ObjectType, obj.ObjectNo)
-            rb.apm(obj)
+            rb.Store(obj)
             ReferenceBox.StoreObjectName(obj.ObjectType, obj.ObjectNo, obj.Name)
 
         End Sub
@@ -87,7 +87,7 @@ Namespace References
 
         Friend Shared Function GetObjectSnapshot(objectType As Integer, objectNo As Integer) As ObjectEntity
 
-            Return ReferenceBox.GetEntry(objectType, objectNo).apk
+            Return ReferenceBox.GetEntry(objectType, objectNo).Snapshot
 
         End Function
 
@@ -108,7 +108,7 @@ Namespace References
 
             End If
 
-            If objno <> 0 Then Return ReferenceBox.GetEntry(objectType, objno).apk
+            If objno <> 0 Then Return ReferenceBox.GetEntry(objectType, objno).Snapshot
 
             Return Nothing
 
@@ -229,7 +229,7 @@ Namespace References
 
             End If
 
-            Return ReferenceBox.GetEntry(objectType, objectNo).dkX
+            Return ReferenceBox.GetEntry(objectType, objectNo).IsLoaded
 
         End Function
 
