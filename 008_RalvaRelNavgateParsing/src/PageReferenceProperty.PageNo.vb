@@ -11,7 +11,7 @@ Partial Friend NotInheritable Class PageReferenceProperty
     End Property
 
     ''' <summary>   True when the page is given by number, False when by name (Text).   </summary>
-    Friend Property Ts() As Boolean
+    Friend Property GivenByNumber() As Boolean
         Get
             Return resolvedByNumber
         End Get

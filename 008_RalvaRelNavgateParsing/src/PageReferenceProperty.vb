@@ -13,13 +13,13 @@ Partial Friend NotInheritable Class PageReferenceProperty
  Friend Overrides Sub ParseText()
     If Left(Text, 4) = "o^XZ" Then
       If Integer.TryParse(Mid(Text, 5), PageNo) Then
-        Ts = True
+        GivenByNumber = True
       End If
     End If
   End Sub
 
  Friend Overrides Sub GetReferences(ByVal existingReferences As StringCollection, ByVal references As Collection(Of Reference))
-    If Not Ts Then
+    If Not GivenByNumber Then
       SaveReference(existingReferences, references, ObjectType.Page, 0, Text, True)
       Return
     End If
@@ -27,7 +27,7 @@ Partial Friend NotInheritable Class PageReferenceProperty
   End Sub
 
  Protected Overrides Function Valid() As Boolean
-    If Not Ts Then
+    If Not GivenByNumber Then
       Return ReferenceManager.HasCachedObject(ObjectType.Page, Text)
     End If
     Return ReferenceManager.HasCachedObject(ObjectType.Page, PageNo)
