@@ -12,6 +12,6 @@ Friend Interface IXmlPersistable
   ''' <summary>
   ''' The raw value of an XML attribute, read into the object.
   ''' </summary>
-  Property JJ As String
+  Property XmlValue As String
 
 End Interface

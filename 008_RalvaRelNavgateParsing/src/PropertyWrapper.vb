@@ -30,7 +30,7 @@ Imports RalvaRel.Navgate.Parsing.CALObject.Properties
         Public Overridable Sub ReadXml(reader As XmlReader, depth As Integer) Implements IXmlPersistable.ReadXml
             reader.Read()
             If reader.NodeType = XmlNodeType.Text Then
-                JJ = reader.Value
+                XmlValue = reader.Value
                 reader.Read()
                 reader.Read()
             End If
@@ -41,13 +41,13 @@ Imports RalvaRel.Navgate.Parsing.CALObject.Properties
         ''' Writes the value as the text of the element the writer is in.
         ''' </summary>
         Public Overridable Sub WriteXml(writer As XmlWriter) Implements IXmlPersistable.WriteXml
-            writer.WriteString(JJ)
+            writer.WriteString(XmlValue)
         End Sub
 
         ''' <summary>
         ''' The value as the property's C/AL text; setting it parses the text.
         ''' </summary>
-        Public Overridable Property JJ As String Implements IXmlPersistable.JJ
+        Public Overridable Property XmlValue As String Implements IXmlPersistable.XmlValue
             Get
                 Return gj.Text
             End Get

@@ -12,7 +12,7 @@ Friend NotInheritable Class PropertyWrapperFactory
     ''' <summary>
     ''' The wrapper for the value kind of the property (a PropertyWrapper).
     ''' </summary>
-    Friend Shared Function atn(propertyId As Integer, prop As IProperty) As IXmlPersistable
+    Friend Shared Function Create(propertyId As Integer, prop As IProperty) As IXmlPersistable
         If TypeOf prop Is PropertyYesNo Then
             Return New YesNoPropertyView(prop)
         End If

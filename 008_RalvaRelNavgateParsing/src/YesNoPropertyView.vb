@@ -18,7 +18,7 @@ Imports RalvaRel.Navgate.Parsing.CALObject.Properties
         ''' <summary>
         ''' The value as an XML boolean.
         ''' </summary>
-        Public Overrides Property JJ As String
+        Public Overrides Property XmlValue As String
             Get
                 Return System.Xml.XmlConvert.ToString(CBool(mPropertyYesNo.Value))
             End Get

@@ -146,7 +146,7 @@ Partial Public NotInheritable Class XmlToObj
 
                         Case Else
                             Dim prop As CALObject.Properties.IProperty = CALObject.Properties.PropertyType.CreateNew(propertyContainer, propertyId)
-                            Dim persistable As IXmlPersistable = PropertyWrapperFactory.atn(propertyId, prop)
+                            Dim persistable As IXmlPersistable = PropertyWrapperFactory.Create(propertyId, prop)
                             persistable.ReadXml(reader, reader.Depth)
                             propertyContainer.Properties.Add(prop)
                     End Select
@@ -180,8 +180,8 @@ Partial Public NotInheritable Class XmlToObj
             pU.SetPropertyName(name)
         End If
 
-        Dim persistable As IXmlPersistable = PropertyWrapperFactory.atn(propertyId, ret)
-        persistable.JJ = value
+        Dim persistable As IXmlPersistable = PropertyWrapperFactory.Create(propertyId, ret)
+        persistable.XmlValue = value
 
         Return ret
     End Function
