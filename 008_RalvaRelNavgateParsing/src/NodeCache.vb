@@ -7,7 +7,7 @@ Partial Friend NotInheritable Class NodeCache
     ''' <summary>
     ''' The object no. stored under the name, 0 when the name is not cached.
     ''' </summary>
-    Friend Shared Function aqt(name As String) As Int32
+    Friend Shared Function TableNoOfName(name As String) As Int32
         Dim objectNo As Int32
         SyncLock Nodes
             If name IsNot Nothing Then Indexes.TryGetValue(name, objectNo)
@@ -18,7 +18,7 @@ Partial Friend NotInheritable Class NodeCache
     ''' <summary>
     ''' True when the table is cached.
     ''' </summary>
-    Friend Shared Function aqq(tableNo As Int32) As Boolean
+    Friend Shared Function Contains(tableNo As Int32) As Boolean
         SyncLock Nodes
             Return Nodes.ContainsKey(tableNo)
         End SyncLock

@@ -90,7 +90,7 @@ Partial Friend NotInheritable Class ObjectEntry
             Me._isEmpty = True
             Return
         End If
-        If Me._objectType = ObjectType.Table AndAlso NodeCache.aqq(Me._objectNo) Then
+        If Me._objectType = ObjectType.Table AndAlso NodeCache.Contains(Me._objectNo) Then
             Dim node As PageNode = NodeCache.Node(Me._objectNo)
             Me._objectName = node.Name
             Me._publicMembers = node.Members()

@@ -29,7 +29,7 @@ Namespace References
                     If refItem.ObjectName <> "" Then
 
                         objno = ReferenceBox.GetObjectNo(refItem.ObjectType, refItem.ObjectName)
-                        If objno = 0 Then objno = NodeCache.aqt(refItem.ObjectName)
+                        If objno = 0 Then objno = NodeCache.TableNoOfName(refItem.ObjectName)
 
                         If objno = 0 Then
 
@@ -225,7 +225,7 @@ Namespace References
             If objectType = RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table Then
 
                 ' A table that NodeCache reports counts as cached whatever its entry flag says.
-                If NodeCache.aqq(objectNo) Then Return True
+                If NodeCache.Contains(objectNo) Then Return True
 
             End If
 
