@@ -27,19 +27,19 @@ Partial Friend NotInheritable Class NodeCache
     ''' <summary>
     ''' The cached table, which must be there.
     ''' </summary>
-    Friend Shared Function Node(tableNo As Int32) As PageNode
+    Friend Shared Function Node(tableNo As Int32) As TableNode
         SyncLock Nodes
             Return Nodes(tableNo)
         End SyncLock
     End Function
 
     ''' <summary>
-    ''' Caches the table (its Context is its no.), replacing what was cached under its no. and name.
+    ''' Caches the table, replacing what was cached under its TableNo and its name.
     ''' </summary>
-    Friend Shared Sub Add(table As PageNode)
+    Friend Shared Sub Add(table As TableNode)
         SyncLock Nodes
-            Nodes(table.Context) = table
-            If table.Name IsNot Nothing Then Indexes(table.Name) = table.Context
+            Nodes(table.TableNo) = table
+            If table.Name IsNot Nothing Then Indexes(table.Name) = table.TableNo
         End SyncLock
     End Sub
 

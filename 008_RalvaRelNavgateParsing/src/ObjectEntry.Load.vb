@@ -91,7 +91,7 @@ Partial Friend NotInheritable Class ObjectEntry
             Return
         End If
         If Me._objectType = ObjectType.Table AndAlso NodeCache.Contains(Me._objectNo) Then
-            Dim node As PageNode = NodeCache.Node(Me._objectNo)
+            Dim node As TableNode = NodeCache.Node(Me._objectNo)
             Me._objectName = node.Name
             Me._publicMembers = node.Members()
             Me._keys = node.Keys
@@ -128,7 +128,7 @@ Partial Friend NotInheritable Class ObjectEntry
     ''' into NodeCache.
     ''' </summary>
     Public Sub Store(obj As Obj)
-        Dim node As New PageNode With {.Name = obj.Name, .Context = obj.ObjectNo}
+        Dim node As New TableNode With {.Name = obj.Name, .TableNo = obj.ObjectNo}
         Me._objectName = obj.Name
         Me._publicMembers = New Members
         Me._keys = New KeyCollection

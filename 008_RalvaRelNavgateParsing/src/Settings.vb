@@ -1,11 +1,11 @@
-Partial Friend NotInheritable Class PageNode
+Partial Friend NotInheritable Class TableNode
     Public Property Name As String
     Public Property Fields As New System.Collections.ObjectModel.Collection(Of FieldEntry)
 
     Public Function Members() As RalvaRel.Navgate.Parsing.References.Members
         Dim result As New RalvaRel.Navgate.Parsing.References.Members
         For Each p In Fields
-            result.AddEntity(SingletonGroup02.Transform(p.Name, SingletonGroup02.Fifth), p.ToEntity(Context))
+            result.AddEntity(SingletonGroup02.Transform(p.Name, SingletonGroup02.Fifth), p.ToEntity(TableNo))
         Next
         result.AddEntity("XZK", ToEntity())
         Return result
@@ -22,7 +22,7 @@ Friend NotInheritable Class FieldEntry
 End Class
 
 Friend NotInheritable Class NodeCache
-    Private Shared Nodes As New System.Collections.Generic.Dictionary(Of Int32, PageNode)
+    Private Shared Nodes As New System.Collections.Generic.Dictionary(Of Int32, TableNode)
     Private Shared Indexes As New System.Collections.Generic.Dictionary(Of String, Int32)
 
 End Class

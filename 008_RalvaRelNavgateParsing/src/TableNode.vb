@@ -1,10 +1,10 @@
 Imports RalvaRel.Navgate.Parsing.References.Entities
-Partial Friend NotInheritable Class PageNode
+Partial Friend NotInheritable Class TableNode
 
     ''' <summary>
     ''' The number of the table the node describes.
     ''' </summary>
-    Public Property Context As Int32
+    Public Property TableNo As Int32
 
     ''' <summary>
     ''' The keys of the table, kept with it when ReferenceBox clears its cache.
@@ -20,7 +20,7 @@ Partial Friend NotInheritable Class PageNode
             .Name = Name
             .EntityType = EntityType.[Object]
             .ObjectType = RalvaRel.Navgate.Parsing.CALObject.ObjectType.Table
-            .ObjectNo = Context
+            .ObjectNo = TableNo
         End With
         Return entity
     End Function
