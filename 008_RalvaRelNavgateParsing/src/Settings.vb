@@ -5,7 +5,7 @@ Partial Friend NotInheritable Class TableNode
     Public Function Members() As RalvaRel.Navgate.Parsing.References.Members
         Dim result As New RalvaRel.Navgate.Parsing.References.Members
         For Each p In Fields
-            result.AddEntity(SingletonGroup02.Transform(p.Name, SingletonGroup02.Fifth), p.ToEntity(TableNo))
+            result.AddEntity(MemberNames.Transform(p.Name, MemberNames.KeyForm), p.ToEntity(TableNo))
         Next
         result.AddEntity("XZK", ToEntity())
         Return result

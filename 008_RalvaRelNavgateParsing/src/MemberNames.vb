@@ -1,12 +1,12 @@
 ''' <summary>
 ''' Converts member names into the form they are stored under.
 ''' </summary>
-Friend NotInheritable Class SingletonGroup02
+Friend NotInheritable Class MemberNames
 
     ''' <summary>
     ''' Upper case, the form of member keys.
     ''' </summary>
-    Friend Const Fifth As VbStrConv = VbStrConv.Uppercase
+    Friend Const KeyForm As VbStrConv = VbStrConv.Uppercase
 
     Friend Shared Function Transform(name As String, mode As VbStrConv) As String
         Return StrConv(name, mode)
