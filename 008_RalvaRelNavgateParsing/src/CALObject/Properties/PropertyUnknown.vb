@@ -6,7 +6,7 @@ Namespace CALObject.Properties
 		Inherits RalvaRel.Navgate.Parsing.CALObject.Properties.PropertyBase
 
 		Friend Overrides Sub Parse(ByVal parser As Parser)
-			parser.CodeMessages.Add(Range.StartLocation.Position, (ValueRange.StartLocation - 1).Position, String.Format(AlxPrs.pUnknownPropertyNotYetImplemented_y15Ph, Me.PropertyName), parser.ActiveParseObject.Obj)
+			parser.CodeMessages.Add(Range.StartLocation.Position, (ValueRange.StartLocation - 1).Position, String.Format(ParserMessages.UnknownPropertyNotYetImplemented, Me.PropertyName), parser.ActiveParseObject.Obj)
 		End Sub
 
 		Public Sub SetPropertyName(ByVal propertyName2 As String)

@@ -1,7 +1,7 @@
 ''' <summary>   Message formats of the parser.   </summary>
-Friend NotInheritable Class AlxPrs
+Friend NotInheritable Class ParserMessages
 
     ''' <summary>   {0} is the name of the property.   </summary>
-    Friend Const pUnknownPropertyNotYetImplemented_y15Ph As String = "{0}"
+    Friend Const UnknownPropertyNotYetImplemented As String = "{0}"
 
 End Class
