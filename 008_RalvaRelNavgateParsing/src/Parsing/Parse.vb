@@ -221,7 +221,7 @@ Namespace Parsing
                 If ReferenceManager.WaitForAnswer Then
                     Return
                 End If
-                Me.ObjectTree = EmptyMarker.ala(Me.Objs)
+                Me.ObjectTree = ObjectTreeBuilder.Build(Me.Objs)
                 Me.ObjectTree.Parse(Me)
             End If
 

@@ -9,7 +9,7 @@ Imports RalvaRel.Navgate.Parsing.ObjectTree
 ''' <summary>
 ''' Builds the object tree.
 ''' </summary>
-Friend NotInheritable Class EmptyMarker
+Friend NotInheritable Class ObjectTreeBuilder
 
     Private Sub New()
 
@@ -20,7 +20,7 @@ Friend NotInheritable Class EmptyMarker
     ''' its properties, its sections (elements with their properties and sections), its variables
     ''' and its procedures (with their variables). A trigger property holds its procedure.
     ''' </summary>
-    Friend Shared Function ala(objs As Collection(Of Obj)) As ObjectNodeObjects
+    Friend Shared Function Build(objs As Collection(Of Obj)) As ObjectNodeObjects
         Dim root As New ObjectNodeObjects
         For Each obj In objs
             Dim objectNode = Add(root, New ObjectNodeObject With {.Obj = obj})
