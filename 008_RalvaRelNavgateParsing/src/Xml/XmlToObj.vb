@@ -375,7 +375,7 @@ Partial Public NotInheritable Class XmlToObj
             Do While xmlReader.Depth > depth
                 Dim caption As New CALObject.Caption
                 ' Each call must consume one caption element, or the loop does not advance.
-                DefaultsHolder.ave(caption, xmlReader)
+                XmlExportReader.ReadCaption(caption, xmlReader)
                 variable.Captions.Items.Add(caption)
             Loop
             xmlReader.Read()

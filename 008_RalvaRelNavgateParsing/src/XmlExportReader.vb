@@ -4,7 +4,7 @@ Imports RalvaRel.Navgate.Parsing.CALObject
 ''' <summary>
 ''' Reads the parts of an XML export that are not properties.
 ''' </summary>
-Friend NotInheritable Class DefaultsHolder
+Friend NotInheritable Class XmlExportReader
 
     Private Sub New()
 
@@ -13,7 +13,7 @@ Friend NotInheritable Class DefaultsHolder
     ''' <summary>
     ''' Reads one caption element into caption and moves the reader past it.
     ''' </summary>
-    Friend Shared Sub ave(caption As Caption, reader As XmlReader)
+    Friend Shared Sub ReadCaption(caption As Caption, reader As XmlReader)
         ' Read like an option, by the position of its attributes: the language code, then the
         ' text. The two reads after it assume a caption element with no children.
         reader.MoveToAttribute(0)
