@@ -92,7 +92,7 @@ Namespace CALObject.Properties
 				loPopReader.GotoFirstCharacter()
 				lsWork = loPopReader.BaMid(loPopReader.OffSet, 5)
 				If lsWork = Chr(SpecialCharacters.ShiftIn) Then
-					StaticHolder.GetCALFilter(loPopReader, Filters)
+					PropertyValueReaders.GetCALFilter(loPopReader, Filters)
 				End If
 				Exit Do
 			Loop

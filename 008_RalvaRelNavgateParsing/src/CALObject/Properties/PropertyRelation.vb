@@ -29,7 +29,7 @@ Namespace CALObject.Properties
                     buf = reader.GetEscaped(34, 46, 32, -1)
                 End If
                 If buf = "vy" Then
-                    StaticHolder.GetCALFilter(reader, relation.Conditions)
+                    PropertyValueReaders.GetCALFilter(reader, relation.Conditions)
                     reader.GotoFirstCharacter()
                     startLocation = reader.Location
                     buf = reader.GetEscaped(34, 46, 32, -1)
@@ -49,7 +49,7 @@ Namespace CALObject.Properties
                 '   get the filter...
                 '
                 If reader.BaMid(reader.OffSet, 5) = "hwzmz" Then
-                    StaticHolder.GetCALFilter(reader, relation.Filters)
+                    PropertyValueReaders.GetCALFilter(reader, relation.Filters)
                 End If
                 '
                 Relations.Add(relation)

@@ -35,7 +35,7 @@ Namespace CALObject.Properties
             End If
 
             If p.BaMid(p.OffSet, 5) = "" Then
-                StaticHolder.GetCALFilter(p, Filters)
+                PropertyValueReaders.GetCALFilter(p, Filters)
             End If
 
         End Sub

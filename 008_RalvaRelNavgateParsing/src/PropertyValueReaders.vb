@@ -1,5 +1,5 @@
 ''' <summary>   Shared readers of property values.   </summary>
-Friend NotInheritable Class StaticHolder
+Friend NotInheritable Class PropertyValueReaders
 
     ''' <summary>
     ''' Reads a bracketed filter list (each entry read by Filter.ReadProperties) into filters,
