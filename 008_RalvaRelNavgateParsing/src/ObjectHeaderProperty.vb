@@ -46,8 +46,8 @@ Friend NotInheritable Class ObjectHeaderProperty
 
             If section IsNot Nothing Then
                 For Each element In section.Elements
-                    Dim itemElmt = DirectCast(element, TableElement2)
-                    If itemElmt.bcI = StaticInitializer.awo("k^]SZ") Then
+                    Dim itemElmt = DirectCast(element, XMLportElement)
+                    If itemElmt.SourceType = StaticInitializer.awo("k^]SZ") Then
                         If itemElmt.TableName.ToUpper = Text.ToUpper Then
                             Return
                         End If

@@ -62,7 +62,7 @@ Namespace CALObject.Elements
 				Case ElementType.Field : result = New ElementField(parent)
 				Case ElementType.Action : result = New RelatedTableElement(parent)
 				Case ElementType.Trigger : result = New TableElement(parent)
-				Case ElementType.Hint : result = New TableElement2(parent)
+				Case ElementType.Hint : result = New XMLportElement(parent)
 				Case ElementType.Summary : result = New PageLinkElement(parent)
 				Case ElementType.Group : result = New FormLinkElement(parent)
 				Case ElementType.QueryElement : result = New ElementQueryElement(parent)

@@ -89,13 +89,13 @@ Public NotInheritable Class PropertyLink
 
         Dim propTable = Parent.GetPropertyByPropertyType(PropertyType.bcX)
 
-        If Not (propTable Is Nothing) AndAlso Parent.GetType Is GetType(TableElement2) Then
+        If Not (propTable Is Nothing) AndAlso Parent.GetType Is GetType(XMLportElement) Then
 
             Dim elmt = DirectCast(Parent, IElement)
 
             For Each element In elmt.Parent.Elements
 
-                Dim tableNoElmt = DirectCast(element, TableElement2)
+                Dim tableNoElmt = DirectCast(element, XMLportElement)
 
                 If String.Compare(tableNoElmt.TableName, propTable.Text, True) = 0 Then
                     Return tableNoElmt.TableNo

@@ -1,4 +1,4 @@
-Partial Friend NotInheritable Class TableElement2
+Partial Friend NotInheritable Class XMLportElement
 
     ''' <summary>   The number of the element's own table, 0 when it has none.   </summary>
     Friend Property TableNo As Integer
@@ -11,7 +11,7 @@ Partial Friend NotInheritable Class TableElement2
     End Property
 
     ''' <summary>   The kind of source of the element, as the C/AL reader sets it.   </summary>
-    Friend Property bcI As String
+    Friend Property SourceType As String
 
     ''' <summary>   The element's own table, or tableNo (the parent's) when it has none.   </summary>
     Private Function ResolveTableNo(ByVal tableNo As Integer) As Integer

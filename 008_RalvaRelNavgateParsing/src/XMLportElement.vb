@@ -1,6 +1,6 @@
 Imports RalvaRel.Navgate.Parsing.CALObject.Elements
 
-Partial Friend NotInheritable Class TableElement2
+Partial Friend NotInheritable Class XMLportElement
 
     Inherits ElementBase
 
