@@ -2,38 +2,38 @@ Partial Public NotInheritable Class Specifications
 
 #Region "Xml Names"
     ' Elements of the specification file.
-    Private Const NAME_A As String = "Specification"
-    Private Const NAME_BC As String = "Properties"
-    Private Const NAME_BH As String = "Definitions"
-    Private Const NAME_BB As String = "Elements"
-    Private Const NAME_BD As String = "ElementContainer"
-    Private Const NAME_AZ As String = "Containers"
-    Private Const NAME_BF As String = "Objects"
-    Private Const NAME_AA As String = "PropertyOptions"
-    Private Const NAME_AB As String = "SystemFunctions"
-    Private Const NAME_Z As String = "ValueTypeMembers"
-    Private Const NAME_BJ As String = "ObjectHeader"
-    Private Const NAME_S As String = "Control"
-    Private Const NAME_AS As String = "ObjectProperties"
-    Private Const NAME_M As String = "Sections"
-    Private Const NAME_BN As String = "Sequence"
-    Private Const NAME_BL As String = "ElementContainers"
+    Private Const NAME_SPECIFICATION As String = "Specification"
+    Private Const NAME_PROPERTIES As String = "Properties"
+    Private Const NAME_DEFINITIONS As String = "Definitions"
+    Private Const NAME_ELEMENTS As String = "Elements"
+    Private Const NAME_ELEMENTCONTAINER As String = "ElementContainer"
+    Private Const NAME_CONTAINERS As String = "Containers"
+    Private Const NAME_OBJECTS As String = "Objects"
+    Private Const NAME_PROPERTYOPTIONS As String = "PropertyOptions"
+    Private Const NAME_SYSTEMFUNCTIONS As String = "SystemFunctions"
+    Private Const NAME_VALUETYPEMEMBERS As String = "ValueTypeMembers"
+    Private Const NAME_OBJECTHEADER As String = "ObjectHeader"
+    Private Const NAME_CONTROL As String = "Control"
+    Private Const NAME_OBJECTPROPERTIES As String = "ObjectProperties"
+    Private Const NAME_SECTIONS As String = "Sections"
+    Private Const NAME_SEQUENCE As String = "Sequence"
+    Private Const NAME_ELEMENTCONTAINERS As String = "ElementContainers"
 
     ' Attributes of the specification file.
-    Private Const NAME_AY As String = "version"
-    Private Const NAME_AF As String = "id"
-    Private Const NAME_Q As String = "name"
-    Private Const NAME_AV As String = "value"
-    Private Const NAME_R As String = "default"
-    Private Const NAME_N As String = "hidden"
-    Private Const NAME_O As String = "mostUsed"
-    Private Const NAME_AW As String = "propertyOffset"
-    Private Const NAME_T As String = "length"
-    Private Const NAME_AX As String = "isHidden"
-    Private Const NAME_BU As String = "valueProperty"
-    Private Const NAME_AD As String = "position"
-    Private Const NAME_D As String = "inScope"
-    Private Const NAME_E As String = "objectType"
+    Private Const NAME_VERSION As String = "version"
+    Private Const NAME_ID As String = "id"
+    Private Const NAME_NAME As String = "name"
+    Private Const NAME_VALUE As String = "value"
+    Private Const NAME_DEFAULT As String = "default"
+    Private Const NAME_HIDDEN As String = "hidden"
+    Private Const NAME_MOSTUSED As String = "mostUsed"
+    Private Const NAME_PROPERTYOFFSET As String = "propertyOffset"
+    Private Const NAME_LENGTH As String = "length"
+    Private Const NAME_ISHIDDEN As String = "isHidden"
+    Private Const NAME_VALUEPROPERTY As String = "valueProperty"
+    Private Const NAME_POSITION As String = "position"
+    Private Const NAME_INSCOPE As String = "inScope"
+    Private Const NAME_OBJECTTYPE As String = "objectType"
     Private Const NAME_TYPE As String = "type"
     Private Const NAME_VALUETYPE As String = "valueType"
     Private Const NAME_KEY As String = "key"
@@ -47,11 +47,11 @@ Partial Public NotInheritable Class Specifications
 
     ' Values of the specification file.
     ''' <summary>   The value of a true flag attribute.   </summary>
-    Private Const NAME_J As String = "Yes"
+    Private Const NAME_YES As String = "Yes"
     ''' <summary>   Separates the options of a property.   </summary>
-    Private Const NAME_C As String = ","
+    Private Const NAME_OPTIONSEPARATOR As String = ","
     ''' <summary>   Name of the section whose presence marks an object type as loaded.   </summary>
-    Private Const NAME_L As String = "yVZS[L"
+    Private Const NAME_LOADEDSECTION As String = "yVZS[L"
 #End Region
 
 #Region "Messages"
@@ -67,7 +67,7 @@ Partial Public NotInheritable Class Specifications
     ''' the order of the file.
     ''' </summary>
     Private Shared Sub ReadSpecificationDefinition()
-        CALObject.Sections.SectionType.Add(Reader.GetAttribute(NAME_AV))
+        CALObject.Sections.SectionType.Add(Reader.GetAttribute(NAME_VALUE))
         Reader.Read()
         Reader.Read()
     End Sub
@@ -86,7 +86,7 @@ Partial Public NotInheritable Class Specifications
         name = Reader.Name
         depth = Reader.Depth
         isEmpty = Reader.IsEmptyElement
-        If Integer.TryParse(Reader.GetAttribute(NAME_AF), propertyId) Then
+        If Integer.TryParse(Reader.GetAttribute(NAME_ID), propertyId) Then
             definition = CALObject.Properties.PropertyType.Add(propertyId, name)
         Else
             definition = CALObject.Properties.PropertyType.Add(name)
@@ -106,7 +106,7 @@ Partial Public NotInheritable Class Specifications
             Exit Sub
         End If
         Do While Reader.Depth = depth + 1
-            If Reader.Name = NAME_M Then
+            If Reader.Name = NAME_SECTIONS Then
                 definition.Sections = New CALObject.Sections.SectionDefinitions
                 ReadSpecificationSections(definition.Sections)
             Else
@@ -133,14 +133,14 @@ Partial Public NotInheritable Class Specifications
             attribute = Reader.Name
             If attribute = NAME_KEY Then
                 key = Reader.Value
-            ElseIf attribute = NAME_Q Then
+            ElseIf attribute = NAME_NAME Then
                 name = Reader.Value
             ElseIf attribute = NAME_TYPE Then
                 mainType = DirectCast([Enum].Parse(GetType(CALObject.Sections.SectionMainType), Reader.Value), CALObject.Sections.SectionMainType)
             ElseIf attribute = NAME_ELEMENT Then
                 elementId = CALObject.Elements.ElementType.Add(Reader.Value).Id
             ElseIf attribute = NAME_SKIP Then
-                skipIfEmpty = (Reader.Value = NAME_J)
+                skipIfEmpty = (Reader.Value = NAME_YES)
             End If
         Next
         If name Is Nothing Then name = key
@@ -154,7 +154,7 @@ Partial Public NotInheritable Class Specifications
     ''' when the entry has none.
     ''' </summary>
     Private Shared Sub ReadSpecificationPropertyOption(ByVal propertyId As Integer, ByVal value As String)
-        Dim options As String = Reader.GetAttribute(NAME_AV)
+        Dim options As String = Reader.GetAttribute(NAME_VALUE)
         If options Is Nothing Then options = value
         SetPropertyOptions(propertyId, options)
         Reader.Read()
@@ -183,12 +183,12 @@ Partial Public NotInheritable Class Specifications
                 kind = DirectCast([Enum].Parse(GetType(References.Entities.EntityType), Reader.Value), References.Entities.EntityType)
             ElseIf attribute = NAME_VALUETYPE Then
                 returnValue = DirectCast([Enum].Parse(GetType(CALObject.ValueType), Reader.Value), CALObject.ValueType)
-            ElseIf attribute = NAME_T Then
+            ElseIf attribute = NAME_LENGTH Then
                 length = CInt(Reader.Value)
             ElseIf attribute = NAME_RETURNNAME Then
                 returnValueName = Reader.Value
             ElseIf attribute = NAME_OPTIONAL Then
-                returnValueOptional = (Reader.Value = NAME_J)
+                returnValueOptional = (Reader.Value = NAME_YES)
             End If
         Next
         If isEmpty Then
@@ -213,16 +213,16 @@ Partial Public NotInheritable Class Specifications
         For i = 0 To Reader.AttributeCount - 1
             Reader.MoveToAttribute(i)
             attribute = Reader.Name
-            If attribute = NAME_Q Then
+            If attribute = NAME_NAME Then
                 parameter.Name = Reader.Value
             ElseIf attribute = NAME_VALUETYPE Then
                 valueKind = DirectCast([Enum].Parse(GetType(CALObject.ValueType), Reader.Value), CALObject.ValueType)
-            ElseIf attribute = NAME_T Then
+            ElseIf attribute = NAME_LENGTH Then
                 length = CInt(Reader.Value)
             ElseIf attribute = NAME_REPEAT Then
                 parameter.Repeat = DirectCast([Enum].Parse(GetType(References.RepeatableType), Reader.Value), References.RepeatableType)
             ElseIf attribute = NAME_VAR Then
-                parameter.Variable = (Reader.Value = NAME_J)
+                parameter.Variable = (Reader.Value = NAME_YES)
             End If
         Next
         parameter.Value = New CALObject.Value(valueKind, length)

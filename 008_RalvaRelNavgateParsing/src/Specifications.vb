@@ -165,30 +165,30 @@ Partial Public NotInheritable Class Specifications
             Reader.Read()
             Reader.Read()
             Reader.Read()
-            If mXml.Name <> NAME_A Then ReadUnknown()
-            Settings.VersionNo = CDbl(Reader.GetAttribute(NAME_AY))
+            If mXml.Name <> NAME_SPECIFICATION Then ReadUnknown()
+            Settings.VersionNo = CDbl(Reader.GetAttribute(NAME_VERSION))
             Reader.Read()
             Reader.Read()
 
             Do While Reader.Depth = 1
                 name = Reader.Name
-                If name = NAME_BF Then
+                If name = NAME_OBJECTS Then
                     ReadSpecificationObjects()
-                ElseIf name = NAME_BB Then
+                ElseIf name = NAME_ELEMENTS Then
                     ReadSpecificationElements()
-                ElseIf name = NAME_BC Then
+                ElseIf name = NAME_PROPERTIES Then
                     ReadSpecificationProperties()
-                ElseIf name = NAME_BD Then
+                ElseIf name = NAME_ELEMENTCONTAINER Then
                     ReadSpecificationElementContainer()
-                ElseIf name = NAME_AZ Then
+                ElseIf name = NAME_CONTAINERS Then
                     ReadSpecificationContainers()
-                ElseIf name = NAME_AA Then
+                ElseIf name = NAME_PROPERTYOPTIONS Then
                     ReadSpecificationPropertyOptions()
-                ElseIf name = NAME_AB Then
+                ElseIf name = NAME_SYSTEMFUNCTIONS Then
                     ReadSpecificationSystemFunctions()
-                ElseIf name = NAME_BH Then
+                ElseIf name = NAME_DEFINITIONS Then
                     ReadSpecificationDefinitions()
-                ElseIf name = NAME_Z Then
+                ElseIf name = NAME_VALUETYPEMEMBERS Then
                     ReadSpecificationValueTypeMembers()
                 Else
                     ReadUnknown()
@@ -234,9 +234,9 @@ Partial Public NotInheritable Class Specifications
         For i = 0 To Reader.AttributeCount - 1
             Reader.MoveToAttribute(i)
             attribute = Reader.Name
-            If attribute = NAME_Q Then
+            If attribute = NAME_NAME Then
                 name = Reader.Value
-            ElseIf attribute = NAME_AV Then
+            ElseIf attribute = NAME_VALUE Then
                 value = Reader.Value
             End If
         Next
@@ -261,12 +261,12 @@ Partial Public NotInheritable Class Specifications
         For i = 0 To Reader.AttributeCount - 1
             Reader.MoveToAttribute(i)
             attribute = Reader.Name
-            If attribute = NAME_R Then
+            If attribute = NAME_DEFAULT Then
                 expression = Reader.Value
-            ElseIf attribute = NAME_N Then
-                isHidden = (Reader.Value = NAME_J)
-            ElseIf attribute = NAME_O Then
-                isMostUsed = (Reader.Value = NAME_J)
+            ElseIf attribute = NAME_HIDDEN Then
+                isHidden = (Reader.Value = NAME_YES)
+            ElseIf attribute = NAME_MOSTUSED Then
+                isMostUsed = (Reader.Value = NAME_YES)
             End If
         Next
         Call container.AddProperty(property_id, expression)
@@ -289,7 +289,7 @@ Partial Public NotInheritable Class Specifications
         Reader.Read()
         Reader.Read()
         Do While Reader.Depth = 2
-            If Reader.Name = NAME_S Then
+            If Reader.Name = NAME_CONTROL Then
                 container = ReadContainerDefinition()
                 SecondaryContainer = container
                 ControlContainer = CreateExtendedContainer(SecondaryContainer)
@@ -349,7 +349,7 @@ Partial Public NotInheritable Class Specifications
         Reader.Read()
         Reader.Read()
         Do While Reader.Depth = 2
-            If Reader.Name = NAME_BJ Then
+            If Reader.Name = NAME_OBJECTHEADER Then
                 PrimaryContainer = ReadContainerDefinition()
             Else
                 ReadSpecificationObject()
@@ -362,18 +362,18 @@ Partial Public NotInheritable Class Specifications
     Private Shared Sub ReadSpecificationObject()
         Dim obj As ObjectDefinition
         Dim name As String
-        obj = CALObject.ObjectType.Add(CInt(Reader.GetAttribute(NAME_AF)), Reader.Name)
+        obj = CALObject.ObjectType.Add(CInt(Reader.GetAttribute(NAME_ID)), Reader.Name)
         Reader.Read()
         Reader.Read()
         Do While Reader.Depth = 3
             name = Reader.Name
-            If name = NAME_M Then
+            If name = NAME_SECTIONS Then
                 obj.Sections = New CALObject.Sections.SectionDefinitions
                 ReadSpecificationSections(obj.Sections)
-                obj.IsLoaded = obj.Sections.ContainsKey(NAME_L)
-            ElseIf name = NAME_AS Then
+                obj.IsLoaded = obj.Sections.ContainsKey(NAME_LOADEDSECTION)
+            ElseIf name = NAME_OBJECTPROPERTIES Then
                 obj.PropertyContainerDefinition = ReadContainerDefinition()
-            ElseIf name = NAME_AB Then
+            ElseIf name = NAME_SYSTEMFUNCTIONS Then
                 References.SystemFunctionManager.ObjectMembers.Add(obj.Id, ReadSpecificationMembers(Reader.Depth))
             Else
                 ReadUnknown()
@@ -414,13 +414,13 @@ Partial Public NotInheritable Class Specifications
         For i = 0 To Reader.AttributeCount - 1
             Reader.MoveToAttribute(i)
             attribute = Reader.Name
-            If attribute = NAME_AW Then
+            If attribute = NAME_PROPERTYOFFSET Then
                 element.PropertyOffset = CInt(Reader.Value)
-            ElseIf attribute = NAME_T Then
+            ElseIf attribute = NAME_LENGTH Then
                 element.Length = CInt(Reader.Value)
-            ElseIf attribute = NAME_AX Then
-                element.IsHidden = (Reader.Value = NAME_J)
-            ElseIf attribute = NAME_BU Then
+            ElseIf attribute = NAME_ISHIDDEN Then
+                element.IsHidden = (Reader.Value = NAME_YES)
+            ElseIf attribute = NAME_VALUEPROPERTY Then
                 element.ValueCount = PropertyType.Add(Reader.Value).Id
             End If
         Next
@@ -428,15 +428,15 @@ Partial Public NotInheritable Class Specifications
         Reader.Read()
         Do While Reader.Depth = 3
             name = Reader.Name
-            If name = NAME_BN Then
+            If name = NAME_SEQUENCE Then
                 ReadSpecificationElementsSequence(element)
-            ElseIf name = NAME_BC Then
+            ElseIf name = NAME_PROPERTIES Then
                 element.PropertyContainerDefinition = ReadContainerDefinition()
-            ElseIf name = NAME_AB Then
+            ElseIf name = NAME_SYSTEMFUNCTIONS Then
                 References.SystemFunctionManager.TypeMembers.Add(element.Id, ReadSpecificationMembers(Reader.Depth))
-            ElseIf name = NAME_BL Then
+            ElseIf name = NAME_ELEMENTCONTAINERS Then
                 ReadSpecificationElementContainers(element)
-            ElseIf name = NAME_M Then
+            ElseIf name = NAME_SECTIONS Then
                 element.Sections = New CALObject.Sections.SectionDefinitions
                 ReadSpecificationSections(element.Sections)
             Else
@@ -465,7 +465,7 @@ Partial Public NotInheritable Class Specifications
         location.PropertyId = PropertyType.Add(name).Id
         For i = 0 To Reader.AttributeCount - 1
             Reader.MoveToAttribute(i)
-            If Reader.Name = NAME_AD Then
+            If Reader.Name = NAME_POSITION Then
                 location.Position = CInt(Reader.Value)
             End If
         Next
@@ -513,7 +513,7 @@ Partial Public NotInheritable Class Specifications
         Dim values As New StringCollection
         Dim upperValues As New StringCollection
         Dim value As String
-        For Each value In Split(options, NAME_C)
+        For Each value In Split(options, NAME_OPTIONSEPARATOR)
             values.Add(value)
             upperValues.Add(value.ToUpper())
         Next
@@ -603,9 +603,9 @@ Partial Public NotInheritable Class Specifications
         For i = 0 To Reader.AttributeCount - 1
             Reader.MoveToAttribute(i)
             attribute = Reader.Name
-            If attribute = NAME_D Then
-                inScope = (Reader.Value = NAME_J)
-            ElseIf attribute = NAME_E Then
+            If attribute = NAME_INSCOPE Then
+                inScope = (Reader.Value = NAME_YES)
+            ElseIf attribute = NAME_OBJECTTYPE Then
                 objectTypeId = CALObject.ObjectType.GetByKey(Reader.Value).Id
             End If
         Next
