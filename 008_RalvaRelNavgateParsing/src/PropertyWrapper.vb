@@ -11,12 +11,12 @@ Imports RalvaRel.Navgate.Parsing.CALObject.Properties
         ''' <summary>
         ''' The wrapped property.
         ''' </summary>
-        Protected gj As IProperty
+        Protected mProperty As IProperty
 
 #Region " Construction/Destruction "
 
         Public Sub New(ByVal prop2 As IProperty)
-            gj = prop2
+            mProperty = prop2
         End Sub
 
 #End Region
@@ -49,11 +49,11 @@ Imports RalvaRel.Navgate.Parsing.CALObject.Properties
         ''' </summary>
         Public Overridable Property XmlValue As String Implements IXmlPersistable.XmlValue
             Get
-                Return gj.Text
+                Return mProperty.Text
             End Get
             Set(value As String)
-                gj.Text = value
-                gj.ParseText()
+                mProperty.Text = value
+                mProperty.ParseText()
             End Set
         End Property
 
