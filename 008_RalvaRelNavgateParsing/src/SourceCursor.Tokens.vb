@@ -40,10 +40,10 @@ Partial Friend NotInheritable Class SourceCursor
     ''' </summary>
     Friend Property PropertyValueMode As Boolean
         Get
-            Return Me.PrepCache
+            Return Me.PropertyValueModeOn
         End Get
         Set(ByVal value As Boolean)
-            Me.PrepCache = value
+            Me.PropertyValueModeOn = value
         End Set
     End Property
 

@@ -19,7 +19,7 @@ Friend NotInheritable Partial Class SourceCursor
 
     Private CodeBuffer As Byte()
     Private CC As Integer
-    Private PrepCache As Boolean
+    Private PropertyValueModeOn As Boolean
     Private C1 As Integer
     Private CLine As Integer
     Private CLineStartPos As Integer
