@@ -89,8 +89,8 @@ Friend NotInheritable Class ObjectLinkElement : Inherits ElementBase
 
         If IsNothing(cp) Then Return MyBase.RelatedTableNo()
 
-        Dim aucCp As ObjectProperty = CType(cp, ObjectProperty)
-        Return ReferenceManager.ResolveFieldNo(aucCp.ObjectType, aucCp.ObjectNo)
+        Dim objectProp As ObjectProperty = CType(cp, ObjectProperty)
+        Return ReferenceManager.ResolveFieldNo(objectProp.ObjectType, objectProp.ObjectNo)
     End Function
 
 End Class
