@@ -5,10 +5,10 @@ Partial Friend NotInheritable Class BasicEntity
     ''' </summary>
     Friend Property TableNo As Integer
         Get
-            Return arguments
+            Return tableNumber
         End Get
         Set(value As Integer)
-            arguments = value
+            tableNumber = value
         End Set
     End Property
 

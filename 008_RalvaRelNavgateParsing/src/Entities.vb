@@ -4,7 +4,7 @@ Imports RalvaRel.Navgate.Parsing.References.Entities
 Friend NotInheritable Class BasicEntity
     Inherits EntityBase
 
-    Private arguments As Integer
+    Private tableNumber As Integer
 
 End Class
 
