@@ -48,7 +48,7 @@ Public NotInheritable Class PropReader
 
 	Sub New(text As String, startlocation2 As Location)
 
-		Me.CALCode = MyModule.Encoding.GetBytes(text)
+		Me.CALCode = ByteReaders.Encoding.GetBytes(text)
 		Me.CP = Me.CALCode.Length
 		' A property added in the grid has no start yet: its locations count from the start of its text.
 		Me.StartLocation = If(startlocation2, New Location)
@@ -304,7 +304,7 @@ Public NotInheritable Class PropReader
 
 		If startPos + length <= Me.CALCode.Length Then
 
-			Return MyModule.Encoding.GetString(CALCode, startPos, length)
+			Return ByteReaders.Encoding.GetString(CALCode, startPos, length)
 
 		Else
 

@@ -1,5 +1,5 @@
 ''' <summary>   Shared settings of the byte readers.   </summary>
-Friend NotInheritable Class MyModule
+Friend NotInheritable Class ByteReaders
 
     Private Shared ReadOnly mEncoding As System.Text.Encoding = System.Text.Encoding.GetEncoding(1252)
 
