@@ -6,7 +6,7 @@ Friend NotInheritable Class Translation
     ''' <summary>
     ''' The value given to a literal token: a plain value whose kind the token's id tells.
     ''' </summary>
-    Friend Shared ReadOnly Property Visual As CALObject.Value
+    Friend Shared ReadOnly Property LiteralValue As CALObject.Value
         Get
             Return New CALObject.Value(CALObject.ValueType.Value)
         End Get

@@ -13,7 +13,7 @@ Friend NotInheritable Class ValueToken
         End Get
         Set(value As String)
             Me._Text = value
-            MyBase.Identity.ReturnValue = Translation.Visual
+            MyBase.Identity.ReturnValue = Translation.LiteralValue
         End Set
     End Property
 
