@@ -137,7 +137,7 @@ Partial Public NotInheritable Class Specifications
     Private Shared Sub InitializePropertyValueTypeDialog()
         PropertyValueTypeDialog.Add(PropertyValueType.Trigger)
         PropertyValueTypeDialog.Add(PropertyValueType.Relation)
-        PropertyValueTypeDialog.Add(CType(2, PropertyValueType))
+        PropertyValueTypeDialog.Add(PropertyValueType.Caption)
         PropertyValueTypeDialog.Add(PropertyValueType.CalcFormula)
         PropertyValueTypeDialog.Add(PropertyValueType.View)
         PropertyValueTypeDialog.Add(PropertyValueType.Link)
