@@ -80,9 +80,7 @@ Friend NotInheritable Partial Class SourceCursor
             If Me.IsDoubledStopCharacter(stopCharacter) Then Me.OffSet += 2 Else Me.OffSet += 1
         Loop
         If Not Me.AtEnd() Then Me.OffSet += 1
-        Dim readtoString As String = Me.BaMid(startPos:=start, length:=(Me.OffSet - start))
-
-        Return (readtoString)
+        Return Me.BaMid(startPos:=start, length:=(Me.OffSet - start))
     End Function
 
     Private Function BaMid(ByVal startPos As Integer, ByVal length As Integer) As String
