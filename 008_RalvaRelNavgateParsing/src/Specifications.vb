@@ -597,7 +597,7 @@ Partial Public NotInheritable Class Specifications
         Dim name, attribute As String
         Dim inScope As Boolean
         Dim objectTypeId, i As Integer
-        Dim entity As SimpleEntity
+        Dim entity As SystemGroupEntity
         Dim functionInstance As Identification.Instance
         name = Reader.Name
         For i = 0 To Reader.AttributeCount - 1
@@ -609,7 +609,7 @@ Partial Public NotInheritable Class Specifications
                 objectTypeId = CALObject.ObjectType.GetByKey(Reader.Value).Id
             End If
         Next
-        entity = New SimpleEntity
+        entity = New SystemGroupEntity
         entity.EntityType = References.Entities.EntityType.SystemGroup
         entity.Name = name
         If objectTypeId <> 0 Then entity.ObjectType = objectTypeId

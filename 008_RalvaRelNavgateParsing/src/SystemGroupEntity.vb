@@ -4,7 +4,7 @@ Imports RalvaRel.Navgate.Parsing.References.Entities
 ''' A group of system functions from the specification. ObjectType holds the object type the
 ''' group belongs to, 0 for none.
 ''' </summary>
-Friend NotInheritable Class SimpleEntity
+Friend NotInheritable Class SystemGroupEntity
     Inherits EntityBase
 
 End Class
