@@ -5,6 +5,6 @@ Friend NotInheritable Class ObjCode
     Friend Const colSep As String = "="
 
     ''' <summary>   Written after the language code of a caption, before the caption.   </summary>
-    Friend Const colSep2 As String = "="
+    Friend Const languageSep As String = "="
 
 End Class

@@ -138,7 +138,7 @@ Public NotInheritable Class PropertyCaption
 
 			End If
 
-			sb.Append(c.LanguageCode & ObjCode.colSep2)
+			sb.Append(c.LanguageCode & ObjCode.languageSep)
 			sb.Append(c.GetEscapedValue())
 
 			first = False

@@ -185,7 +185,7 @@ Public NotInheritable Class Variable
         If Captions IsNot Nothing AndAlso Captions.Items.Count > 0 Then
             Dim texts As New List(Of String)
             For Each item As Caption In Captions.Items
-                texts.Add(item.LanguageCode & ObjCode.colSep2 & item.Value)
+                texts.Add(item.LanguageCode & ObjCode.languageSep & item.Value)
             Next
             sb.Append(" '" & Replace(String.Join(";", texts), "'", "''") & "'")
         End If
