@@ -162,7 +162,7 @@ Namespace Compiler
       ' This runs whenever the flag is set, even if the keyed instance was missing and nothing was
       ' added to the scope above.
       If usesFormScope Then
-        ActiveParseObject.Scope.amn()
+        ActiveParseObject.Scope.RemoveObject()
       End If
     End Sub
 #End Region
@@ -186,13 +186,13 @@ Namespace Compiler
 #Region "   Procedures"
     Private Sub CollectTokens()
       Dim token As Tokens.IToken = Nothing
-      Cursor.EJ = False
+      Cursor.PropertyValueMode = False
       ' CurrentNode is read again on every call, so a node switch made inside Prepare or AddToken
       ' routes the remaining calls for this token to the new node.
-      While Cursor.aej(token)
+      While Cursor.ReadToken(token)
         If token.Id = Tokens.TokenId.Break Then
           If CurrentNode.Type = SyntaxNodes.NodeType.Switch Then
-            token = DirectCast(token, BreakToken).agr()
+            token = DirectCast(token, BreakToken).AsIdentifier()
           End If
         End If
         ' Identifiers are recorded before the end check, so an identifier at or past EndOffset is
@@ -223,14 +223,14 @@ Namespace Compiler
       Dim hasTerminatingChar As Boolean
       Dim token As Tokens.IToken = Nothing
       Dim isFirstToken As Boolean = True
-      Cursor.EJ = False
-      While Cursor.aej(token)
+      Cursor.PropertyValueMode = False
+      While Cursor.ReadToken(token)
         If token.Id = Tokens.TokenId.Identifier Then IdentificationTokens.Add(token)
-        ' A leading OpenProperty switches the cursor to EJ mode, where only CloseProperty ends the
+        ' A leading OpenProperty switches the cursor to property-value mode, where only CloseProperty ends the
         ' value; otherwise a semicolon does.
         If isFirstToken Then
           If token.Id = Tokens.TokenId.OpenProperty Then
-            Cursor.EJ = True
+            Cursor.PropertyValueMode = True
             skipToken = True
           End If
           isFirstToken = False
@@ -238,7 +238,7 @@ Namespace Compiler
         ' Reaching EndOffset ends the value in either mode; the ending token is never added to a
         ' node.
         If token.StartOffset >= EndOffset Then hasTerminatingChar = True
-        If Cursor.EJ Then
+        If Cursor.PropertyValueMode Then
           If token.Id = Tokens.TokenId.CloseProperty Then hasTerminatingChar = True
         ElseIf token.Id = Tokens.TokenId.SemiColon Then
           hasTerminatingChar = True
@@ -277,17 +277,17 @@ Namespace Compiler
       For Each withScopeItem In WithScopes
         ' A with-scope applies when StartOffset <= offset < EndOffset.
         If Not (withScopeItem.StartOffset > offset) And withScopeItem.EndOffset > offset Then
-          ActiveParseObject.Scope.amj(withScopeItem)
+          ActiveParseObject.Scope.ReenterWith(withScopeItem)
         End If
       Next
 
       ' Replays the stored source from the first token of the enclosing line node up to and
       ' including the first token that ends at or past offset.
-      Cursor.aeu(lineSyntaxNode.Tokens(0))
+      Cursor.MoveToToken(lineSyntaxNode.Tokens(0))
       SyntaxNodeLine = New SyntaxNodes.SyntaxNodeMainProcedure(Me)
       CurrentNode = SyntaxNodeLine
 
-      While Cursor.aej(token)
+      While Cursor.ReadToken(token)
         CurrentNode.Prepare(token)
         If token.Type = Tokens.TokenType.Empty Then
           CurrentNode.Tokens.Add(token)
@@ -303,7 +303,7 @@ Namespace Compiler
         End If
       End While
 
-      While lineCursor.aej(token)
+      While lineCursor.ReadToken(token)
         With token.StartLocation
           ' Shifts line-relative offsets into source offsets; a token at 3 with offset 120 ends up
           ' at 123.
@@ -322,7 +322,7 @@ Namespace Compiler
       End While
 
       CloseNodes(SyntaxNodeLine, offset + 10000)
-      ActiveParseObject.Scope.amo()
+      ActiveParseObject.Scope.LeaveReenteredWiths()
     End Sub
 #End Region
 
@@ -346,12 +346,12 @@ Namespace Compiler
     Public Function LineTokenAtOffset(ByVal offset As Integer, identifierIsPreferred As Boolean) As Tokens.IToken
       If Me.SyntaxNodeLine Is Nothing Then Return New NoneToken
       Dim token = Me.SyntaxNodeLine.TokenAtOffset(offset)
-      ' When an identifier is preferred and the token at offset fails StandardHelpers.ago, the
+      ' When an identifier is preferred and the token at offset fails StandardHelpers.IsIdentifier, the
       ' token one position to the left is used if it passes, as when the caret sits just after a
       ' word.
-      If identifierIsPreferred AndAlso Not StandardHelpers.ago(token) Then
+      If identifierIsPreferred AndAlso Not StandardHelpers.IsIdentifier(token) Then
         Dim tokenBefore = Me.SyntaxNodeLine.TokenAtOffset(offset - 1)
-        If StandardHelpers.ago(tokenBefore) Then token = tokenBefore
+        If StandardHelpers.IsIdentifier(tokenBefore) Then token = tokenBefore
       End If
       If token.Id = Tokens.TokenId.None Then
         _previousTokenOffset = 0

@@ -221,7 +221,7 @@ Namespace Parsing
                 If ReferenceManager.WaitForAnswer Then
                     Return
                 End If
-                Me.ObjectTree = EmptyMarker.ala(Me.Objs)
+                Me.ObjectTree = ObjectTreeBuilder.Build(Me.Objs)
                 Me.ObjectTree.Parse(Me)
             End If
 
@@ -345,7 +345,7 @@ Namespace Parsing
             Compiler.Keywords.Initialize()
             Dim cursor As New SourceCursor(code)
             Dim token As Compiler.Tokens.IToken = Nothing
-            While cursor.aej(token)
+            While cursor.ReadToken(token)
                 Yield token
             End While
         End Function

@@ -1,6 +1,5 @@
 Imports RalvaRel.Navgate.Parsing.Parsing
 Imports RalvaRel.Navgate.Parsing.Navigate
-Imports ___codefort
 
 Namespace CALObject.Properties
     Public NotInheritable Class PropertyView
@@ -36,7 +35,7 @@ Namespace CALObject.Properties
             End If
 
             If p.BaMid(p.OffSet, 5) = "" Then
-                StaticHolder.GetCALFilter(p, Filters)
+                PropertyValueReaders.GetCALFilter(p, Filters)
             End If
 
         End Sub

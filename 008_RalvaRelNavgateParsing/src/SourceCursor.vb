@@ -1,5 +1,3 @@
-Imports RalvaRel.Navgate.Parsing
-Namespace Global.___codefort
 Friend NotInheritable Partial Class SourceCursor
     
 #Region "Constructor"
@@ -21,7 +19,7 @@ Friend NotInheritable Partial Class SourceCursor
 
     Private CodeBuffer As Byte()
     Private CC As Integer
-    Private PrepCache As Boolean
+    Private PropertyValueModeOn As Boolean
     Private C1 As Integer
     Private CLine As Integer
     Private CLineStartPos As Integer
@@ -62,10 +60,10 @@ Friend NotInheritable Partial Class SourceCursor
 
     Private Function Read(ByRef stopCharacter As Integer) As String
         Dim start As Integer = Me.OffSet
-        Do While Not Me.aer(stopCharacter) And Not Me.aes()
-            If Me.aek(stopCharacter) Then Me.OffSet += 2 Else Me.OffSet += 1
+        Do While Not Me.IsStopCharacter(stopCharacter) And Not Me.AtEnd()
+            If Me.IsDoubledStopCharacter(stopCharacter) Then Me.OffSet += 2 Else Me.OffSet += 1
         Loop
-        If Not Me.aes() Then Me.OffSet += 1
+        If Not Me.AtEnd() Then Me.OffSet += 1
         If start = Me.OffSet Then
             Me.OffSet += 1
             Return ""
@@ -78,13 +76,11 @@ Friend NotInheritable Partial Class SourceCursor
     Private Function ReadTill(ByRef stopCharacter As Integer) As String
         Dim start As Integer = Me.OffSet
         Me.OffSet += 1
-        Do While Not Me.aer(stopCharacter) And Not Me.aes()
-            If Me.aek(stopCharacter) Then Me.OffSet += 2 Else Me.OffSet += 1
+        Do While Not Me.IsStopCharacter(stopCharacter) And Not Me.AtEnd()
+            If Me.IsDoubledStopCharacter(stopCharacter) Then Me.OffSet += 2 Else Me.OffSet += 1
         Loop
-        If Not Me.aes() Then Me.OffSet += 1
-        Dim readtoString As String = Me.BaMid(startPos:=start, length:=(Me.OffSet - start))
-
-        Return (readtoString)
+        If Not Me.AtEnd() Then Me.OffSet += 1
+        Return Me.BaMid(startPos:=start, length:=(Me.OffSet - start))
     End Function
 
     Private Function BaMid(ByVal startPos As Integer, ByVal length As Integer) As String
@@ -98,8 +94,7 @@ Friend NotInheritable Partial Class SourceCursor
     End Property
     Private ReadOnly Property Character() As Integer
         Get
-            Dim x As Integer = Me.fn
-            Return Me.OffSet - x
+            Return Me.OffSet - Me.LineStart
         End Get
     End Property
     Private ReadOnly Property Position() As Global.RalvaRel.Navgate.Parsing.Navigate.Position
@@ -114,4 +109,3 @@ Friend NotInheritable Partial Class SourceCursor
 #End Region
 
 End Class
-End Namespace

@@ -1,7 +1,5 @@
 Imports System.Xml
-Imports RalvaRel.Navgate.Parsing
 Imports RalvaRel.Navgate.Parsing.CALObject.Properties
-Namespace Global.___codefort
 
     ''' <summary>
     ''' Reads and writes the value of one property in the XML export as its C/AL text. A subclass
@@ -13,12 +11,12 @@ Namespace Global.___codefort
         ''' <summary>
         ''' The wrapped property.
         ''' </summary>
-        Protected gj As IProperty
+        Protected mProperty As IProperty
 
 #Region " Construction/Destruction "
 
         Public Sub New(ByVal prop2 As IProperty)
-            gj = prop2
+            mProperty = prop2
         End Sub
 
 #End Region
@@ -32,7 +30,7 @@ Namespace Global.___codefort
         Public Overridable Sub ReadXml(reader As XmlReader, depth As Integer) Implements IXmlPersistable.ReadXml
             reader.Read()
             If reader.NodeType = XmlNodeType.Text Then
-                JJ = reader.Value
+                XmlValue = reader.Value
                 reader.Read()
                 reader.Read()
             End If
@@ -43,19 +41,19 @@ Namespace Global.___codefort
         ''' Writes the value as the text of the element the writer is in.
         ''' </summary>
         Public Overridable Sub WriteXml(writer As XmlWriter) Implements IXmlPersistable.WriteXml
-            writer.WriteString(JJ)
+            writer.WriteString(XmlValue)
         End Sub
 
         ''' <summary>
         ''' The value as the property's C/AL text; setting it parses the text.
         ''' </summary>
-        Public Overridable Property JJ As String Implements IXmlPersistable.JJ
+        Public Overridable Property XmlValue As String Implements IXmlPersistable.XmlValue
             Get
-                Return gj.Text
+                Return mProperty.Text
             End Get
             Set(value As String)
-                gj.Text = value
-                gj.ParseText()
+                mProperty.Text = value
+                mProperty.ParseText()
             End Set
         End Property
 
@@ -63,4 +61,3 @@ Namespace Global.___codefort
 
     End Class
 
-End Namespace

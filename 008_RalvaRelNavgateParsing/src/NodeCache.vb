@@ -1,5 +1,3 @@
-Imports RalvaRel.Navgate.Parsing
-Namespace Global.___codefort
 ''' <summary>
 ''' The tables read so far (name, fields and keys), kept when ReferenceBox clears its cache: Nodes by
 ''' table no., Indexes the table no. by name.
@@ -9,7 +7,7 @@ Partial Friend NotInheritable Class NodeCache
     ''' <summary>
     ''' The object no. stored under the name, 0 when the name is not cached.
     ''' </summary>
-    Friend Shared Function aqt(name As String) As Int32
+    Friend Shared Function TableNoOfName(name As String) As Int32
         Dim objectNo As Int32
         SyncLock Nodes
             If name IsNot Nothing Then Indexes.TryGetValue(name, objectNo)
@@ -20,7 +18,7 @@ Partial Friend NotInheritable Class NodeCache
     ''' <summary>
     ''' True when the table is cached.
     ''' </summary>
-    Friend Shared Function aqq(tableNo As Int32) As Boolean
+    Friend Shared Function Contains(tableNo As Int32) As Boolean
         SyncLock Nodes
             Return Nodes.ContainsKey(tableNo)
         End SyncLock
@@ -29,21 +27,20 @@ Partial Friend NotInheritable Class NodeCache
     ''' <summary>
     ''' The cached table, which must be there.
     ''' </summary>
-    Friend Shared Function Node(tableNo As Int32) As PageNode
+    Friend Shared Function Node(tableNo As Int32) As TableNode
         SyncLock Nodes
             Return Nodes(tableNo)
         End SyncLock
     End Function
 
     ''' <summary>
-    ''' Caches the table (its Context is its no.), replacing what was cached under its no. and name.
+    ''' Caches the table, replacing what was cached under its TableNo and its name.
     ''' </summary>
-    Friend Shared Sub Add(table As PageNode)
+    Friend Shared Sub Add(table As TableNode)
         SyncLock Nodes
-            Nodes(table.Context) = table
-            If table.Name IsNot Nothing Then Indexes(table.Name) = table.Context
+            Nodes(table.TableNo) = table
+            If table.Name IsNot Nothing Then Indexes(table.Name) = table.TableNo
         End SyncLock
     End Sub
 
 End Class
-End Namespace

@@ -1,6 +1,4 @@
-Imports RalvaRel.Navgate.Parsing
 Imports RalvaRel.Navgate.Parsing.CALObject.Properties
-Namespace Global.___codefort
 
     Friend NotInheritable Class YesNoPropertyView : Inherits PropertyWrapper
 
@@ -20,7 +18,7 @@ Namespace Global.___codefort
         ''' <summary>
         ''' The value as an XML boolean.
         ''' </summary>
-        Public Overrides Property JJ As String
+        Public Overrides Property XmlValue As String
             Get
                 Return System.Xml.XmlConvert.ToString(CBool(mPropertyYesNo.Value))
             End Get
@@ -31,4 +29,3 @@ Namespace Global.___codefort
 
     End Class
 
-End Namespace
